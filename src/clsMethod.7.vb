@@ -27,11 +27,11 @@ Partial Public Class clsMethod
         Dim IB As Double
         Dim IA1() As String
         Dim IA2() As String
-        Dim IA3(,) As Double
+        Dim IA3() As String
         Dim IA4(,) As Double
         Dim IB1(,) As Double
         Dim IB2() As String
-        Dim IB3(,) As Double
+        Dim IB3() As String
         Dim IB11(,) As Double
         Dim IB12() As String
         Dim IC1(,) As Double

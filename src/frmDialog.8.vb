@@ -54,7 +54,7 @@ PanelReady:
     ''' one is used.
     ''' </summary>
     Private Function GetCustomProp(ByVal myWS As Microsoft.Office.Interop.Excel.Worksheet, ByVal myName As String) As String
-        Dim CP As Microsoft.Office.Interop.Excel.CustomProperties
+        Dim CP As Microsoft.Office.Interop.Excel.CustomProperty
 
         For Each CP In myWS.CustomProperties
             If CP.Name = myName Then

@@ -27,7 +27,7 @@ Partial Module modMain
             varPopulation = Trim(Left(cbValue, 2))
             ' Reads from row 2 down to the last contiguous filled cell. A single-cell range gives
             ' a scalar rather than an array, so UBound fails and control jumps to PROC_ERR.
-            f = aWS(aWS(varPopulation & "2"), aWS(varPopulation & "2").End(Excel.XlDirection.xlDown)).Value
+            f = aWS.Range(aWS.Range(varPopulation & "2"), aWS.Range(varPopulation & "2").End(Excel.XlDirection.xlDown)).Value
             ' Index 0 is left unused, so values sit at 1..count to match the 1-based Excel array.
             ReDim j(UBound(f))
             For k = 1 To UBound(j) ' reads only numberic values
@@ -38,7 +38,7 @@ Partial Module modMain
         If cbProbability <> "" Then
             'If discrete distribution, find probability values
             varPopulation = Trim(Left(cbProbability, 2))
-            f = aWS(aWS(varPopulation & "2"), aWS(varPopulation & "2").End(Excel.XlDirection.xlDown)).Value
+            f = aWS.Range(aWS.Range(varPopulation & "2"), aWS.Range(varPopulation & "2").End(Excel.XlDirection.xlDown)).Value
             ReDim l(UBound(f))
             For m = 1 To UBound(l) ' reads only numberic values
                 l(m) = f(m, 1)
@@ -61,7 +61,7 @@ Partial Module modMain
         aWS.Range(cbPrintCol & "1").Value = cbDistribution
         For v = 1 To UBound(Output, 2)
             For w = 1 To UBound(Output, 1)
-                aWS(cbPrintCol & (w + 1)).Value = Output(w, v)
+                aWS.Range(cbPrintCol & (w + 1)).Value = Output(w, v)
             Next
         Next v
         Exit Sub

@@ -37,7 +37,7 @@ Partial Module modMain
         Dim nC As Excel.Chart
         Dim nS As Excel.Series
         nC = oExcel.Charts.Add()
-        nC.ApplyCustomType(ExcelChartType:=EXCEL.XlChartType.xlLine)
+        nC.ApplyCustomType(ChartType:=EXCEL.XlChartType.xlLine)
         ' Charts.Add can pick up series from the current selection; clearing them makes the new
         ' series indices 1, 2 and 3.
         Do Until nC.SeriesCollection.Count = 0

@@ -211,7 +211,7 @@ Partial Module modMain
         ' The hidden secondary x axis is fixed to 0 to 1, so operator x values outside that range
         ' fall off the chart.
         FormatAxis(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlSecondary, _
-                    Min:=0, Max:=1)
+                    minF:=0, maxF:=1)
 
         FormatHasAxis(True, True, True)
         With oExcel.ActiveChart

@@ -11,8 +11,8 @@ Partial Module modMain
         With nshape
             With .TextFrame
                 .Characters.Text = des
-                .HorizontalAlignment = Microsoft.Office.Core.XlHAlign.xlHAlignCenter
-                .VerticalAlignment = Microsoft.Office.Core.XlVAlign.xlVAlignCenter
+                .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                .VerticalAlignment = Excel.XlVAlign.xlVAlignCenter
                 .Orientation = Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal
                 With .Characters.Font
                     .Name = "Arial"
@@ -24,7 +24,7 @@ Partial Module modMain
                     .Subscript = False
                     .OutlineFont = False
                     .Shadow = False
-                    .Underline = Microsoft.Office.Core.XlUnderlineStyle.xlUnderlineStyleNone
+                    .Underline = Excel.XlUnderlineStyle.xlUnderlineStyleNone
                     .ColorIndex = 1
                 End With
             End With

@@ -39,7 +39,7 @@ Partial Module modMain
             With .Range("A1")
                 .AddComment()
                 .Comment.Visible = False
-                .Comment.Text(Text:="Enter ID of task" & Chr(10) & "E.g. 1, 1.1, 1.2, 2, 3, etc")
+                .Comment.Text("Enter ID of task" & Chr(10) & "E.g. 1, 1.1, 1.2, 2, 3, etc")
                 .Comment.Shape.ScaleWidth(2, Office.MsoTriState.msoFalse, Office.MsoScaleFrom.msoScaleFromTopLeft)
                 .Comment.Shape.ScaleHeight(0.4, Office.MsoTriState.msoFalse, Office.MsoScaleFrom.msoScaleFromTopLeft)
             End With
@@ -47,7 +47,7 @@ Partial Module modMain
             With .Range("B1")
                 .AddComment()
                 .Comment.Visible = False
-                .Comment.Text(Text:="Enter task description")
+                .Comment.Text("Enter task description")
                 .Comment.Shape.ScaleWidth(2, Office.MsoTriState.msoFalse, Office.MsoScaleFrom.msoScaleFromTopLeft)
                 .Comment.Shape.ScaleHeight(0.4, Office.MsoTriState.msoFalse, Office.MsoScaleFrom.msoScaleFromTopLeft)
             End With
@@ -55,7 +55,7 @@ Partial Module modMain
             With .Range("C1")
                 .AddComment()
                 .Comment.Visible = False
-                .Comment.Text(Text:="Enter start date of task" & Chr(10) & "E.g. " & Format(Now, "dd MMM yy"))
+                .Comment.Text("Enter start date of task" & Chr(10) & "E.g. " & Format(Now, "dd MMM yy"))
                 .Comment.Shape.ScaleWidth(2, Office.MsoTriState.msoFalse, Office.MsoScaleFrom.msoScaleFromTopLeft)
                 .Comment.Shape.ScaleHeight(0.4, Office.MsoTriState.msoFalse, Office.MsoScaleFrom.msoScaleFromTopLeft)
             End With
@@ -63,7 +63,7 @@ Partial Module modMain
             With .Range("D1")
                 .AddComment()
                 .Comment.Visible = False
-                .Comment.Text(Text:="Enter duration of task in days")
+                .Comment.Text("Enter duration of task in days")
                 .Comment.Shape.ScaleWidth(2, Office.MsoTriState.msoFalse, Office.MsoScaleFrom.msoScaleFromTopLeft)
                 .Comment.Shape.ScaleHeight(0.4, Office.MsoTriState.msoFalse, Office.MsoScaleFrom.msoScaleFromTopLeft)
             End With
@@ -71,7 +71,7 @@ Partial Module modMain
             With .Range("F1")
                 .AddComment()
                 .Comment.Visible = False
-                .Comment.Text(Text:="Enter completion status of task in percentage")
+                .Comment.Text("Enter completion status of task in percentage")
                 .Comment.Shape.ScaleWidth(2, Office.MsoTriState.msoFalse, Office.MsoScaleFrom.msoScaleFromTopLeft)
                 .Comment.Shape.ScaleHeight(0.4, Office.MsoTriState.msoFalse, Office.MsoScaleFrom.msoScaleFromTopLeft)
             End With

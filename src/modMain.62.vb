@@ -24,15 +24,11 @@ Partial Module modMain
     'CONSTANT DECLARATION
     '-----------------------------------------------------
 
-    Private Const cm As Integer = 10
-    Private Const cl As Integer = 11
-    Private Const cg As Integer = 12
     '-----------------------------------------------------
     'MODULE VARIABLE DECLARATION
     '-----------------------------------------------------
     'EXCEL APPLICATION
 
-    Private oExcel
 
     Public Sub PMAGanttNew2()
 

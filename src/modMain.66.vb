@@ -43,11 +43,11 @@ Partial Module modMain
                 If Interval = "WEEK" Then
                     ' A week gets a marker only when its seventh day falls in a month's first
                     ' seven days, so it straddles a month boundary.
-                    If Not Day(DateAdd("d", 6, .Cells(3, i).Value)) > 7 Then
+                    If Not DateAndTime.Day(DateAdd("d", 6, .Cells(3, i).Value)) > 7 Then
                         ' Padding is 7 minus the day of the week's last date. If the week ends on
                         ' the 3rd, that is 4 spaces, then "|", 9 spaces, the month name and a
                         ' two-digit year.
-                        .Cells(2, i).Value = Right(space7, 7 - Day(DateAdd("d", 6, .Cells(3, i).Value))) _
+                        .Cells(2, i).Value = Right(space7, 7 - DateAndTime.Day(DateAdd("d", 6, .Cells(3, i).Value))) _
                             & "|" & Right(space7, 9) & MonthName(Month(DateAdd("d", 6, .Cells(3, i).Value))) _
                             & " " & Right(CStr(Year(DateAdd("d", 6, .Cells(3, i).Value))), 2)
                     End If
@@ -60,9 +60,9 @@ Partial Module modMain
                             .Cells(2, i).Value = "'" & Year(.Cells(3, i).Value)
                         End If
                     Else
-                        If Day(.Cells(3, i).Value) = 1 Then
+                        If DateAndTime.Day(.Cells(3, i).Value) = 1 Then
                             .Cells(2, i).Value = "|"
-                        ElseIf Day(.Cells(3, i).Value) = 14 Then
+                        ElseIf DateAndTime.Day(.Cells(3, i).Value) = 14 Then
                             .Cells(2, i).Value = "'" & MonthName(Month(DateAdd("d", 6, .Cells(3, i).Value))) _
                                 & " " & Year(DateAdd("d", 6, .Cells(3, i).Value))
                         End If

@@ -1,3 +1,4 @@
+Imports Microsoft.Office.Interop.Excel.XlBorderWeight
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Core
 Partial Module modMain

@@ -201,6 +201,184 @@ Module modMenu
 
 
 #End Region
+    ''' <summary>
+    ''' Builds the AldeRio popup on Excel's active menu bar. nCheck is CheckColor's result: the
+    ''' tools show for a trial (1) or a registered copy (2); Register shows until the copy is registered.
+    ''' </summary>
+    Sub AddMenuBar(ByVal nCheck As Integer)
+        menuBar = Globals.ThisAddIn.Application.CommandBars.ActiveMenuBar
+        bpAldeRio = AddPopup(menuBar.Controls, "AldeRio")
+        bpAldeRio.Tag = menuTag
+        bbCallLastDialog = AddButton(bpAldeRio, "Call Last Dialog")
+
+        bpStatistics = AddPopup(bpAldeRio.Controls, "Statistics", True)
+        bbDescriptive = AddButton(bpStatistics, "Descriptive Statistics")
+        bpBasicStatistics = AddPopup(bpStatistics.Controls, "Basic Statistics")
+        bb1SampleZ = AddButton(bpBasicStatistics, "1-Sample Z")
+        bb1SampleT = AddButton(bpBasicStatistics, "1-Sample T")
+        bb2SampleT = AddButton(bpBasicStatistics, "2-Sample T")
+        bbPairedT = AddButton(bpBasicStatistics, "Paired T")
+        bb1Proportion = AddButton(bpBasicStatistics, "1 Proportion")
+        bb2Proportions = AddButton(bpBasicStatistics, "2 Proportions")
+        bbChiSquareCT = AddButton(bpBasicStatistics, "Chi-Square and Contingency Tables")
+        bbChiSquareGOFT = AddButton(bpBasicStatistics, "Chi-Square Goodness-of-Fit Test")
+        bbCorrelation = AddButton(bpBasicStatistics, "Correlation")
+        bbCovariance = AddButton(bpBasicStatistics, "Covariance")
+        bpANOVA = AddPopup(bpStatistics.Controls, "ANOVA")
+        bbOneWayANOVA = AddButton(bpANOVA, "One-Way ANOVA")
+        bbTwoWayANOVA = AddButton(bpANOVA, "Two-Way ANOVA")
+        bbFullyNestedANOVA = AddButton(bpANOVA, "Fully Nested ANOVA")
+        bbGeneralLinearModel = AddButton(bpANOVA, "General Linear Model")
+        bbAnalysisOfMean = AddButton(bpANOVA, "Analysis of Means")
+        bbTestOfEqualVariances = AddButton(bpANOVA, "Test of Equal Variances")
+        bpRegression = AddPopup(bpStatistics.Controls, "Regression")
+        bbRegressionSinglePredictor = AddButton(bpRegression, "Regression (Single Predictor)")
+        bbRegressionMultiplePredictor = AddButton(bpRegression, "Regression (Multiple Predictors)")
+        bbBinaryLogisticRegression = AddButton(bpRegression, "Binary Logistic Regression")
+        bbOrdinalLogisticRegression = AddButton(bpRegression, "Ordinal Logistic Regression")
+        bbNominalLogisticRegression = AddButton(bpRegression, "Nominal Logistic Regression")
+        bpNonparametric = AddPopup(bpStatistics.Controls, "Nonparametric")
+        bb1SampleSign = AddButton(bpNonparametric, "1-Sample Sign")
+        bb1SampleWilcoxon = AddButton(bpNonparametric, "1-Sample Wilcoxon")
+        bb2SampleMannWhitney = AddButton(bpNonparametric, "2-Sample Mann-Whitney")
+        bbKruskalWallis = AddButton(bpNonparametric, "Kruskal-Wallis")
+        bbMoodsMedianTest = AddButton(bpNonparametric, "Mood's Median Test")
+        bbFriedman = AddButton(bpNonparametric, "Friedman")
+        bbPowerAndSampleSize = AddButton(bpStatistics, "Power and Sample Size")
+        bbNormalityTest = AddButton(bpStatistics, "Normality Test")
+        bbGenerateRandomData = AddButton(bpStatistics, "Generate Random Data")
+        bbSampleDataColumn = AddButton(bpStatistics, "Sample Data Column")
+
+        bpDOE = AddPopup(bpAldeRio.Controls, "DOE")
+        bbCreateFactorialDesign = AddButton(bpDOE, "Create Factorial Design")
+        bbAnalyzeFactorialDesign = AddButton(bpDOE, "Analyze Factorial Design")
+        bbFactorialPlots = AddButton(bpDOE, "Factorial Plots")
+
+        bpControlCharts = AddPopup(bpAldeRio.Controls, "Control Charts")
+        bbBoxCoxTransformation = AddButton(bpControlCharts, "Box-Cox Transformation")
+        bpVariableChartsForSubgroup = AddPopup(bpControlCharts.Controls, "Variables Charts for Subgroups")
+        bbXbarR = AddButton(bpVariableChartsForSubgroup, "Xbar-R")
+        bbXbarS = AddButton(bpVariableChartsForSubgroup, "Xbar-S")
+        bbIMRRS = AddButton(bpVariableChartsForSubgroup, "I-MR-R/S")
+        bbXbar = AddButton(bpVariableChartsForSubgroup, "Xbar")
+        bbR = AddButton(bpVariableChartsForSubgroup, "R")
+        bbS = AddButton(bpVariableChartsForSubgroup, "S")
+        bbZone = AddButton(bpVariableChartsForSubgroup, "Zone")
+        bpVariableChartsForIndividuals = AddPopup(bpControlCharts.Controls, "Variables Charts for Individuals")
+        bbIMR = AddButton(bpVariableChartsForIndividuals, "I-MR")
+        bbZMR = AddButton(bpVariableChartsForIndividuals, "Z-MR")
+        bbIndividuals = AddButton(bpVariableChartsForIndividuals, "Individuals")
+        bbMovingRange = AddButton(bpVariableChartsForIndividuals, "Moving Range")
+        bpAttributesCharts = AddPopup(bpControlCharts.Controls, "Attributes Charts")
+        bbP = AddButton(bpAttributesCharts, "P")
+        bbNP = AddButton(bpAttributesCharts, "NP")
+        bbC = AddButton(bpAttributesCharts, "C")
+        bbU = AddButton(bpAttributesCharts, "U")
+        bpTimeWeightedCharts = AddPopup(bpControlCharts.Controls, "Time-Weighted Charts")
+        bbMovingAverage = AddButton(bpTimeWeightedCharts, "Moving Average")
+        bbEWMA = AddButton(bpTimeWeightedCharts, "EWMA")
+        bbDefineTests = AddButton(bpControlCharts, "Define Tests", True)
+
+        bpQualityTools = AddPopup(bpAldeRio.Controls, "Quality Tools")
+        bpCapabilityAnalysis = AddPopup(bpQualityTools.Controls, "Capability Analysis")
+        bbCapabilityAnalysisNormal = AddButton(bpCapabilityAnalysis, "Capability Analysis (Normal)")
+        bbCapabilityAnalysisBetweenWithin = AddButton(bpCapabilityAnalysis, "Capability Analysis (Between/Within)")
+        bbCapabilityAnalysisWeibull = AddButton(bpCapabilityAnalysis, "Capability Analysis (Weibull)")
+        bbCapabilityAnalysisBinomial = AddButton(bpCapabilityAnalysis, "Capability Analysis (Binomial)")
+        bbCapabilityAnalysisPoisson = AddButton(bpCapabilityAnalysis, "Capability Analysis (Poisson)")
+        bbSigmaCalculator = AddButton(bpCapabilityAnalysis, "Sigma Calculator", True)
+        bpGageRR = AddPopup(bpQualityTools.Controls, "Gage Study")
+        bbGageRunChart = AddButton(bpGageRR, "Gage Run Chart")
+        bbGageLinearityAndBiasStudy = AddButton(bpGageRR, "Gage Linearity and Bias Study")
+        bbGageRRCrossed = AddButton(bpGageRR, "Gage R and R")
+        bbAttributeGageStudy = AddButton(bpGageRR, "Attribute Gage Study")
+        bbAttributeAgreementAnalysis = AddButton(bpGageRR, "Attribute Agreement Analysis")
+        bbMindMapping = AddButton(bpQualityTools, "Mind Mapping", True)
+        bbMindMappingFishbone = AddButton(bpQualityTools, "Fishbone")
+        bbMindMapping5Whys = AddButton(bpQualityTools, "5 Whys")
+        bpAldeRiopping = AddPopup(bpQualityTools.Controls, "Process Mapping")
+        bbPMNew = AddButton(bpAldeRiopping, "New Map")
+        bbPMToolbar = AddButton(bpAldeRiopping, "Toolbar")
+        bpGanttChart = AddButton(bpQualityTools, "Gantt Chart")
+        bpTemplate = AddPopup(bpQualityTools.Controls, "Templates", True)
+        bbTPHypothesisTests = AddButton(bpTemplate, "Hypothesis Test")
+        bbTPProjectCharter = AddButton(bpTemplate, "Project Charter")
+        bbTPSIPOC = AddButton(bpTemplate, "SIPOC")
+        bbTPFishboneManufacturing = AddButton(bpTemplate, "Fishbone (Manufacturing)")
+        bbTPFishboneService = AddButton(bpTemplate, "Fishbone (Service)")
+        bbTPDataCollectionPlan = AddButton(bpTemplate, "Data Collection Plan")
+        bbTPCEMatrix = AddButton(bpTemplate, "C and E Matrix")
+        bbTPValueAddAnalsis = AddButton(bpTemplate, "Value Add Analysis")
+        bbTPWasteAnalysis = AddButton(bpTemplate, "Waste Analysis")
+        bbTP5SAudit = AddButton(bpTemplate, "5S Audit")
+        bbTPPrioritizingSolutions = AddButton(bpTemplate, "Prioritising Solutions")
+        bbTPPughMatrix = AddButton(bpTemplate, "Pugh Matrix")
+        bbTPFMEA = AddButton(bpTemplate, "FMEA")
+        bbTPHFMEA = AddButton(bpTemplate, "HFMEA")
+        bbTPPairwiseComparison = AddButton(bpTemplate, "Pair-wise Comparison")
+        bbTPQFD = AddButton(bpTemplate, "QFD")
+        bbTPTaktTimeCalculator = AddButton(bpTemplate, "Takt Time Calculator")
+        bbTPControlPlan = AddButton(bpTemplate, "Control Plan")
+        bbTPProjectReport = AddButton(bpTemplate, "Project Report")
+
+        bpGraphs = AddPopup(bpAldeRio.Controls, "Graphs")
+        bbRunChart = AddButton(bpGraphs, "Run Chart")
+        bbParetoChart = AddButton(bpGraphs, "Pareto Chart")
+        bbMultiVari = AddButton(bpGraphs, "Multi-Vari")
+        bbHistogram = AddButton(bpGraphs, "Histogram")
+        bbPieChart = AddButton(bpGraphs, "Pie Chart")
+        bbTimeSeriesPlot = AddButton(bpGraphs, "Time Series Plot")
+        bbScatterPlot = AddButton(bpGraphs, "Scatter Plot")
+        bbDotplot = AddButton(bpGraphs, "Dotplot")
+        bbBoxplot = AddButton(bpGraphs, "Boxplot")
+        bbMatrixPlot = AddButton(bpGraphs, "Matrix Plot")
+        bbProbabilityPlot = AddButton(bpGraphs, "Probability Plot")
+
+        bpReliabilityAndSurvival = AddPopup(bpAldeRio.Controls, "Reliability/Survival")
+        bbDistributionAnalysisRightCensoring = AddPopup(bpReliabilityAndSurvival.Controls, "Distribution Analysis (Right Censoring)")
+        bbRParametricDistributionAnalysis = AddButton(bbDistributionAnalysisRightCensoring, "Parametric Distribution Analysis (R)")
+        bbRNonparametricDistributionAnalysis = AddButton(bbDistributionAnalysisRightCensoring, "Nonparametric Distribution Analysis (R)")
+        bbDistributionAnalysisArbitraryCensoring = AddPopup(bpReliabilityAndSurvival.Controls, "Distribution Analysis (Arbitrary Censoring)")
+        bbAParametricDistributionAnalysis = AddButton(bbDistributionAnalysisArbitraryCensoring, "Parametric Distribution Analysis (A)")
+        bbANonparametricDistributionAnalysis = AddButton(bbDistributionAnalysisArbitraryCensoring, "Nonparametric Distribution Analysis (A)")
+        bbAcceleratedLifeTesting = AddButton(bpReliabilityAndSurvival, "Accelerated Life Testing")
+        bbRegressionWithLifeData = AddButton(bpReliabilityAndSurvival, "Regression with Life Data")
+
+        bbTools = AddPopup(bpAldeRio.Controls, "Tools", True)
+        bbToolSelector = AddPopup(bbTools.Controls, "Tool Selector")
+        bbByDMAIC = AddButton(bbToolSelector, "By DMAIC")
+        bbByFunction = AddButton(bbToolSelector, "By Function")
+        bbWorksheetManager = AddButton(bbTools, "Worksheet Manager")
+
+        bbManipulate = AddPopup(bpAldeRio.Controls, "Manipulate")
+        bbStackColumns = AddButton(bbManipulate, "Stack columns")
+        bbUnstackColumns = AddButton(bbManipulate, "Unstack columns")
+        bbDataExample = AddButton(bpAldeRio, "Data (Example)", True)
+        bbRegister = AddButton(bpAldeRio, "Register", True)
+        bbSetting = AddButton(bpAldeRio, "Setting")
+        bbHelp = AddButton(bpAldeRio, "Help")
+        bbAbout = AddButton(bpAldeRio, "About")
+
+        ' Without a valid trial or licence only Register, Help and About stay on the menu.
+        For Each oControl As CommandBarControl In bpAldeRio.Controls
+            oControl.Visible = nCheck > 0 Or oControl Is bbRegister Or oControl Is bbHelp Or oControl Is bbAbout
+        Next
+        bbRegister.Visible = nCheck < 2
+    End Sub
+
+    Private Function AddPopup(ByVal oControls As CommandBarControls, ByVal sCaption As String, Optional ByVal bGroup As Boolean = False) As CommandBarPopup
+        AddPopup = oControls.Add(Type:=MsoControlType.msoControlPopup, Temporary:=True)
+        AddPopup.Caption = sCaption
+        AddPopup.BeginGroup = bGroup
+    End Function
+
+    Private Function AddButton(ByVal oPopup As CommandBarPopup, ByVal sCaption As String, Optional ByVal bGroup As Boolean = False) As CommandBarButton
+        AddButton = oPopup.Controls.Add(Type:=MsoControlType.msoControlButton, Temporary:=True)
+        AddButton.Caption = sCaption
+        AddButton.Tag = sCaption
+        AddButton.BeginGroup = bGroup
+        AddHandler AddButton.Click, AddressOf bb_Click
+    End Function
     Sub RemoveMenubar()
         Try
             ' Searches the active menu bar and all its submenus for the add-in's popup by tag.

@@ -73,6 +73,7 @@ Module modStat
     ''' Scans every row and column from (1,1). Index 0 in either dimension is skipped.
     ''' </summary>
     Public Function ComMins(ByVal dataarray(,) As Double) As Double
+        Dim io As Integer
         For iv = 1 To UBound(dataarray, 1)
             For io = 1 To UBound(dataarray, 2)
                 If iv = 1 And io = 1 Then
@@ -98,6 +99,7 @@ Module modStat
     ''' Scans every row and column from (1,1). Index 0 in either dimension is skipped.
     ''' </summary>
     Public Function ComMaxs(ByVal dataarray(,) As Double) As Double
+        Dim io As Integer
         For iv = 1 To UBound(dataarray, 1)
             For io = 1 To UBound(dataarray, 2)
                 If iv = 1 And io = 1 Then

@@ -251,7 +251,7 @@ Partial Module modSupport
     ''' <param name="RNum">Row number</param>
     ''' <returns>Range of Data</returns>
     ''' <remarks></remarks>
-    Public Function ReadRangeSingle(ByVal oWS As Excel.Worksheet, ByVal CLetter As String, ByVal RNum As Double) As Excel.Range
+    Public Function ReadRangeSingle(ByVal oWS As Excel.Worksheet, ByVal CLetter As String, Optional ByVal RNum As Double = 1) As Excel.Range
 
         ''Variables
         CLetter = Trim(CLetter)

@@ -86,7 +86,7 @@ Public Class ucPMA
       If Not ListBox1.SelectedItem Is Nothing Then
          iCurrentWorksheetIndex = ListBox1.SelectedIndex
          sCurrentWorksheet = ListBox1.SelectedItem.ToString
-         sNewname = InputBox(Prompt:="Enter new name for worksheet", Default:=sCurrentWorksheet)
+         sNewname = InputBox(Prompt:="Enter new name for worksheet", DefaultResponse:=sCurrentWorksheet)
          For i = 0 To (ListBox1.Items.Count - 1)
             If (ListBox1.Items.Item(i).ToString = sNewname) And (i <> iCurrentWorksheetIndex) Then
                MsgBox("Worksheet name must be unique")

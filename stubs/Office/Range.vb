@@ -1,0 +1,776 @@
+' Stand-in for Excel's Range (Microsoft.Office.Interop.Excel.Range): a block of cells of one sheet.
+' Values are read from and written to the sheet; formats are kept as they are set.
+Imports System.Collections.Generic
+
+Namespace Microsoft.Office.Interop.Excel
+
+    Public Enum RangeKind
+        Cells
+        Rows
+        Columns
+    End Enum
+
+    Partial Public Class Range
+        Implements IEnumerable
+        Friend ReadOnly Sheet As Worksheet
+        Friend ReadOnly R1 As Integer, C1 As Integer, R2 As Integer, C2 As Integer
+        Friend ReadOnly Kind As RangeKind
+
+        Friend Sub New(ws As Worksheet, r1 As Integer, c1 As Integer, r2 As Integer, c2 As Integer, Optional kind As RangeKind = RangeKind.Cells)
+            Sheet = ws
+            Me.R1 = r1 : Me.C1 = c1 : Me.R2 = r2 : Me.C2 = c2
+            Me.Kind = kind
+        End Sub
+
+        ''' <summary>Parses "A1", "A1:C10", "A:C" or "3:5" on the sheet.</summary>
+        Friend Shared Function Parse(ws As Worksheet, address As String) As Range
+            Dim parts() As String = address.Replace("$", "").Trim().Split(":"c)
+            Dim a As Integer() = ParseCell(parts(0), True)
+            Dim b As Integer() = ParseCell(parts(parts.Length - 1), False)
+            Return New Range(ws, a(0), a(1), b(0), b(1))
+        End Function
+
+        Private Shared Function ParseCell(s As String, first As Boolean) As Integer()
+            Dim col As Integer = 0, i As Integer = 0
+            s = s.Trim().ToUpperInvariant()
+            Do While i < s.Length AndAlso Char.IsLetter(s(i))
+                col = col * 26 + (AscW(s(i)) - 64)
+                i += 1
+            Loop
+            Dim row As Integer = 0
+            If i < s.Length Then row = Integer.Parse(s.Substring(i))
+            If col = 0 AndAlso row = 0 Then Throw New System.Runtime.InteropServices.COMException("Method 'Range' of object '_Worksheet' failed")
+            If col = 0 Then col = If(first, 1, Worksheet.MaxColumns)
+            If row = 0 Then row = If(first, 1, Worksheet.MaxRows)
+            Return New Integer() {row, col}
+        End Function
+
+        Public Shared Function ColumnLetter(c As Integer) As String
+            Dim s As String = ""
+            Do While c > 0
+                Dim m As Integer = (c - 1) Mod 26
+                s = ChrW(65 + m) & s
+                c = (c - 1) \ 26
+            Loop
+            Return s
+        End Function
+
+        Public ReadOnly Property Worksheet As Worksheet
+            Get
+                Return Sheet
+            End Get
+        End Property
+
+        Public ReadOnly Property Parent As Worksheet
+            Get
+                Return Sheet
+            End Get
+        End Property
+
+        Public ReadOnly Property Application As Application
+            Get
+                Return Sheet.Application
+            End Get
+        End Property
+
+        Public ReadOnly Property Row As Integer
+            Get
+                Return R1
+            End Get
+        End Property
+
+        Public ReadOnly Property Column As Integer
+            Get
+                Return C1
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Select Case Kind
+                    Case RangeKind.Rows : Return R2 - R1 + 1
+                    Case RangeKind.Columns : Return C2 - C1 + 1
+                    Case Else : Return (R2 - R1 + 1) * (C2 - C1 + 1)
+                End Select
+            End Get
+        End Property
+
+        Public ReadOnly Property Address(Optional RowAbsolute As Object = True, Optional ColumnAbsolute As Object = True) As String
+            Get
+                Dim a As String = "$" & ColumnLetter(C1) & "$" & R1
+                If R1 = R2 AndAlso C1 = C2 Then Return a
+                Return a & ":$" & ColumnLetter(C2) & "$" & R2
+            End Get
+        End Property
+
+        ''' <summary>Item(row, column) relative to the range; Item(n) is the n-th cell, row by row,
+        ''' or the n-th row or column of a Rows or Columns range.</summary>
+        Default Public Property Item(RowIndex As Object, Optional ColumnIndex As Object = Nothing) As Object
+            Get
+                Return Cell(RowIndex, ColumnIndex)
+            End Get
+            Set(value As Object)
+                Cell(RowIndex, ColumnIndex).Value = value
+            End Set
+        End Property
+
+        Private Function Cell(RowIndex As Object, ColumnIndex As Object) As Range
+            If ColumnIndex Is Nothing AndAlso TypeOf RowIndex Is String Then
+                Dim p As Range = Parse(Sheet, CStr(RowIndex))
+                Return New Range(Sheet, p.R1, p.C1, p.R2, p.C2, Kind)
+            End If
+            If ColumnIndex Is Nothing Then
+                Dim n As Integer = CInt(RowIndex)
+                Select Case Kind
+                    Case RangeKind.Rows
+                        Return New Range(Sheet, R1 + n - 1, C1, R1 + n - 1, C2, RangeKind.Rows)
+                    Case RangeKind.Columns
+                        Return New Range(Sheet, R1, C1 + n - 1, R2, C1 + n - 1, RangeKind.Columns)
+                    Case Else
+                        Dim w As Integer = C2 - C1 + 1
+                        Return New Range(Sheet, R1 + (n - 1) \ w, C1 + (n - 1) Mod w, R1 + (n - 1) \ w, C1 + (n - 1) Mod w)
+                End Select
+            End If
+            Dim r As Integer = R1 + CInt(RowIndex) - 1
+            Dim col As Integer
+            If TypeOf ColumnIndex Is String Then
+                col = Parse(Sheet, CStr(ColumnIndex) & "1").C1
+            Else
+                col = C1 + CInt(ColumnIndex) - 1
+            End If
+            Return New Range(Sheet, r, col, r, col)
+        End Function
+
+        Public ReadOnly Property Cells As Range
+            Get
+                Return New Range(Sheet, R1, C1, R2, C2)
+            End Get
+        End Property
+
+        Public ReadOnly Property Rows As Range
+            Get
+                Return New Range(Sheet, R1, C1, R2, C2, RangeKind.Rows)
+            End Get
+        End Property
+
+        Public ReadOnly Property Columns As Range
+            Get
+                Return New Range(Sheet, R1, C1, R2, C2, RangeKind.Columns)
+            End Get
+        End Property
+
+        Public ReadOnly Property EntireRow As Range
+            Get
+                Return New Range(Sheet, R1, 1, R2, Worksheet.MaxColumns, RangeKind.Rows)
+            End Get
+        End Property
+
+        Public ReadOnly Property EntireColumn As Range
+            Get
+                Return New Range(Sheet, 1, C1, Worksheet.MaxRows, C2, RangeKind.Columns)
+            End Get
+        End Property
+
+        Public ReadOnly Property Range(Cell1 As Object, Optional Cell2 As Object = Nothing) As Range
+            Get
+                Dim r As Range = Sheet.Range(Cell1, Cell2)
+                Return New Range(Sheet, R1 + r.R1 - 1, C1 + r.C1 - 1, R1 + r.R2 - 1, C1 + r.C2 - 1)
+            End Get
+        End Property
+
+        Public ReadOnly Property Offset(Optional RowOffset As Object = 0, Optional ColumnOffset As Object = 0) As Range
+            Get
+                Dim dr As Integer = CInt(RowOffset), dc As Integer = CInt(ColumnOffset)
+                Return New Range(Sheet, R1 + dr, C1 + dc, R2 + dr, C2 + dc)
+            End Get
+        End Property
+
+        Public ReadOnly Property Resize(Optional RowSize As Object = Nothing, Optional ColumnSize As Object = Nothing) As Range
+            Get
+                Dim nr As Integer = If(RowSize Is Nothing, R2 - R1 + 1, CInt(RowSize))
+                Dim nc As Integer = If(ColumnSize Is Nothing, C2 - C1 + 1, CInt(ColumnSize))
+                Return New Range(Sheet, R1, C1, R1 + nr - 1, C1 + nc - 1)
+            End Get
+        End Property
+
+        ''' <summary>As Ctrl+arrow in Excel: from a filled cell to the last filled one before a blank,
+        ''' from a blank cell to the next filled one, else to the sheet's edge.</summary>
+        Public ReadOnly Property [End](Direction As XlDirection) As Range
+            Get
+                Dim dr As Integer = 0, dc As Integer = 0
+                Select Case Direction
+                    Case XlDirection.xlUp : dr = -1
+                    Case XlDirection.xlDown : dr = 1
+                    Case XlDirection.xlToLeft : dc = -1
+                    Case Else : dc = 1
+                End Select
+                Dim r As Integer = R1, c As Integer = C1
+                If dr = -1 AndAlso Sheet.GetValue(r, c) Is Nothing Then
+                    Dim last As Integer = Sheet.LastRow(c)
+                    If last > 0 AndAlso last < r Then Return New Range(Sheet, last, c, last, c)
+                    Return New Range(Sheet, 1, c, 1, c)
+                End If
+                If dc = -1 AndAlso Sheet.GetValue(r, c) Is Nothing Then
+                    Dim last As Integer = Sheet.LastColumn(r)
+                    If last > 0 AndAlso last < c Then Return New Range(Sheet, r, last, r, last)
+                    Return New Range(Sheet, r, 1, r, 1)
+                End If
+                Dim filled As Boolean = Sheet.GetValue(r, c) IsNot Nothing
+                Dim nextFilled As Boolean = InSheet(r + dr, c + dc) AndAlso Sheet.GetValue(r + dr, c + dc) IsNot Nothing
+                If filled AndAlso nextFilled Then
+                    Do While InSheet(r + dr, c + dc) AndAlso Sheet.GetValue(r + dr, c + dc) IsNot Nothing
+                        r += dr : c += dc
+                    Loop
+                Else
+                    Do While InSheet(r + dr, c + dc)
+                        r += dr : c += dc
+                        If Sheet.GetValue(r, c) IsNot Nothing Then Exit Do
+                        If dr = 1 AndAlso r > Sheet.LastRow(c) Then r = Worksheet.MaxRows : Exit Do
+                        If dc = 1 AndAlso c > Sheet.LastColumn(r) Then c = Worksheet.MaxColumns : Exit Do
+                    Loop
+                End If
+                Return New Range(Sheet, r, c, r, c)
+            End Get
+        End Property
+
+        Private Shared Function InSheet(r As Integer, c As Integer) As Boolean
+            Return r >= 1 AndAlso c >= 1 AndAlso r <= Worksheet.MaxRows AndAlso c <= Worksheet.MaxColumns
+        End Function
+
+        ''' <summary>One cell: its value. Several: a 1-based 2-D array.</summary>
+        Public Property Value As Object
+            Get
+                If R1 = R2 AndAlso C1 = C2 Then Return Sheet.GetValue(R1, C1)
+                Dim a(,) As Object = CType(Array.CreateInstance(GetType(Object), New Integer() {R2 - R1 + 1, C2 - C1 + 1}, New Integer() {1, 1}), Object(,))
+                For r As Integer = R1 To R2
+                    For c As Integer = C1 To C2
+                        a(r - R1 + 1, c - C1 + 1) = Sheet.GetValue(r, c)
+                    Next
+                Next
+                Return a
+            End Get
+            Set(value As Object)
+                If TypeOf value Is Range Then value = CType(value, Range).Value
+                If TypeOf value Is Array AndAlso CType(value, Array).Rank = 2 Then
+                    Dim a As Array = CType(value, Array)
+                    Dim lr As Integer = a.GetLowerBound(0), lc As Integer = a.GetLowerBound(1)
+                    For r As Integer = R1 To R2
+                        For c As Integer = C1 To C2
+                            Dim i As Integer = lr + r - R1, j As Integer = lc + c - C1
+                            If i <= a.GetUpperBound(0) AndAlso j <= a.GetUpperBound(1) Then Sheet.SetValue(r, c, a.GetValue(i, j))
+                        Next
+                    Next
+                ElseIf TypeOf value Is Array AndAlso CType(value, Array).Rank = 1 Then
+                    Dim a As Array = CType(value, Array)
+                    For r As Integer = R1 To R2
+                        For c As Integer = C1 To C2
+                            Dim j As Integer = a.GetLowerBound(0) + c - C1
+                            If j <= a.GetUpperBound(0) Then Sheet.SetValue(r, c, a.GetValue(j))
+                        Next
+                    Next
+                Else
+                    For r As Integer = R1 To R2
+                        For c As Integer = C1 To C2
+                            Sheet.SetValue(r, c, value)
+                        Next
+                    Next
+                End If
+            End Set
+        End Property
+
+        Public Property Value2 As Object
+            Get
+                Return Value
+            End Get
+            Set(value As Object)
+                Me.Value = value
+            End Set
+        End Property
+
+        ''' <summary>The shown text of the first cell, through its number format.</summary>
+        Public ReadOnly Property Text As Object
+            Get
+                Dim v As Object = Sheet.GetValue(R1, C1)
+                If v Is Nothing Then Return ""
+                Dim fmt As String = Nothing
+                Sheet.Formats.TryGetValue(Worksheet.Key(R1, C1), fmt)
+                If fmt IsNot Nothing AndAlso fmt <> "General" AndAlso fmt <> "@" AndAlso IsNumeric(v) Then
+                    Try
+                        Return CDbl(v).ToString(fmt.Replace("""", ""))
+                    Catch
+                    End Try
+                End If
+                Return Convert.ToString(v, Globalization.CultureInfo.CurrentCulture)
+            End Get
+        End Property
+
+        Public Property NumberFormat As Object
+            Get
+                Dim fmt As String = Nothing
+                If Sheet.Formats.TryGetValue(Worksheet.Key(R1, C1), fmt) Then Return fmt
+                Return "General"
+            End Get
+            Set(value As Object)
+                If Count > 100000 Then Return
+                For r As Integer = R1 To R2
+                    For c As Integer = C1 To C2
+                        Sheet.Formats(Worksheet.Key(r, c)) = CStr(value)
+                    Next
+                Next
+            End Set
+        End Property
+
+        Public Property ColumnWidth As Object
+            Get
+                Dim w As Double = 8.43
+                Sheet.ColumnWidths.TryGetValue(C1, w)
+                Return w
+            End Get
+            Set(value As Object)
+                For c As Integer = C1 To Math.Min(C2, 1000)
+                    Sheet.ColumnWidths(c) = CDbl(value)
+                Next
+            End Set
+        End Property
+
+        Public Property RowHeight As Object
+            Get
+                Dim h As Double = 15
+                Sheet.RowHeights.TryGetValue(R1, h)
+                Return h
+            End Get
+            Set(value As Object)
+                For r As Integer = R1 To Math.Min(R2, 100000)
+                    Sheet.RowHeights(r) = CDbl(value)
+                Next
+            End Set
+        End Property
+
+        Public ReadOnly Property Left As Object
+            Get
+                Dim x As Double = 0
+                For c As Integer = 1 To C1 - 1
+                    x += CDbl(Sheet.Range(ColumnLetter(c) & "1").ColumnWidth) * 5.25 + 5
+                Next
+                Return x
+            End Get
+        End Property
+
+        Public ReadOnly Property Top As Object
+            Get
+                Dim y As Double = 0
+                For r As Integer = 1 To R1 - 1
+                    y += CDbl(Sheet.Range("A" & r).RowHeight)
+                Next
+                Return y
+            End Get
+        End Property
+
+        Public ReadOnly Property Width As Object
+            Get
+                Dim x As Double = 0
+                For c As Integer = C1 To Math.Min(C2, 1000)
+                    x += CDbl(Sheet.Range(ColumnLetter(c) & "1").ColumnWidth) * 5.25 + 5
+                Next
+                Return x
+            End Get
+        End Property
+
+        Public ReadOnly Property Height As Object
+            Get
+                Dim y As Double = 0
+                For r As Integer = R1 To Math.Min(R2, 10000)
+                    y += CDbl(Sheet.Range("A" & r).RowHeight)
+                Next
+                Return y
+            End Get
+        End Property
+
+        Public Property MergeCells As Object
+            Get
+                Return Sheet.Merged.Exists(Function(m) m.R1 = R1 AndAlso m.C1 = C1 AndAlso m.R2 = R2 AndAlso m.C2 = C2)
+            End Get
+            Set(value As Object)
+                Sheet.Merged.RemoveAll(Function(m) m.R1 = R1 AndAlso m.C1 = C1 AndAlso m.R2 = R2 AndAlso m.C2 = C2)
+                If CBool(value) Then Sheet.Merged.Add(Me)
+            End Set
+        End Property
+
+        Public Sub Merge(Optional Across As Object = Nothing)
+            MergeCells = True
+        End Sub
+
+        Public Property HorizontalAlignment As Object
+        Public Property VerticalAlignment As Object
+        Public Property WrapText As Object
+        Public Property Orientation As Object
+        Public Property IndentLevel As Object
+        Public Property ShrinkToFit As Object
+        Public Property AddIndent As Object
+        Public Property Locked As Object = True
+        Public Property FormulaHidden As Object
+        Public Property Hidden As Object
+        Public Property Formula As Object
+            Get
+                Return Value
+            End Get
+            Set(value As Object)
+                Me.Value = value
+            End Set
+        End Property
+
+        Private mFont As Font
+        Public ReadOnly Property Font As Font
+            Get
+                If mFont Is Nothing Then mFont = New Font()
+                Return mFont
+            End Get
+        End Property
+
+        Private mInterior As Interior
+        Public ReadOnly Property Interior As Interior
+            Get
+                If mInterior Is Nothing Then mInterior = New Interior()
+                Return mInterior
+            End Get
+        End Property
+
+        Private mBorders As Borders
+        Public ReadOnly Property Borders(Optional Index As Object = Nothing) As Object
+            Get
+                If mBorders Is Nothing Then mBorders = New Borders()
+                If Index Is Nothing Then Return mBorders
+                Return mBorders.Item(Index)
+            End Get
+        End Property
+
+        Private mValidation As Validation
+        Public ReadOnly Property Validation As Validation
+            Get
+                If mValidation Is Nothing Then mValidation = New Validation()
+                Return mValidation
+            End Get
+        End Property
+
+        Public ReadOnly Property Comment As Comment
+            Get
+                Dim c As Comment = Nothing
+                Sheet.Comments.TryGetValue(Worksheet.Key(R1, C1), c)
+                Return c
+            End Get
+        End Property
+
+        Public Function AddComment(Optional Text As Object = Nothing) As Comment
+            Dim c As New Comment With {.TextValue = CStr(Text)}
+            Sheet.Comments(Worksheet.Key(R1, C1)) = c
+            Return c
+        End Function
+
+        Public ReadOnly Property Characters(Optional Start As Object = Nothing, Optional Length As Object = Nothing) As Characters
+            Get
+                Return New Characters(Me)
+            End Get
+        End Property
+
+        Public Function ClearContents() As Object
+            For Each k As Long In Keys()
+                Sheet.Cells_.Remove(k)
+            Next
+            Return True
+        End Function
+
+        Public Function Clear() As Object
+            For Each k As Long In Keys()
+                Sheet.Cells_.Remove(k)
+                Sheet.Formats.Remove(k)
+            Next
+            Return True
+        End Function
+
+        Private Function Keys() As List(Of Long)
+            Dim list As New List(Of Long)
+            For Each k As Long In Sheet.Cells_.Keys
+                Dim r As Integer = CInt(k \ (Worksheet.MaxColumns + 1)), c As Integer = CInt(k Mod (Worksheet.MaxColumns + 1))
+                If r >= R1 AndAlso r <= R2 AndAlso c >= C1 AndAlso c <= C2 Then list.Add(k)
+            Next
+            Return list
+        End Function
+
+        ''' <summary>Deletes the cells, moving those below (or to the right) into their place.</summary>
+        Public Function Delete(Optional Shift As Object = Nothing) As Object
+            Dim up As Boolean = Kind = RangeKind.Rows OrElse (Shift IsNot Nothing AndAlso CInt(Shift) = XlDirection.xlUp) OrElse
+                (Shift Is Nothing AndAlso Kind <> RangeKind.Columns)
+            MoveCells(up, -1)
+            Return True
+        End Function
+
+        ''' <summary>Inserts blank cells here, moving the others down (or to the right).</summary>
+        Public Function Insert(Optional Shift As Object = Nothing, Optional CopyOrigin As Object = Nothing) As Object
+            Dim down As Boolean = Kind = RangeKind.Rows OrElse (Shift IsNot Nothing AndAlso CInt(Shift) = XlDirection.xlDown) OrElse
+                (Shift Is Nothing AndAlso Kind <> RangeKind.Columns)
+            MoveCells(down, 1)
+            Return True
+        End Function
+
+        Private Sub MoveCells(vertical As Boolean, sign As Integer)
+            Dim n As Integer = If(vertical, R2 - R1 + 1, C2 - C1 + 1)
+            Dim moved As New Dictionary(Of Long, Object)
+            For Each kv As KeyValuePair(Of Long, Object) In Sheet.Cells_
+                Dim r As Integer = CInt(kv.Key \ (Worksheet.MaxColumns + 1)), c As Integer = CInt(kv.Key Mod (Worksheet.MaxColumns + 1))
+                If vertical AndAlso c >= C1 AndAlso c <= C2 Then
+                    If sign < 0 AndAlso r >= R1 AndAlso r <= R2 Then Continue For
+                    If r >= R1 Then r += If(sign < 0, -n, n) Else If r > R2 Then r -= n
+                ElseIf Not vertical AndAlso r >= R1 AndAlso r <= R2 Then
+                    If sign < 0 AndAlso c >= C1 AndAlso c <= C2 Then Continue For
+                    If c >= C1 Then c += If(sign < 0, -n, n)
+                End If
+                moved(Worksheet.Key(r, c)) = kv.Value
+            Next
+            Sheet.Cells_.Clear()
+            For Each kv As KeyValuePair(Of Long, Object) In moved
+                Sheet.Cells_(kv.Key) = kv.Value
+            Next
+        End Sub
+
+        Public Function [Select]() As Object
+            Sheet.Activate()
+            Sheet.ActiveRow = R1 : Sheet.ActiveCol = C1
+            Sheet.SelectedShape = Nothing
+            Return True
+        End Function
+
+        Public Function Activate() As Object
+            Return [Select]()
+        End Function
+
+        Public Function AutoFit() As Object
+            Return True
+        End Function
+
+        ''' <summary>Sorts the rows of the range by the column of Key1 (and Key2), as Excel's Sort.</summary>
+        Public Function Sort(Optional Key1 As Object = Nothing, Optional Order1 As Object = Nothing,
+                             Optional Key2 As Object = Nothing, Optional Type As Object = Nothing,
+                             Optional Order2 As Object = Nothing, Optional Key3 As Object = Nothing,
+                             Optional Order3 As Object = Nothing, Optional Header As Object = Nothing,
+                             Optional OrderCustom As Object = Nothing, Optional MatchCase As Object = Nothing,
+                             Optional Orientation As Object = Nothing) As Object
+            Dim first As Integer = R1
+            If Header IsNot Nothing AndAlso CInt(Header) = XlYesNoGuess.xlYes Then first += 1
+            Dim lastRow As Integer = R2
+            For c As Integer = C1 To C2
+                lastRow = Math.Min(lastRow, Math.Max(Sheet.LastRow(c), first))
+            Next
+            lastRow = 0
+            For c As Integer = C1 To Math.Min(C2, 1000)
+                lastRow = Math.Max(lastRow, Math.Min(R2, Sheet.LastRow(c)))
+            Next
+            Dim rows As New List(Of Object())
+            For r As Integer = first To lastRow
+                Dim a(C2 - C1) As Object
+                For c As Integer = C1 To C2
+                    a(c - C1) = Sheet.GetValue(r, c)
+                Next
+                rows.Add(a)
+            Next
+            Dim k1 As Integer = If(Key1 Is Nothing, 0, KeyColumn(Key1))
+            Dim k2 As Integer = If(Key2 Is Nothing, -1, KeyColumn(Key2))
+            Dim d1 As Integer = If(Order1 IsNot Nothing AndAlso CInt(Order1) = XlSortOrder.xlDescending, -1, 1)
+            Dim d2 As Integer = If(Order2 IsNot Nothing AndAlso CInt(Order2) = XlSortOrder.xlDescending, -1, 1)
+            Dim sorted As List(Of Object()) = rows.OrderBy(Function(a) a(k1), New CellComparer(d1)).ToList()
+            If k2 >= 0 Then
+                sorted = rows.OrderBy(Function(a) a(k1), New CellComparer(d1)).ThenBy(Function(a) a(k2), New CellComparer(d2)).ToList()
+            End If
+            For i As Integer = 0 To sorted.Count - 1
+                For c As Integer = C1 To C2
+                    Sheet.SetValue(first + i, c, sorted(i)(c - C1))
+                Next
+            Next
+            Return True
+        End Function
+
+        Private Function KeyColumn(key As Object) As Integer
+            Dim r As Range = If(TypeOf key Is Range, CType(key, Range), Sheet.Range(key))
+            Return r.C1 - C1
+        End Function
+
+        Private Class CellComparer
+            Implements IComparer(Of Object)
+            Private ReadOnly mSign As Integer
+            Public Sub New(sign As Integer)
+                mSign = sign
+            End Sub
+            Public Function Compare(x As Object, y As Object) As Integer Implements IComparer(Of Object).Compare
+                If x Is Nothing AndAlso y Is Nothing Then Return 0
+                If x Is Nothing Then Return 1
+                If y Is Nothing Then Return -1
+                Dim res As Integer
+                If IsNumeric(x) AndAlso IsNumeric(y) AndAlso Not TypeOf x Is String AndAlso Not TypeOf y Is String Then
+                    res = CDbl(x).CompareTo(CDbl(y))
+                ElseIf IsNumeric(x) AndAlso Not TypeOf x Is String Then
+                    res = -1
+                ElseIf IsNumeric(y) AndAlso Not TypeOf y Is String Then
+                    res = 1
+                Else
+                    res = String.Compare(CStr(x), CStr(y), StringComparison.OrdinalIgnoreCase)
+                End If
+                Return res * mSign
+            End Function
+        End Class
+
+        Public Function Copy(Optional Destination As Object = Nothing) As Object
+            If Destination Is Nothing Then
+                Clipboard.Copied = Me
+            Else
+                Dim d As Range = CType(Destination, Range)
+                d.Resize(R2 - R1 + 1, C2 - C1 + 1).Value = Me.Value
+            End If
+            Return True
+        End Function
+
+        Public Function PasteSpecial(Optional Paste As Object = Nothing, Optional Operation As Object = Nothing,
+                                     Optional SkipBlanks As Object = Nothing, Optional Transpose As Object = Nothing) As Object
+            Dim src As Range = Clipboard.Copied
+            If src IsNot Nothing Then Resize(src.R2 - src.R1 + 1, src.C2 - src.C1 + 1).Value = src.Value
+            Return True
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Dim list As New List(Of Object)
+            For i As Integer = 1 To Math.Min(Count, 1000000)
+                list.Add(Cell(i, Nothing))
+            Next
+            Return list.GetEnumerator()
+        End Function
+    End Class
+
+    Friend Class Clipboard
+        Friend Shared Copied As Range
+    End Class
+
+    Partial Public Class Font
+        Public Property Name As Object = "Calibri"
+        Public Property Size As Object = 11
+        Public Property Bold As Object = False
+        Public Property Italic As Object = False
+        Public Property Underline As Object
+        Public Property Strikethrough As Object
+        Public Property Superscript As Object
+        Public Property Subscript As Object
+        Public Property OutlineFont As Object
+        Public Property Shadow As Object
+        Public Property ColorIndex As Object
+        Public Property Color As Object
+        Public Property FontStyle As Object
+    End Class
+
+    Partial Public Class Interior
+        Public Property ColorIndex As Object
+        Public Property Color As Object
+        Public Property Pattern As Object
+        Public Property PatternColorIndex As Object
+    End Class
+
+    Partial Public Class Borders
+        Implements IEnumerable
+        Private ReadOnly mItems As New Dictionary(Of Integer, Border)
+        Default Public ReadOnly Property Item(Index As Object) As Border
+            Get
+                Dim b As Border = Nothing
+                If Not mItems.TryGetValue(CInt(Index), b) Then
+                    b = New Border()
+                    mItems(CInt(Index)) = b
+                End If
+                Return b
+            End Get
+        End Property
+        Public Property LineStyle As Object
+        Public Property Weight As Object
+        Public Property ColorIndex As Object
+        Public Property Color As Object
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return mItems.Values.GetEnumerator()
+        End Function
+    End Class
+
+    Partial Public Class Border
+        Public Property LineStyle As Object
+        Public Property Weight As Object
+        Public Property ColorIndex As Object
+        Public Property Color As Object
+    End Class
+
+    Partial Public Class Validation
+        Public Property Type As Integer
+        Public Property AlertStyle As Object
+        Public Property [Operator] As Object
+        Public Property Formula1 As String
+        Public Property Formula2 As String
+        Public Property IgnoreBlank As Boolean = True
+        Public Property InCellDropdown As Boolean = True
+        Public Property InputTitle As String = ""
+        Public Property ErrorTitle As String = ""
+        Public Property InputMessage As String = ""
+        Public Property ErrorMessage As String = ""
+        Public Property ShowInput As Boolean = True
+        Public Property ShowError As Boolean = True
+
+        Public Sub Add(Type As XlDVType, Optional AlertStyle As Object = Nothing, Optional [Operator] As Object = Nothing,
+                       Optional Formula1 As Object = Nothing, Optional Formula2 As Object = Nothing)
+            Me.Type = Type
+            Me.AlertStyle = AlertStyle
+            Me.[Operator] = [Operator]
+            Me.Formula1 = If(Formula1 Is Nothing, Nothing, CStr(Formula1))
+            Me.Formula2 = If(Formula2 Is Nothing, Nothing, CStr(Formula2))
+        End Sub
+
+        Public Sub Delete()
+            Type = 0
+            Formula1 = Nothing
+            Formula2 = Nothing
+        End Sub
+    End Class
+
+    Partial Public Class Comment
+        Friend TextValue As String
+        Public Function Text(Optional NewText As Object = Nothing, Optional Start As Object = Nothing, Optional Overwrite As Object = Nothing) As String
+            If NewText IsNot Nothing Then TextValue = CStr(NewText)
+            Return TextValue
+        End Function
+        Public Property Visible As Boolean
+        Public ReadOnly Property Shape As Shape
+            Get
+                Return New Shape(Nothing, Office.Core.MsoShapeType.msoComment)
+            End Get
+        End Property
+        Public Sub Delete()
+            TextValue = Nothing
+        End Sub
+    End Class
+
+    Partial Public Class Characters
+        Private ReadOnly mOwner As Object
+        Friend Sub New(owner As Object)
+            mOwner = owner
+        End Sub
+        Public Property Text As String
+            Get
+                If TypeOf mOwner Is Range Then Return CStr(CType(mOwner, Range).Text)
+                Return CStr(mOwner.Text)
+            End Get
+            Set(value As String)
+                If TypeOf mOwner Is Range Then
+                    CType(mOwner, Range).Value = value
+                Else
+                    mOwner.Text = value
+                End If
+            End Set
+        End Property
+        Private ReadOnly mFont As New Font()
+        Public ReadOnly Property Font As Font
+            Get
+                Return mFont
+            End Get
+        End Property
+    End Class
+
+End Namespace
