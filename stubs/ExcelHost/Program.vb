@@ -133,7 +133,8 @@ Imports Excel = Microsoft.Office.Interop.Excel
         End Sub
 
         ''' <summary>Sets each named control (name=value, or name=true/false for a check box,
-        ''' lbName=item to select a list item) and presses Submit (or the button named by submit=).</summary>
+        ''' lbName=item to select a list item, imgName=x,y to click a picture there) and presses Submit
+        ''' (or the button named by submit=; submit=close closes the window instead).</summary>
         Private Sub FillAndSubmit(f As Form, inputs As List(Of String))
             Dim submit As String = "butSubmit"
             For Each pair As String In inputs
@@ -159,12 +160,17 @@ Imports Excel = Microsoft.Office.Interop.Excel
                     lb.SelectedIndex = lb.FindStringExact(value)
                 ElseIf TypeOf c Is TabControl Then
                     CType(c, TabControl).SelectedIndex = Integer.Parse(value)
+                ElseIf TypeOf c Is PictureBox Then
+                    Dim xy() As String = value.Split(","c)
+                    GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {New MouseEventArgs(MouseButtons.Left, 1, Integer.Parse(xy(0)), Integer.Parse(xy(1)), 0)})
                 Else
                     c.Text = value
                 End If
             Next
             Dim b() As Control = f.Controls.Find(submit, True)
-            If b.Length > 0 Then
+            If submit = "close" Then
+                f.Close()
+            ElseIf b.Length > 0 Then
                 CType(b(0), Button).PerformClick()
             Else
                 Console.Error.WriteLine("no button: " & submit)
