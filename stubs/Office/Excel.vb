@@ -330,12 +330,14 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property UsedRange As Range
             Get
-                Dim r2 As Integer = 1, c2 As Integer = 1
+                If Cells_.Count = 0 Then Return New Range(Me, 1, 1, 1, 1)
+                Dim r1 As Integer = MaxRows, c1 As Integer = MaxColumns, r2 As Integer = 1, c2 As Integer = 1
                 For Each k As Long In Cells_.Keys
-                    r2 = Math.Max(r2, CInt(k \ Key(0, 1)))
-                    c2 = Math.Max(c2, CInt(k Mod Key(0, 1)))
+                    Dim r As Integer = CInt(k \ (MaxColumns + 1)), c As Integer = CInt(k Mod (MaxColumns + 1))
+                    r1 = Math.Min(r1, r) : c1 = Math.Min(c1, c)
+                    r2 = Math.Max(r2, r) : c2 = Math.Max(c2, c)
                 Next
-                Return New Range(Me, 1, 1, r2, c2)
+                Return New Range(Me, r1, c1, r2, c2)
             End Get
         End Property
 
