@@ -330,14 +330,12 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property UsedRange As Range
             Get
-                If Cells_.Count = 0 Then Return New Range(Me, 1, 1, 1, 1)
-                Dim r1 As Integer = MaxRows, c1 As Integer = MaxColumns, r2 As Integer = 1, c2 As Integer = 1
+                Dim r2 As Integer = 1, c2 As Integer = 1
                 For Each k As Long In Cells_.Keys
-                    Dim r As Integer = CInt(k \ (MaxColumns + 1)), c As Integer = CInt(k Mod (MaxColumns + 1))
-                    r1 = Math.Min(r1, r) : c1 = Math.Min(c1, c)
-                    r2 = Math.Max(r2, r) : c2 = Math.Max(c2, c)
+                    r2 = Math.Max(r2, CInt(k \ (MaxColumns + 1)))
+                    c2 = Math.Max(c2, CInt(k Mod (MaxColumns + 1)))
                 Next
-                Return New Range(Me, r1, c1, r2, c2)
+                Return New Range(Me, 1, 1, r2, c2)
             End Get
         End Property
 
@@ -425,10 +423,57 @@ Namespace Microsoft.Office.Interop.Excel
             Return CLng(r) * (MaxColumns + 1) + c
         End Function
 
+        ''' <summary>What the cell shows: its constant, or its formula's result (an error as Excel's CVErr number).</summary>
         Friend Function GetValue(r As Integer, c As Integer) As Object
+            Dim v As Object = Result(r, c)
+            If TypeOf v Is CellError Then Return CType(v, CellError).Code
+            Return v
+        End Function
+
+        ''' <summary>The cell's constant, or its formula computed now (an error as a CellError).</summary>
+        Friend Function Result(r As Integer, c As Integer) As Object
+            Dim v As Object = Raw(r, c)
+            If TypeOf v Is CellFormula Then Return Formula.Evaluate(Me, CType(v, CellFormula).Text.Substring(1))
+            Return v
+        End Function
+
+        ''' <summary>What the cell holds: a constant, a CellFormula, or Nothing when blank.</summary>
+        Friend Function Raw(r As Integer, c As Integer) As Object
             Dim v As Object = Nothing
             Cells_.TryGetValue(Key(r, c), v)
             Return v
+        End Function
+
+        ''' <summary>Stores a value as Excel takes a typed entry: a text starting with "=" is a formula,
+        ''' one starting with an apostrophe is kept as the text after it, and a text that reads as a
+        ''' number (or TRUE/FALSE) becomes that number, unless the cell is formatted as text ("@").</summary>
+        Friend Sub Enter(r As Integer, c As Integer, v As Object)
+            If TypeOf v Is String Then
+                Dim t As String = CStr(v), d As Double, fmt As String = Nothing
+                Formats.TryGetValue(Key(r, c), fmt)
+                If fmt = "@" Then
+                ElseIf t.StartsWith("'") Then
+                    v = t.Substring(1)
+                ElseIf t.Length > 1 AndAlso t.StartsWith("=") Then
+                    v = New CellFormula(t)
+                ElseIf ParseNumber(t, d) Then
+                    v = d
+                ElseIf String.Equals(t, "TRUE", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(t, "FALSE", StringComparison.OrdinalIgnoreCase) Then
+                    v = String.Equals(t, "TRUE", StringComparison.OrdinalIgnoreCase)
+                End If
+            End If
+            SetValue(r, c, v)
+        End Sub
+
+        ''' <summary>A text that Excel reads as a number: digits with sign, point, exponent or a trailing %.</summary>
+        Friend Shared Function ParseNumber(t As String, ByRef d As Double) As Boolean
+            t = t.Trim()
+            If Not t.Any(Function(ch) Char.IsDigit(ch)) Then Return False
+            Dim pct As Boolean = t.EndsWith("%")
+            If pct Then t = t.Substring(0, t.Length - 1)
+            If Not Double.TryParse(t, Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, d) Then Return False
+            If pct Then d /= 100
+            Return True
         End Function
 
         Friend Sub SetValue(r As Integer, c As Integer, v As Object)

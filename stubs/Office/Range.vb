@@ -205,26 +205,26 @@ Namespace Microsoft.Office.Interop.Excel
                     Case Else : dc = 1
                 End Select
                 Dim r As Integer = R1, c As Integer = C1
-                If dr = -1 AndAlso Sheet.GetValue(r, c) Is Nothing Then
+                If dr = -1 AndAlso Sheet.Raw(r, c) Is Nothing Then
                     Dim last As Integer = Sheet.LastRow(c)
                     If last > 0 AndAlso last < r Then Return New Range(Sheet, last, c, last, c)
                     Return New Range(Sheet, 1, c, 1, c)
                 End If
-                If dc = -1 AndAlso Sheet.GetValue(r, c) Is Nothing Then
+                If dc = -1 AndAlso Sheet.Raw(r, c) Is Nothing Then
                     Dim last As Integer = Sheet.LastColumn(r)
                     If last > 0 AndAlso last < c Then Return New Range(Sheet, r, last, r, last)
                     Return New Range(Sheet, r, 1, r, 1)
                 End If
-                Dim filled As Boolean = Sheet.GetValue(r, c) IsNot Nothing
-                Dim nextFilled As Boolean = InSheet(r + dr, c + dc) AndAlso Sheet.GetValue(r + dr, c + dc) IsNot Nothing
+                Dim filled As Boolean = Sheet.Raw(r, c) IsNot Nothing
+                Dim nextFilled As Boolean = InSheet(r + dr, c + dc) AndAlso Sheet.Raw(r + dr, c + dc) IsNot Nothing
                 If filled AndAlso nextFilled Then
-                    Do While InSheet(r + dr, c + dc) AndAlso Sheet.GetValue(r + dr, c + dc) IsNot Nothing
+                    Do While InSheet(r + dr, c + dc) AndAlso Sheet.Raw(r + dr, c + dc) IsNot Nothing
                         r += dr : c += dc
                     Loop
                 Else
                     Do While InSheet(r + dr, c + dc)
                         r += dr : c += dc
-                        If Sheet.GetValue(r, c) IsNot Nothing Then Exit Do
+                        If Sheet.Raw(r, c) IsNot Nothing Then Exit Do
                         If dr = 1 AndAlso r > Sheet.LastRow(c) Then r = Worksheet.MaxRows : Exit Do
                         If dc = 1 AndAlso c > Sheet.LastColumn(r) Then c = Worksheet.MaxColumns : Exit Do
                     Loop
@@ -257,7 +257,7 @@ Namespace Microsoft.Office.Interop.Excel
                     For r As Integer = R1 To R2
                         For c As Integer = C1 To C2
                             Dim i As Integer = lr + r - R1, j As Integer = lc + c - C1
-                            If i <= a.GetUpperBound(0) AndAlso j <= a.GetUpperBound(1) Then Sheet.SetValue(r, c, a.GetValue(i, j))
+                            If i <= a.GetUpperBound(0) AndAlso j <= a.GetUpperBound(1) Then Sheet.Enter(r, c, a.GetValue(i, j))
                         Next
                     Next
                 ElseIf TypeOf value Is Array AndAlso CType(value, Array).Rank = 1 Then
@@ -265,13 +265,13 @@ Namespace Microsoft.Office.Interop.Excel
                     For r As Integer = R1 To R2
                         For c As Integer = C1 To C2
                             Dim j As Integer = a.GetLowerBound(0) + c - C1
-                            If j <= a.GetUpperBound(0) Then Sheet.SetValue(r, c, a.GetValue(j))
+                            If j <= a.GetUpperBound(0) Then Sheet.Enter(r, c, a.GetValue(j))
                         Next
                     Next
                 Else
                     For r As Integer = R1 To R2
                         For c As Integer = C1 To C2
-                            Sheet.SetValue(r, c, value)
+                            Sheet.Enter(r, c, value)
                         Next
                     Next
                 End If
@@ -290,8 +290,9 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>The shown text of the first cell, through its number format.</summary>
         Public ReadOnly Property Text As Object
             Get
-                Dim v As Object = Sheet.GetValue(R1, C1)
+                Dim v As Object = Sheet.Result(R1, C1)
                 If v Is Nothing Then Return ""
+                If TypeOf v Is CellError Then Return CType(v, CellError).Name
                 Dim fmt As String = Nothing
                 Sheet.Formats.TryGetValue(Worksheet.Key(R1, C1), fmt)
                 If fmt IsNot Nothing AndAlso fmt <> "General" AndAlso fmt <> "@" AndAlso IsNumeric(v) Then
@@ -410,9 +411,13 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Locked As Object = True
         Public Property FormulaHidden As Object
         Public Property Hidden As Object
+        ''' <summary>The formula text of the first cell, or its constant.</summary>
         Public Property Formula As Object
             Get
-                Return Value
+                Dim v As Object = Sheet.Raw(R1, C1)
+                If TypeOf v Is CellFormula Then Return CType(v, CellFormula).Text
+                If v Is Nothing Then Return ""
+                Return v
             End Get
             Set(value As Object)
                 Me.Value = value
@@ -568,7 +573,7 @@ Namespace Microsoft.Office.Interop.Excel
             For r As Integer = first To lastRow
                 Dim a(C2 - C1) As Object
                 For c As Integer = C1 To C2
-                    a(c - C1) = Sheet.GetValue(r, c)
+                    a(c - C1) = Sheet.Raw(r, c)
                 Next
                 rows.Add(a)
             Next
