@@ -258,11 +258,16 @@ Namespace Microsoft.Office.Interop.Excel
             Return p
         End Function
 
+        ''' <summary>What the labels show, as ApplyDataLabels last set it.</summary>
+        Public Property DataLabelsShow As DataLabelOptions
+
         Public Function ApplyDataLabels(Optional Type As Object = Nothing, Optional LegendKey As Object = Nothing,
                                         Optional AutoText As Object = Nothing, Optional HasLeaderLines As Object = Nothing,
                                         Optional ShowSeriesName As Object = Nothing, Optional ShowCategoryName As Object = Nothing,
-                                        Optional ShowValue As Object = Nothing) As Object
+                                        Optional ShowValue As Object = Nothing, Optional ShowPercentage As Object = Nothing,
+                                        Optional ShowBubbleSize As Object = Nothing, Optional Separator As Object = Nothing) As Object
             HasDataLabels = True
+            DataLabelsShow = New DataLabelOptions(ShowSeriesName, ShowCategoryName, ShowValue, ShowPercentage, Separator)
             Return True
         End Function
 
@@ -282,6 +287,14 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Shared Function ToDoubles(v As Object) As Double()
             If TypeOf v Is Range Then v = CType(v, Range).Value
             Dim list As New List(Of Double)
+            If TypeOf v Is String AndAlso CStr(v).StartsWith("={") Then
+                ' An array constant such as "={0,1}", as Excel takes it for Values and XValues.
+                For Each part As String In CStr(v).Trim("="c, "{"c, "}"c).Split(","c, ";"c)
+                    Dim d As Double
+                    If Double.TryParse(part, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, d) Then list.Add(d)
+                Next
+                Return list.ToArray()
+            End If
             If TypeOf v Is Array Then
                 For Each x As Object In CType(v, Array)
                     If x IsNot Nothing AndAlso IsNumeric(x) Then list.Add(CDbl(x))
@@ -302,11 +315,29 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property DataLabel As New DataLabel()
         Public ReadOnly Property Border As New Border()
         Public ReadOnly Property Interior As New Interior()
+        Public Property DataLabelShow As DataLabelOptions
         Public Function ApplyDataLabels(Optional Type As Object = Nothing, Optional LegendKey As Object = Nothing,
-                                        Optional AutoText As Object = Nothing, Optional HasLeaderLines As Object = Nothing) As Object
+                                        Optional AutoText As Object = Nothing, Optional HasLeaderLines As Object = Nothing,
+                                        Optional ShowSeriesName As Object = Nothing, Optional ShowCategoryName As Object = Nothing,
+                                        Optional ShowValue As Object = Nothing, Optional ShowPercentage As Object = Nothing,
+                                        Optional ShowBubbleSize As Object = Nothing, Optional Separator As Object = Nothing) As Object
             HasDataLabel = True
+            DataLabelShow = New DataLabelOptions(ShowSeriesName, ShowCategoryName, ShowValue, ShowPercentage, Separator)
             Return True
         End Function
+    End Class
+
+    ''' <summary>The parts a data label shows (Excel's defaults when not given: the value only).</summary>
+    Partial Public Class DataLabelOptions
+        Public ReadOnly ShowSeriesName As Boolean, ShowCategoryName As Boolean, ShowValue As Boolean, ShowPercentage As Boolean
+        Public ReadOnly Separator As String
+        Friend Sub New(seriesName As Object, categoryName As Object, value As Object, percentage As Object, sep As Object)
+            ShowSeriesName = seriesName IsNot Nothing AndAlso CBool(seriesName)
+            ShowCategoryName = categoryName IsNot Nothing AndAlso CBool(categoryName)
+            ShowValue = value Is Nothing OrElse CBool(value)
+            ShowPercentage = percentage IsNot Nothing AndAlso CBool(percentage)
+            Separator = If(sep Is Nothing, ", ", CStr(sep))
+        End Sub
     End Class
 
     Partial Public Class DataLabel
