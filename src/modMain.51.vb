@@ -1,6 +1,10 @@
 Imports Excel = Microsoft.Office.Interop.Excel
 
 Partial Module modMain
+    ' Colour index of the third factor's series: the four factor series take 1, 3, lColour and 5
+    ' of Excel's palette, so the third is 4 (green).
+    Private Const lColour As Integer = 4
+
     Public Sub PlotMV2(ByVal cPlot1X As String, ByVal cPlot1Y As String, ByVal cPlot2X As String, ByVal cPlot2Y As String, ByVal cPlot3X As String, ByVal cPlot3Y As String, ByVal cPlot4X As String, ByVal cPlot4Y As String, ByVal cAxisX As String, ByVal cAxisY As String, ByVal cLabelX As String, ByVal cLabelY As String, ByVal cGridX As String, ByVal cGridY As String, ByVal cPlotX As String, ByVal cPlotY As String, ByVal Label() As String, ByVal Size() As Double, ByVal PlotL1() As String, ByVal AxisL() As String, ByVal LabelL() As String, ByVal numFactor As Double, ByVal Title As String, Optional ByVal CNum As Double = 0, Optional ByVal RNum As Double = 0, Optional ByVal gCode As Integer = 1, Optional nWS As Excel.Worksheet = Nothing)
         Dim rPlot1X As Excel.Range, rPlot1Y As Excel.Range, rPlot1Title As Excel.Range, rPlot2X As Excel.Range
         Dim rPlot2Y As Excel.Range, rPlot2Title As Excel.Range, rPlot3X As Excel.Range, rPlot3Y As Excel.Range
