@@ -52,6 +52,7 @@ Partial Module modMain
     Dim YPhasearr As Range = ReadRange(nWS, cPhaseY, 1.0E+99)  ' y series
     Dim YPhaseHarr As Range = ReadRangeSingle(nWS, cPhaseY, 1) ' y header
 
+    Dim ClNum, Zone1Num, Zone2Num As Integer
     Dim nChart As Chart = oExcel.Charts.Add()
     With nChart
         .ApplyCustomType(XlChartType.xlXYScatterLinesNoMarkers)
@@ -121,6 +122,7 @@ Partial Module modMain
         pclSeries.XValues = "={0,1}"
         pclSeries.Values = "={1,1}"
         pclSeries.Name = "+CL"
+        ClNum = aValues.Count
 
         Dim ZON1 As Series = aValues.NewSeries
         ' Both points sit at x=0, at +0.5 and -0.5, midway between the mean and the ±1 lines.
@@ -128,11 +130,13 @@ Partial Module modMain
         ZON1.XValues = "={0,0}"
         ZON1.Values = "={0.5,-0.5}"
         ZON1.Name = Zone1
+        Zone1Num = aValues.Count
 
         Dim ZON2 As Series = aValues.NewSeries
         ZON2.XValues = "={0,0}"
         ZON2.Values = "={1.5,-1.5}"
         ZON2.Name = Zone2
+        Zone2Num = aValues.Count
 
         Dim ZON3 As Series = aValues.NewSeries
         ZON3.XValues = "={0,0}"
