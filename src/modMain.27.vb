@@ -50,7 +50,7 @@ Partial Module modMain
         Dim setPara() As Double
         Dim cnt As Double
         Dim PRT As Boolean, PCDF As Boolean, PCharDistr As Boolean
-        Dim PRE As Integer, PRC As Integer, PIC As Integer
+        Dim PRE As Integer = 10, PRC As Integer = 11, PIC As Integer = 12
         Dim nameS As String, nameE As String, nameFreq As String, nameCensor As String
 
         'Parametric results

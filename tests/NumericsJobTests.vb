@@ -122,6 +122,21 @@ Public Class NumericsJobTests
     End Sub
 
     <Fact>
+    Public Sub ParametricDistributionAnalysisArbitraryCensoringFitsIntervals()
+        ' 22 units failed in 10-hour intervals (3, 5, 8, 4, 2); the normal ML fit of the interval
+        ' likelihood is mean 23.637 (SE 2.429), sigma 11.022 (SE 1.776).
+        Dim ws As Excel.Worksheet = NewColumns({"S", "E", "N"}, New Double() {0, 10, 20, 30, 40}, New Double() {10, 20, 30, 40, 50}, New Double() {3, 5, 8, 4, 2})
+        MelriMex.modMain.PMARS(ws, "Parametric Distribution Analysis (A)", "A  ", "B  ", "C  ", "", "", "Normal", "Maximum likelihood", "Turnbull", 0.95, True)
+        Dim res As Excel.Worksheet = App.ActiveSheet
+        Assert.Equal("Interval censored", CStr(res.Cells(10, 5).Value))
+        Assert.Equal(22.0, Num(res, 10, 6))
+        Assert.Equal(23.637, Num(res, 15, 2), 2)
+        Assert.Equal(2.429, Num(res, 15, 3), 2)
+        Assert.Equal(11.022, Num(res, 16, 2), 2)
+        Assert.Equal(1.776, Num(res, 16, 3), 2)
+    End Sub
+
+    <Fact>
     Public Sub ZoneChartLabelsTheCentreLineAndZoneSeries()
         Dim ws As Excel.Worksheet = NewColumns({"Z"}, New Double() {10.5, 11.5, 12.5, 9.5, 8.5, 7.5, 10.2, 13.5})
         MelriMex.modMain.PMAZone(ws, "A  ", "", "", "1", "10", "1", "Average moving range", "", "2", 1, 2, 4, 8, True)
