@@ -182,6 +182,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Top As Double
         Public Property Width As Double = 360
         Public Property Height As Double = 216
+        Public Property Locked As Boolean = True
         Public Sub Delete()
             mOwner.List.Remove(Me)
         End Sub

@@ -433,9 +433,19 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>The cell's constant, or its formula computed now (an error as a CellError).</summary>
         Friend Function Result(r As Integer, c As Integer) As Object
             Dim v As Object = Raw(r, c)
-            If TypeOf v Is CellFormula Then Return Formula.Evaluate(Me, CType(v, CellFormula).Text.Substring(1))
+            If TypeOf v Is CellFormula Then
+                Dim f As CellFormula = CType(v, CellFormula)
+                If f.Version <> Changes Then
+                    f.Result = Formula.Evaluate(Me, f.Text.Substring(1))
+                    f.Version = Changes
+                End If
+                Return f.Result
+            End If
             Return v
         End Function
+
+        ''' <summary>Counts the changes to any cell, so a formula computes again only after one.</summary>
+        Friend Shared Changes As Long = 1
 
         ''' <summary>What the cell holds: a constant, a CellFormula, or Nothing when blank.</summary>
         Friend Function Raw(r As Integer, c As Integer) As Object
@@ -458,12 +468,25 @@ Namespace Microsoft.Office.Interop.Excel
                     v = New CellFormula(t)
                 ElseIf ParseNumber(t, d) Then
                     v = d
+                ElseIf ParseDate(t, v) Then
                 ElseIf String.Equals(t, "TRUE", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(t, "FALSE", StringComparison.OrdinalIgnoreCase) Then
                     v = String.Equals(t, "TRUE", StringComparison.OrdinalIgnoreCase)
                 End If
             End If
             SetValue(r, c, v)
         End Sub
+
+        ''' <summary>A text that Excel reads as a date or time (digits with / - or :, as "15/03/2026",
+        ''' "3/15/2026 10:30:00 AM" or "15 Mar 2026" in the current culture).</summary>
+        Friend Shared Function ParseDate(t As String, ByRef v As Object) As Boolean
+            Dim d As Date
+            If Not t.Any(Function(ch) Char.IsDigit(ch)) OrElse t.IndexOfAny("/-:".ToCharArray()) < 0 AndAlso Not Text.RegularExpressions.Regex.IsMatch(t, "^\s*\d{1,2}\s+[A-Za-z]{3,9}\s+\d{2,4}\s*$") Then Return False
+            If t.Contains(" - ") OrElse Not Date.TryParse(t, Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.AllowWhiteSpaces, d) Then Return False
+            ' A time alone is a fraction of a day, on Excel's day 0.
+            If Not t.Any(Function(ch) Char.IsLetter(ch) OrElse ch = "/"c OrElse ch = "-"c) Then d = Date.FromOADate(d.TimeOfDay.TotalDays)
+            v = d
+            Return True
+        End Function
 
         ''' <summary>A text that Excel reads as a number: digits with sign, point, exponent or a trailing %.</summary>
         Friend Shared Function ParseNumber(t As String, ByRef d As Double) As Boolean
@@ -477,6 +500,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
 
         Friend Sub SetValue(r As Integer, c As Integer, v As Object)
+            Changes += 1
             If v Is Nothing OrElse (TypeOf v Is String AndAlso CStr(v) = "") Then
                 Cells_.Remove(Key(r, c))
             Else

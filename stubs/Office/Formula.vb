@@ -11,6 +11,9 @@ Namespace Microsoft.Office.Interop.Excel
     ''' <summary>What a cell holds when it was given a formula.</summary>
     Friend Class CellFormula
         Friend ReadOnly Text As String
+        ''' <summary>The last result, valid while Version equals Worksheet.Changes.</summary>
+        Friend Result As Object
+        Friend Version As Long
         Friend Sub New(text As String)
             Me.Text = text
         End Sub
@@ -45,6 +48,8 @@ Namespace Microsoft.Office.Interop.Excel
         Private ReadOnly mSheet As Worksheet
         Private ReadOnly s As String
         Private p As Integer
+        ''' <summary>Above 0 while reading an IF branch that is not taken: read, not computed.</summary>
+        Private mSkip As Integer
 
         Private Sub New(ws As Worksheet, text As String)
             mSheet = ws
@@ -53,7 +58,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         ''' <summary>The result of the formula text (without its "="): a Double, String, Boolean or CellError.</summary>
         Friend Shared Function Evaluate(ws As Worksheet, text As String) As Object
-            If mDepth > 200 Then Return CellError.Ref
+            If mDepth > 1000 Then Return CellError.Ref
             mDepth += 1
             Try
                 Dim f As New Formula(ws, text)
@@ -202,6 +207,7 @@ Namespace Microsoft.Office.Interop.Excel
             p += id.Length
             Dim name As String = id.Value.ToUpperInvariant()
             If Take("(") Then
+                If name = "IF" Then Return ReadIf()
                 Dim args As New List(Of Object)
                 If Not Take(")") Then
                     Do
@@ -210,6 +216,7 @@ Namespace Microsoft.Office.Interop.Excel
                         If Not Take(",") Then Throw New Unreadable()
                     Loop
                 End If
+                If mSkip > 0 Then Return Nothing
                 Return CallFunction(name, args)
             End If
             If name = "TRUE" Then Return True
@@ -225,6 +232,22 @@ Namespace Microsoft.Office.Interop.Excel
             End If
             If a.R1 <> a.R2 Then Throw New Unreadable()
             Return a
+        End Function
+
+        ''' <summary>IF(test, then, else), computing only the branch taken, as Excel does.</summary>
+        Private Function ReadIf() As Object
+            Dim c As Object = ToBool(Scalar(Comparison()))
+            Dim res As Object = If(TypeOf c Is CellError, c, CObj(CBool(c)))
+            Dim taken As Boolean = TypeOf c Is Boolean AndAlso CBool(c)
+            For branch As Integer = 1 To 2
+                If Not Take(",") Then Exit For
+                Dim isTaken As Boolean = TypeOf c Is Boolean AndAlso taken = (branch = 1)
+                If Not isTaken Then mSkip += 1
+                Dim v As Object = If(Peek(",") OrElse Peek(")"), Nothing, Scalar(Comparison()))
+                If Not isTaken Then mSkip -= 1 Else res = v
+            Next
+            If Not Take(")") Then Throw New Unreadable()
+            Return res
         End Function
 
         ''' <summary>A1, $A$1, a whole column (C) or a whole row (3) given before or after ":".</summary>
@@ -255,6 +278,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         ''' <summary>One value from a reference (Nothing for a blank cell); a block gives #VALUE!.</summary>
         Private Function Scalar(v As Object) As Object
+            If mSkip > 0 Then Return Nothing
             If TypeOf v Is Range Then
                 Dim a As Range = CType(v, Range)
                 If a.R1 <> a.R2 OrElse a.C1 <> a.C2 Then Return CellError.Value
@@ -418,12 +442,6 @@ Namespace Microsoft.Office.Interop.Excel
             Dim wf As New WorksheetFunction()
             Dim failed As CellError = Nothing
             Select Case name
-                Case "IF"
-                    Dim c As Object = ToBool(Arg(args, 0))
-                    If TypeOf c Is CellError Then Return c
-                    Dim i As Integer = If(CBool(c), 1, 2)
-                    If i >= args.Count Then Return CBool(c)
-                    Return Scalar(args(i))
                 Case "AND", "OR"
                     Dim res As Boolean = (name = "AND")
                     For Each a As Object In args

@@ -237,17 +237,11 @@ Namespace Microsoft.Office.Interop.Excel
             Return r >= 1 AndAlso c >= 1 AndAlso r <= Worksheet.MaxRows AndAlso c <= Worksheet.MaxColumns
         End Function
 
-        ''' <summary>One cell: its value. Several: a 1-based 2-D array.</summary>
+        ''' <summary>One cell: its value. Several: a 1-based 2-D array. A number in a cell with a
+        ''' date format comes as a Date, as Excel's Value gives it (Value2 gives the number).</summary>
         Public Property Value As Object
             Get
-                If R1 = R2 AndAlso C1 = C2 Then Return Sheet.GetValue(R1, C1)
-                Dim a(,) As Object = CType(Array.CreateInstance(GetType(Object), New Integer() {R2 - R1 + 1, C2 - C1 + 1}, New Integer() {1, 1}), Object(,))
-                For r As Integer = R1 To R2
-                    For c As Integer = C1 To C2
-                        a(r - R1 + 1, c - C1 + 1) = Sheet.GetValue(r, c)
-                    Next
-                Next
-                Return a
+                Return Values(True)
             End Get
             Set(value As Object)
                 If TypeOf value Is Range Then value = CType(value, Range).Value
@@ -278,9 +272,43 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        Private Function Values(dates As Boolean) As Object
+            If R1 = R2 AndAlso C1 = C2 Then Return CellValue(R1, C1, dates)
+            Dim a(,) As Object = CType(Array.CreateInstance(GetType(Object), New Integer() {R2 - R1 + 1, C2 - C1 + 1}, New Integer() {1, 1}), Object(,))
+            For r As Integer = R1 To R2
+                For c As Integer = C1 To C2
+                    a(r - R1 + 1, c - C1 + 1) = CellValue(r, c, dates)
+                Next
+            Next
+            Return a
+        End Function
+
+        Private Function CellValue(r As Integer, c As Integer, dates As Boolean) As Object
+            Dim v As Object = Sheet.GetValue(r, c)
+            If dates AndAlso TypeOf v Is Double Then
+                Dim fmt As String = Nothing
+                If Sheet.Formats.TryGetValue(Worksheet.Key(r, c), fmt) AndAlso IsDateFormat(fmt) Then
+                    Try
+                        Return Date.FromOADate(CDbl(v))
+                    Catch ex As ArgumentException
+                    End Try
+                End If
+            ElseIf Not dates AndAlso TypeOf v Is Date Then
+                Return CDate(v).ToOADate()
+            End If
+            Return v
+        End Function
+
+        ''' <summary>A number format that shows a date: d, m or y outside quotes (not "General").</summary>
+        Private Shared Function IsDateFormat(fmt As String) As Boolean
+            If fmt Is Nothing OrElse fmt = "General" Then Return False
+            Dim plain As String = System.Text.RegularExpressions.Regex.Replace(fmt, """[^""]*""|\\.|\[[^\]]*\]", "")
+            Return plain.IndexOfAny("dmyDMY".ToCharArray()) >= 0
+        End Function
+
         Public Property Value2 As Object
             Get
-                Return Value
+                Return Values(False)
             End Get
             Set(value As Object)
                 Me.Value = value
@@ -478,6 +506,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
 
         Public Function ClearContents() As Object
+            Worksheet.Changes += 1
             For Each k As Long In Keys()
                 Sheet.Cells_.Remove(k)
             Next
@@ -485,6 +514,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
 
         Public Function Clear() As Object
+            Worksheet.Changes += 1
             For Each k As Long In Keys()
                 Sheet.Cells_.Remove(k)
                 Sheet.Formats.Remove(k)
@@ -532,6 +562,7 @@ Namespace Microsoft.Office.Interop.Excel
                 moved(Worksheet.Key(r, c)) = kv.Value
             Next
             Sheet.Cells_.Clear()
+            Worksheet.Changes += 1
             For Each kv As KeyValuePair(Of Long, Object) In moved
                 Sheet.Cells_(kv.Key) = kv.Value
             Next
