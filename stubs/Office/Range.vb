@@ -38,8 +38,10 @@ Namespace Microsoft.Office.Interop.Excel
                 i += 1
             Loop
             Dim row As Integer = 0
-            If i < s.Length Then row = Integer.Parse(s.Substring(i))
-            If col = 0 AndAlso row = 0 Then Throw New System.Runtime.InteropServices.COMException("Method 'Range' of object '_Worksheet' failed")
+            If i < s.Length AndAlso Char.IsDigit(s(i)) AndAlso Not Integer.TryParse(s.Substring(i), row) Then row = Worksheet.MaxRows + 1
+            If (col = 0 AndAlso row = 0) OrElse col > Worksheet.MaxColumns OrElse row > Worksheet.MaxRows OrElse i < s.Length AndAlso Not Char.IsDigit(s(i)) Then
+                Throw New System.Runtime.InteropServices.COMException("Method 'Range' of object '_Worksheet' failed")
+            End If
             If col = 0 Then col = If(first, 1, Worksheet.MaxColumns)
             If row = 0 Then row = If(first, 1, Worksheet.MaxRows)
             Return New Integer() {row, col}
