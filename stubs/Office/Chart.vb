@@ -316,6 +316,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property DataLabel As New DataLabel()
         Public ReadOnly Property Border As New Border()
         Public ReadOnly Property Interior As New Interior()
+        Public ReadOnly Property Format As New ChartFormat()
         Public Property DataLabelShow As DataLabelOptions
         Public Function ApplyDataLabels(Optional Type As Object = Nothing, Optional LegendKey As Object = Nothing,
                                         Optional AutoText As Object = Nothing, Optional HasLeaderLines As Object = Nothing,
@@ -377,6 +378,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property ReversePlotOrder As Boolean
         Public ReadOnly Property TickLabels As New TickLabels()
         Public ReadOnly Property Border As New Border()
+        Public ReadOnly Property Format As New ChartFormat()
     End Class
 
     Partial Public Class TickLabels
