@@ -48,6 +48,7 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Sub New(book As Workbook)
             mBook = book
             mSeries = New SeriesCollection(Me)
+            Legend = New Legend(Me)
         End Sub
 
         ''' <summary>The ChartObject that holds the chart once it sits on a sheet.</summary>
@@ -58,7 +59,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property DisplayBlanksAs As XlDisplayBlanksAs = XlDisplayBlanksAs.xlNotPlotted
         Public Property PlotVisibleOnly As Boolean = True
         Public ReadOnly Property ChartTitle As New ChartTitle()
-        Public ReadOnly Property Legend As New Legend()
+        Public ReadOnly Property Legend As Legend
         Public ReadOnly Property PlotArea As New ChartFormatArea()
         Public ReadOnly Property ChartArea As New ChartFormatArea()
         Public Property Name As String = ""
@@ -245,6 +246,9 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property MarkerForegroundColor As Object
         Public Property Smooth As Boolean
         Public Property HasDataLabels As Boolean
+        ''' <summary>False once its legend entry is deleted.</summary>
+        Public Property InLegend As Boolean = True
+        Friend ReadOnly LegendFont As New Font()
         Public ReadOnly Property Border As New Border()
         Public ReadOnly Property Interior As New Interior()
         Public ReadOnly Property Format As New ChartFormat()
@@ -417,8 +421,13 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Top As Double
     End Class
 
+    ''' <summary>The legend: one entry for each series not taken out of it, in series order, so
+    ''' that deleting an entry moves the later ones up, as in Excel.</summary>
     Partial Public Class Legend
-        Private ReadOnly mEntries As New Dictionary(Of Integer, LegendEntry)
+        Private ReadOnly mChart As Chart
+        Friend Sub New(c As Chart)
+            mChart = c
+        End Sub
         Public Property Position As XlLegendPosition = XlLegendPosition.xlLegendPositionRight
         Public ReadOnly Property Font As New Font()
         Public ReadOnly Property Border As New Border()
@@ -427,38 +436,44 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Width As Double
         Public Property Height As Double
         Public Function LegendEntries(Optional Index As Object = Nothing) As Object
-            If Index Is Nothing Then Return mEntries.Values
-            Dim e As LegendEntry = Nothing
-            If Not mEntries.TryGetValue(CInt(Index), e) Then
-                e = New LegendEntry(Me, CInt(Index))
-                mEntries(CInt(Index)) = e
-            End If
-            Return e
+            Dim shown As List(Of Series) = CType(mChart.SeriesCollection(), SeriesCollection).List.FindAll(Function(x) x.InLegend)
+            If Index Is Nothing Then Return shown.ConvertAll(Function(x) New LegendEntry(x))
+            Return New LegendEntry(shown(CInt(Index) - 1))
         End Function
-        Friend Sub Remove(i As Integer)
-            mEntries.Remove(i)
-        End Sub
-        Public Property Deleted As New List(Of Integer)
     End Class
 
+    ''' <summary>A legend entry: its key shows its series' line and marker.</summary>
     Partial Public Class LegendEntry
-        Private ReadOnly mLegend As Legend
-        Private ReadOnly mIndex As Integer
-        Friend Sub New(l As Legend, i As Integer)
-            mLegend = l
-            mIndex = i
+        Private ReadOnly mSeries As Series
+        Friend Sub New(s As Series)
+            mSeries = s
         End Sub
-        Public ReadOnly Property Font As New Font()
-        Public ReadOnly Property LegendKey As New ChartFormatArea()
+        Public ReadOnly Property Font As Font
+            Get
+                Return mSeries.LegendFont
+            End Get
+        End Property
+        Public ReadOnly Property LegendKey As ChartFormatArea
+            Get
+                Return New ChartFormatArea(mSeries.Border, mSeries.Interior)
+            End Get
+        End Property
         Public Sub Delete()
-            mLegend.Deleted.Add(mIndex)
+            mSeries.InLegend = False
         End Sub
     End Class
 
     ''' <summary>A chart's plot or chart area, or a legend key: size and colours as set.</summary>
     Partial Public Class ChartFormatArea
-        Public ReadOnly Property Border As New Border()
-        Public ReadOnly Property Interior As New Interior()
+        Public Sub New()
+            Me.New(New Border(), New Interior())
+        End Sub
+        Friend Sub New(b As Border, i As Interior)
+            Border = b
+            Interior = i
+        End Sub
+        Public ReadOnly Property Border As Border
+        Public ReadOnly Property Interior As Interior
         Public ReadOnly Property Font As New Font()
         Public ReadOnly Property Format As New ChartFormat()
         Public Property AutoScaleFont As Object

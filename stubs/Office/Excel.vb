@@ -256,6 +256,7 @@ Namespace Microsoft.Office.Interop.Excel
         Private mName As String
         Friend ReadOnly Cells_ As New Dictionary(Of Long, Object)
         Friend ReadOnly Formats As New Dictionary(Of Long, String)
+        Friend ReadOnly Styles As New List(Of FormatEntry)
         Friend ReadOnly ColumnWidths As New Dictionary(Of Integer, Double)
         Friend ReadOnly RowHeights As New Dictionary(Of Integer, Double)
         Friend ReadOnly Merged As New List(Of Range)
@@ -421,6 +422,18 @@ Namespace Microsoft.Office.Interop.Excel
 
         Friend Shared Function Key(r As Integer, c As Integer) As Long
             Return CLng(r) * (MaxColumns + 1) + c
+        End Function
+
+        ''' <summary>A format setting of a cell ("Interior.ColorIndex"), or unset when never given.</summary>
+        Friend Function GetFormat(r As Integer, c As Integer, name As String, unset As Object) As Object
+            For i As Integer = Styles.Count - 1 To 0 Step -1
+                Dim e As FormatEntry = Styles(i)
+                If r >= e.R1 AndAlso r <= e.R2 AndAlso c >= e.C1 AndAlso c <= e.C2 Then
+                    If e.Name = name Then Return e.Value
+                    If e.Name = "*" Then Return unset
+                End If
+            Next
+            Return unset
         End Function
 
         ''' <summary>What the cell shows: its constant, or its formula's result (an error as Excel's CVErr number).</summary>

@@ -457,7 +457,7 @@ Namespace Microsoft.Office.Interop.Excel
         Private mFont As Font
         Public ReadOnly Property Font As Font
             Get
-                If mFont Is Nothing Then mFont = New Font()
+                If mFont Is Nothing Then mFont = New Font(Me)
                 Return mFont
             End Get
         End Property
@@ -465,7 +465,7 @@ Namespace Microsoft.Office.Interop.Excel
         Private mInterior As Interior
         Public ReadOnly Property Interior As Interior
             Get
-                If mInterior Is Nothing Then mInterior = New Interior()
+                If mInterior Is Nothing Then mInterior = New Interior(Me)
                 Return mInterior
             End Get
         End Property
@@ -517,6 +517,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public Function Clear() As Object
             Worksheet.Changes += 1
+            Sheet.Styles.Add(New FormatEntry(Me, "*", Nothing))
             For Each k As Long In Keys()
                 Sheet.Cells_.Remove(k)
                 Sheet.Formats.Remove(k)
@@ -685,27 +686,199 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Shared Copied As Range
     End Class
 
+    ''' <summary>Format settings of a range, kept on its sheet so that another Range object for
+    ''' the same cells reads them back (as Excel keeps a cell's format); a chart's part keeps its own.</summary>
+    Public MustInherit Class FormatSettings
+        Private ReadOnly mOwner As Range
+        Private ReadOnly mPrefix As String
+        Private ReadOnly mLocal As New Dictionary(Of String, Object)
+
+        Friend Sub New(owner As Range, prefix As String)
+            mOwner = owner
+            mPrefix = prefix
+        End Sub
+
+        Friend Function GetSetting(name As String, unset As Object) As Object
+            If mOwner IsNot Nothing Then Return mOwner.Sheet.GetFormat(mOwner.R1, mOwner.C1, mPrefix & name, unset)
+            Dim v As Object = Nothing
+            If mLocal.TryGetValue(name, v) Then Return v
+            Return unset
+        End Function
+
+        Friend Sub SetSetting(name As String, value As Object)
+            If mOwner IsNot Nothing Then
+                mOwner.Sheet.Styles.Add(New FormatEntry(mOwner, mPrefix & name, value))
+            Else
+                mLocal(name) = value
+            End If
+        End Sub
+    End Class
+
+    ''' <summary>One format setting given to a block of cells; the last one covering a cell counts.</summary>
+    Friend Class FormatEntry
+        Friend ReadOnly R1 As Integer, C1 As Integer, R2 As Integer, C2 As Integer
+        Friend ReadOnly Name As String, Value As Object
+        ''' <summary>Name "*" clears every setting of the block (Range.Clear).</summary>
+        Friend Sub New(r As Range, name As String, value As Object)
+            R1 = r.R1 : C1 = r.C1 : R2 = r.R2 : C2 = r.C2
+            Me.Name = name : Me.Value = value
+        End Sub
+    End Class
+
     Partial Public Class Font
-        Public Property Name As Object = "Calibri"
-        Public Property Size As Object = 11
-        Public Property Bold As Object = False
-        Public Property Italic As Object = False
+        Inherits FormatSettings
+        Public Sub New()
+            MyBase.New(Nothing, "Font.")
+        End Sub
+        Friend Sub New(owner As Range)
+            MyBase.New(owner, "Font.")
+        End Sub
+        Public Property Name As Object
+            Get
+                Return GetSetting("Name", "Calibri")
+            End Get
+            Set(value As Object)
+                SetSetting("Name", value)
+            End Set
+        End Property
+        Public Property Size As Object
+            Get
+                Return GetSetting("Size", 11.0)
+            End Get
+            Set(value As Object)
+                SetSetting("Size", value)
+            End Set
+        End Property
+        Public Property Bold As Object
+            Get
+                Return GetSetting("Bold", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Bold", value)
+            End Set
+        End Property
+        Public Property Italic As Object
+            Get
+                Return GetSetting("Italic", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Italic", value)
+            End Set
+        End Property
         Public Property Underline As Object
+            Get
+                Return GetSetting("Underline", XlUnderlineStyle.xlUnderlineStyleNone)
+            End Get
+            Set(value As Object)
+                SetSetting("Underline", value)
+            End Set
+        End Property
         Public Property Strikethrough As Object
+            Get
+                Return GetSetting("Strikethrough", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Strikethrough", value)
+            End Set
+        End Property
         Public Property Superscript As Object
+            Get
+                Return GetSetting("Superscript", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Superscript", value)
+            End Set
+        End Property
         Public Property Subscript As Object
+            Get
+                Return GetSetting("Subscript", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Subscript", value)
+            End Set
+        End Property
         Public Property OutlineFont As Object
+            Get
+                Return GetSetting("OutlineFont", False)
+            End Get
+            Set(value As Object)
+                SetSetting("OutlineFont", value)
+            End Set
+        End Property
         Public Property Shadow As Object
+            Get
+                Return GetSetting("Shadow", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Shadow", value)
+            End Set
+        End Property
         Public Property ColorIndex As Object
+            Get
+                Return GetSetting("ColorIndex", XlColorIndex.xlColorIndexAutomatic)
+            End Get
+            Set(value As Object)
+                SetSetting("ColorIndex", value)
+            End Set
+        End Property
         Public Property Color As Object
+            Get
+                Return GetSetting("Color", 0.0)
+            End Get
+            Set(value As Object)
+                SetSetting("Color", value)
+            End Set
+        End Property
         Public Property FontStyle As Object
+            Get
+                Return GetSetting("FontStyle", "Regular")
+            End Get
+            Set(value As Object)
+                SetSetting("FontStyle", value)
+            End Set
+        End Property
     End Class
 
     Partial Public Class Interior
+        Inherits FormatSettings
+        Public Sub New()
+            MyBase.New(Nothing, "Interior.")
+        End Sub
+        Friend Sub New(owner As Range)
+            MyBase.New(owner, "Interior.")
+        End Sub
         Public Property ColorIndex As Object
+            Get
+                Return GetSetting("ColorIndex", XlColorIndex.xlColorIndexNone)
+            End Get
+            Set(value As Object)
+                SetSetting("ColorIndex", value)
+            End Set
+        End Property
         Public Property Color As Object
+            Get
+                Return GetSetting("Color", 16777215.0)
+            End Get
+            Set(value As Object)
+                SetSetting("Color", value)
+            End Set
+        End Property
         Public Property Pattern As Object
+            Get
+                Return GetSetting("Pattern", XlPattern.xlPatternNone)
+            End Get
+            Set(value As Object)
+                SetSetting("Pattern", value)
+            End Set
+        End Property
         Public Property PatternColorIndex As Object
+            Get
+                Return GetSetting("PatternColorIndex", XlColorIndex.xlColorIndexAutomatic)
+            End Get
+            Set(value As Object)
+                SetSetting("PatternColorIndex", value)
+            End Set
+        End Property
     End Class
 
     Partial Public Class Borders
