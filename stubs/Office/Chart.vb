@@ -45,6 +45,12 @@ Namespace Microsoft.Office.Interop.Excel
         Private ReadOnly mAxes As New Dictionary(Of Integer, Axis)
         Private ReadOnly mGroups As New List(Of ChartGroup)
 
+        Friend ReadOnly Property Book As Workbook
+            Get
+                Return mBook
+            End Get
+        End Property
+
         Friend Sub New(book As Workbook)
             mBook = book
             mSeries = New SeriesCollection(Me)
@@ -195,6 +201,11 @@ Namespace Microsoft.Office.Interop.Excel
     Partial Public Class SeriesCollection
         Implements IEnumerable
         Private ReadOnly mChart As Chart
+        Friend ReadOnly Property Chart As Chart
+            Get
+                Return mChart
+            End Get
+        End Property
         Friend ReadOnly List As New List(Of Series)
 
         Friend Sub New(c As Chart)
@@ -282,15 +293,34 @@ Namespace Microsoft.Office.Interop.Excel
 
         ''' <summary>The numbers the series plots: its Values, read from a range where it is one.</summary>
         Public Function ValueList() As Double()
-            Return ToDoubles(Values)
+            Return ToDoubles(Source(Values))
         End Function
 
         Public Function XValueList() As Double()
-            Return ToDoubles(XValues)
+            Return ToDoubles(Source(XValues))
+        End Function
+
+        ''' <summary>The range a reference text stands for: "='Sheet'!Name" (a defined name of that
+        ''' sheet) or "=Sheet!$A$1:$A$9"; other values as they are.</summary>
+        Private Function Source(v As Object) As Object
+            If Not TypeOf v Is String OrElse Not CStr(v).StartsWith("=") OrElse CStr(v).StartsWith("={") Then Return v
+            Dim t As String = CStr(v).Substring(1)
+            Dim bang As Integer = t.LastIndexOf("!"c)
+            If bang < 0 Then Return v
+            Dim sheetName As String = t.Substring(0, bang).Trim("'"c), ref As String = t.Substring(bang + 1)
+            Dim ws As Worksheet = mOwner.Chart.Book.Sheets.List.Find(Function(w) String.Equals(w.Name, sheetName, StringComparison.OrdinalIgnoreCase))
+            If ws Is Nothing Then Return v
+            Dim n As Name = ws.Names.Find(Function(x) String.Equals(x.Name, ref, StringComparison.OrdinalIgnoreCase))
+            If n IsNot Nothing Then Return Formula.EvaluateReference(ws, n.RefersTo)
+            Try
+                Return ws.Range(ref)
+            Catch ex As System.Runtime.InteropServices.COMException
+                Return v
+            End Try
         End Function
 
         Friend Shared Function ToDoubles(v As Object) As Double()
-            If TypeOf v Is Range Then v = CType(v, Range).Value
+            If TypeOf v Is Range Then v = CType(v, Range).Value2
             Dim list As New List(Of Double)
             If TypeOf v Is String AndAlso CStr(v).StartsWith("={") Then
                 ' An array constant such as "={0,1}", as Excel takes it for Values and XValues.
@@ -302,9 +332,11 @@ Namespace Microsoft.Office.Interop.Excel
             End If
             If TypeOf v Is Array Then
                 For Each x As Object In CType(v, Array)
+                    ' An error value (#N/A) is a gap, as Excel plots it.
+                    If TypeOf x Is Integer AndAlso CInt(x) <= CellError.NA.Code Then Continue For
                     If x IsNot Nothing AndAlso IsNumeric(x) Then list.Add(CDbl(x))
                 Next
-            ElseIf v IsNot Nothing AndAlso IsNumeric(v) Then
+            ElseIf v IsNot Nothing AndAlso IsNumeric(v) AndAlso Not (TypeOf v Is Integer AndAlso CInt(v) <= CellError.NA.Code) Then
                 list.Add(CDbl(v))
             End If
             Return list.ToArray()

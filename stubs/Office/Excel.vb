@@ -255,7 +255,6 @@ Namespace Microsoft.Office.Interop.Excel
     Partial Public Class Worksheet
         Private mName As String
         Friend ReadOnly Cells_ As New Dictionary(Of Long, Object)
-        Friend ReadOnly Formats As New Dictionary(Of Long, String)
         Friend ReadOnly Styles As New List(Of FormatEntry)
         Friend ReadOnly ColumnWidths As New Dictionary(Of Integer, Double)
         Friend ReadOnly RowHeights As New Dictionary(Of Integer, Double)
@@ -449,7 +448,7 @@ Namespace Microsoft.Office.Interop.Excel
             If TypeOf v Is CellFormula Then
                 Dim f As CellFormula = CType(v, CellFormula)
                 If f.Version <> Changes Then
-                    f.Result = Formula.Evaluate(Me, f.Text.Substring(1))
+                    f.Result = Formula.Evaluate(Me, f.Text.Substring(1), r, c)
                     f.Version = Changes
                 End If
                 Return f.Result
@@ -472,13 +471,21 @@ Namespace Microsoft.Office.Interop.Excel
         ''' number (or TRUE/FALSE) becomes that number, unless the cell is formatted as text ("@").</summary>
         Friend Sub Enter(r As Integer, c As Integer, v As Object)
             If TypeOf v Is String Then
-                Dim t As String = CStr(v), d As Double, fmt As String = Nothing
-                Formats.TryGetValue(Key(r, c), fmt)
-                If fmt = "@" Then
+                Dim t As String = CStr(v), d As Double
+                If CStr(GetFormat(r, c, "NumberFormat", "General")) = "@" Then
                 ElseIf t.StartsWith("'") Then
                     v = t.Substring(1)
                 ElseIf t.Length > 1 AndAlso t.StartsWith("=") Then
                     v = New CellFormula(t)
+                    ' A formula put in a table column fills the whole column, as Excel's calculated columns.
+                    For Each lo As ListObject In ListObjects
+                        Dim a As Range = lo.Range
+                        If a IsNot Nothing AndAlso r > a.R1 AndAlso r <= a.R2 AndAlso c >= a.C1 AndAlso c <= a.C2 Then
+                            For i As Integer = a.R1 + 1 To a.R2
+                                If i <> r Then SetValue(i, c, New CellFormula(t))
+                            Next
+                        End If
+                    Next
                 ElseIf ParseNumber(t, d) Then
                     v = d
                 ElseIf ParseDate(t, v) Then

@@ -51,17 +51,31 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>Above 0 while reading an IF branch that is not taken: read, not computed.</summary>
         Private mSkip As Integer
 
-        Private Sub New(ws As Worksheet, text As String)
+        ''' <summary>The cell the formula sits in, for a table's [@Column] references.</summary>
+        Private ReadOnly mRow As Integer, mCol As Integer
+
+        Private Sub New(ws As Worksheet, text As String, row As Integer, col As Integer)
             mSheet = ws
             s = text
+            mRow = row : mCol = col
         End Sub
 
+        ''' <summary>The range a reference formula gives (a defined name's OFFSET(...)), or Nothing.</summary>
+        Friend Shared Function EvaluateReference(ws As Worksheet, text As String) As Range
+            Try
+                Dim f As New Formula(ws, text.TrimStart("="c), 0, 0)
+                Return TryCast(f.Comparison(), Range)
+            Catch ex As Unreadable
+                Return Nothing
+            End Try
+        End Function
+
         ''' <summary>The result of the formula text (without its "="): a Double, String, Boolean or CellError.</summary>
-        Friend Shared Function Evaluate(ws As Worksheet, text As String) As Object
+        Friend Shared Function Evaluate(ws As Worksheet, text As String, row As Integer, col As Integer) As Object
             If mDepth > 1000 Then Return CellError.Ref
             mDepth += 1
             Try
-                Dim f As New Formula(ws, text)
+                Dim f As New Formula(ws, text, row, col)
                 Dim v As Object = f.Scalar(f.Comparison())
                 f.Blank()
                 If f.p < f.s.Length Then Return CellError.Name_
@@ -196,6 +210,7 @@ Namespace Microsoft.Office.Interop.Excel
                 p += m.Length
                 Return Double.Parse(m.Value, CultureInfo.InvariantCulture)
             End If
+            If ch = "["c Then Return TableCell()
             If ch = "#"c Then
                 For Each e As CellError In CellError.All
                     If Take(e.Name) Then Return e
@@ -232,6 +247,24 @@ Namespace Microsoft.Office.Interop.Excel
             End If
             If a.R1 <> a.R2 Then Throw New Unreadable()
             Return a
+        End Function
+
+        ''' <summary>[@Column] or [@[Column Name]]: this row's cell of that column of the table the
+        ''' formula sits in.</summary>
+        Private Function TableCell() As Range
+            Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(s.Substring(p), "^\[@(\[([^\]]*)\]|([^\]\[]*))\]")
+            If Not m.Success Then Throw New Unreadable()
+            p += m.Length
+            Dim name As String = If(m.Groups(2).Success, m.Groups(2).Value, m.Groups(3).Value)
+            For Each t As ListObject In mSheet.ListObjects
+                Dim a As Range = t.Range
+                If mRow > a.R1 AndAlso mRow <= a.R2 AndAlso mCol >= a.C1 AndAlso mCol <= a.C2 Then
+                    For c As Integer = a.C1 To a.C2
+                        If String.Equals(Convert.ToString(mSheet.Raw(a.R1, c)), name, StringComparison.OrdinalIgnoreCase) Then Return New Range(mSheet, mRow, c, mRow, c)
+                    Next
+                End If
+            Next
+            Throw New Unreadable()
         End Function
 
         ''' <summary>IF(test, then, else), computing only the branch taken, as Excel does.</summary>
@@ -506,6 +539,20 @@ Namespace Microsoft.Office.Interop.Excel
                     If Not l.Contains(CDbl(x)) Then Return CellError.NA
                     Dim ascending As Boolean = args.Count > 2 AndAlso CDbl(ToNumber(Arg(args, 2))) <> 0
                     Return CDbl(1 + l.Where(Function(v) If(ascending, v < CDbl(x), v > CDbl(x))).Count())
+                Case "OFFSET"
+                    Dim a As Range = TryCast(args(0), Range)
+                    If a Is Nothing Then Return CellError.Value
+                    Dim n As New List(Of Double)
+                    For i As Integer = 1 To args.Count - 1
+                        Dim v As Object = If(args(i) Is Missing, Nothing, NumArg(args, i))
+                        If TypeOf v Is CellError Then Return v
+                        n.Add(If(v Is Nothing, Double.NaN, CDbl(v)))
+                    Next
+                    Dim r1 As Integer = a.R1 + CInt(n(0)), c1 As Integer = a.C1 + CInt(n(1))
+                    Dim h As Integer = If(n.Count > 2 AndAlso Not Double.IsNaN(n(2)), CInt(n(2)), a.R2 - a.R1 + 1)
+                    Dim w As Integer = If(n.Count > 3 AndAlso Not Double.IsNaN(n(3)), CInt(n(3)), a.C2 - a.C1 + 1)
+                    If r1 < 1 OrElse c1 < 1 OrElse h < 1 OrElse w < 1 Then Return CellError.Ref
+                    Return New Range(mSheet, r1, c1, r1 + h - 1, c1 + w - 1)
                 Case "ABS" : Return Stat(args, Function(a) Math.Abs(a(0)))
                 Case "INT" : Return Stat(args, Function(a) Math.Floor(a(0)))
                 Case "ROUND" : Return Stat(args, Function(a) RoundExcel(a(0), CInt(Math.Truncate(a(1)))))

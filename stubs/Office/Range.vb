@@ -288,8 +288,7 @@ Namespace Microsoft.Office.Interop.Excel
         Private Function CellValue(r As Integer, c As Integer, dates As Boolean) As Object
             Dim v As Object = Sheet.GetValue(r, c)
             If dates AndAlso TypeOf v Is Double Then
-                Dim fmt As String = Nothing
-                If Sheet.Formats.TryGetValue(Worksheet.Key(r, c), fmt) AndAlso IsDateFormat(fmt) Then
+                If IsDateFormat(CStr(Sheet.GetFormat(r, c, "NumberFormat", "General"))) Then
                     Try
                         Return Date.FromOADate(CDbl(v))
                     Catch ex As ArgumentException
@@ -323,38 +322,34 @@ Namespace Microsoft.Office.Interop.Excel
                 Dim v As Object = Sheet.Result(R1, C1)
                 If v Is Nothing Then Return ""
                 If TypeOf v Is CellError Then Return CType(v, CellError).Name
-                Dim fmt As String = Nothing
-                Sheet.Formats.TryGetValue(Worksheet.Key(R1, C1), fmt)
-                If fmt IsNot Nothing AndAlso fmt <> "General" AndAlso fmt <> "@" AndAlso IsNumeric(v) Then
-                    Try
-                        Return CDbl(v).ToString(fmt.Replace("""", ""))
-                    Catch
-                    End Try
-                End If
+                Dim fmt As String = CStr(NumberFormat)
+                Try
+                    If IsDateFormat(fmt) AndAlso (TypeOf v Is Date OrElse TypeOf v Is Double) Then
+                        Dim d As Date = If(TypeOf v Is Date, CDate(v), Date.FromOADate(CDbl(v)))
+                        If fmt.IndexOfAny("hs".ToCharArray()) < 0 Then fmt = fmt.Replace("m", "M")
+                        Return d.ToString(fmt.Replace("""", ""))
+                    End If
+                    If fmt <> "General" AndAlso fmt <> "@" AndAlso TypeOf v Is Double Then Return CDbl(v).ToString(fmt.Replace("""", ""))
+                Catch ex As FormatException
+                End Try
                 Return Convert.ToString(v, Globalization.CultureInfo.CurrentCulture)
             End Get
         End Property
 
+        ''' <summary>The number format of the first cell; kept on the sheet for the whole block set.</summary>
         Public Property NumberFormat As Object
             Get
-                Dim fmt As String = Nothing
-                If Sheet.Formats.TryGetValue(Worksheet.Key(R1, C1), fmt) Then Return fmt
-                Return "General"
+                Return Sheet.GetFormat(R1, C1, "NumberFormat", "General")
             End Get
             Set(value As Object)
-                If Count > 100000 Then Return
-                For r As Integer = R1 To R2
-                    For c As Integer = C1 To C2
-                        Sheet.Formats(Worksheet.Key(r, c)) = CStr(value)
-                    Next
-                Next
+                Sheet.Styles.Add(New FormatEntry(Me, "NumberFormat", CStr(value)))
             End Set
         End Property
 
         Public Property ColumnWidth As Object
             Get
-                Dim w As Double = 8.43
-                Sheet.ColumnWidths.TryGetValue(C1, w)
+                Dim w As Double
+                If Not Sheet.ColumnWidths.TryGetValue(C1, w) Then w = 8.43
                 Return w
             End Get
             Set(value As Object)
@@ -366,8 +361,8 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public Property RowHeight As Object
             Get
-                Dim h As Double = 15
-                Sheet.RowHeights.TryGetValue(R1, h)
+                Dim h As Double
+                If Not Sheet.RowHeights.TryGetValue(R1, h) Then h = 15
                 Return h
             End Get
             Set(value As Object)
@@ -520,7 +515,6 @@ Namespace Microsoft.Office.Interop.Excel
             Sheet.Styles.Add(New FormatEntry(Me, "*", Nothing))
             For Each k As Long In Keys()
                 Sheet.Cells_.Remove(k)
-                Sheet.Formats.Remove(k)
             Next
             Return True
         End Function
