@@ -105,6 +105,11 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Sub New(app As Application)
             mApp = app
         End Sub
+        Public ReadOnly Property Selection As Object
+            Get
+                Return mApp.Selection
+            End Get
+        End Property
         Public Property FreezePanes As Boolean
             Get
                 Dim ws As Worksheet = TryCast(mApp.ActiveSheet, Worksheet)
