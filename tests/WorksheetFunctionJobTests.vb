@@ -47,6 +47,34 @@ Public Class WorksheetFunctionJobTests
     End Sub
 
     <Fact>
+    Public Sub HypothesisTestTemplateGivesTheZTestPValue()
+        ' Mean 50, sigma 2, n 16, test mean 49: SE 0.5, z = 2, two-sided P = 2 * (1 - NORMSDIST(2)) = 0.0455.
+        NewSheet({"x"})
+        MenuButton("Hypothesis Test").Execute()
+        Dim ws As Excel.Worksheet = App.ActiveSheet
+        ws.Range("B2").Value = "50" : ws.Range("B3").Value = "2" : ws.Range("B4").Value = "16" : ws.Range("B5").Value = "49"
+        Assert.Equal(0.5, ws.Range("G4").Value)
+        Assert.Equal(2.0, ws.Range("I4").Value)
+        Assert.Equal(0.0455, Math.Round(CDbl(ws.Range("I5").Value), 4))
+        Assert.Equal("Reject Ho", ws.Range("I6").Value)
+    End Sub
+
+    <Fact>
+    Public Sub GanttChartBarsFollowTheTaskTable()
+        ' A second task of 4 days, half done: its done and remaining parts are 2 and 2 days.
+        NewSheet({"x"})
+        MenuButton("Gantt Chart").Execute()
+        Dim ws As Excel.Worksheet = App.ActiveSheet
+        ws.Range("A3").Value = 2 : ws.Range("B3").Value = "Task 2" : ws.Range("C3").Value = New Date(2026, 1, 5)
+        ws.Range("D3").Value = 4 : ws.Range("F3").Value = 0.5
+        Assert.Equal(New Date(2026, 1, 8), ws.Range("E3").Value)
+        Assert.Equal("T", ws.Range("H3").Value)
+        Dim chart As Excel.Chart = CType(ws.ChartObjects(1), Excel.ChartObject).Chart
+        Assert.Equal(New Double() {0, 2}, CType(chart.SeriesCollection("SC"), Excel.Series).ValueList())
+        Assert.Equal(New Double() {1, 2}, CType(chart.SeriesCollection("SR"), Excel.Series).ValueList())
+    End Sub
+
+    <Fact>
     Public Sub HistogramChartPlotsTheCountsOfEachInterval()
         Dim ws As Excel.Worksheet = NewColumns({"Weight"}, New Double() {2, 4, 4, 4, 5, 5, 7, 9})
         MelriMex.modMain.PMAHistogram(ws, "A   - Weight", "", "")

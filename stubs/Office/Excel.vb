@@ -487,7 +487,7 @@ Namespace Microsoft.Office.Interop.Excel
                         Dim a As Range = lo.Range
                         If a IsNot Nothing AndAlso r > a.R1 AndAlso r <= a.R2 AndAlso c >= a.C1 AndAlso c <= a.C2 Then
                             For i As Integer = a.R1 + 1 To a.R2
-                                If i <> r Then SetValue(i, c, New CellFormula(t))
+                                If i <> r Then SetValue(i, c, New CellFormula(Formula.Shift(t, i - r)))
                             Next
                         End If
                     Next

@@ -41,6 +41,17 @@ Namespace Microsoft.Office.Interop.Excel
             Inherits Exception
         End Class
 
+        ''' <summary>The formula as filled down by rows: references without "$" before the row move
+        ''' with it (A3 becomes A4 one row down); texts in quotes and [table references] stay.</summary>
+        Friend Shared Function Shift(text As String, rows As Integer) As String
+            Dim parts() As String = System.Text.RegularExpressions.Regex.Split(text, "(""[^""]*""|\[[^\]]*\]\]?)")
+            For i As Integer = 0 To parts.Length - 1 Step 2
+                parts(i) = System.Text.RegularExpressions.Regex.Replace(parts(i), "(?<![A-Za-z0-9_.$])(\$?[A-Za-z]{1,3})(\d+)(?![A-Za-z0-9_(])",
+                    Function(m) m.Groups(1).Value & (CInt(m.Groups(2).Value) + rows).ToString())
+            Next
+            Return String.Concat(parts)
+        End Function
+
         ''' <summary>A blank argument, as in IF(a,,b).</summary>
         Private Shared ReadOnly Missing As New Object()
         Private Shared mDepth As Integer
