@@ -52,6 +52,27 @@ Namespace Microsoft.Office.Interop.Excel
             Return String.Concat(parts)
         End Function
 
+        ''' <summary>The formula after rows (vertical) or columns were inserted or deleted: each
+        ''' reference in columns (rows) lo..hi at row (column) at or beyond moves by delta, with or
+        ''' without "$", as Excel keeps references on the cells they named.</summary>
+        Friend Shared Function Moved(text As String, vertical As Boolean, lo As Integer, hi As Integer, at As Integer, delta As Integer) As String
+            Dim parts() As String = System.Text.RegularExpressions.Regex.Split(text, "(""[^""]*""|\[[^\]]*\]\]?)")
+            For i As Integer = 0 To parts.Length - 1 Step 2
+                parts(i) = System.Text.RegularExpressions.Regex.Replace(parts(i), "(?<![A-Za-z0-9_.$])(\$?)([A-Za-z]{1,3})(\$?)(\d+)(?![A-Za-z0-9_(])",
+                    Function(m)
+                        Dim c As Integer = 0
+                        For Each ch As Char In m.Groups(2).Value.ToUpperInvariant()
+                            c = c * 26 + (AscW(ch) - 64)
+                        Next
+                        Dim r As Integer = CInt(m.Groups(4).Value)
+                        If vertical AndAlso c >= lo AndAlso c <= hi AndAlso r >= at Then r += delta
+                        If Not vertical AndAlso r >= lo AndAlso r <= hi AndAlso c >= at Then c += delta
+                        Return m.Groups(1).Value & Range.ColumnLetter(c) & m.Groups(3).Value & r.ToString()
+                    End Function)
+            Next
+            Return String.Concat(parts)
+        End Function
+
         ''' <summary>A blank argument, as in IF(a,,b).</summary>
         Private Shared ReadOnly Missing As New Object()
         Private Shared mDepth As Integer
@@ -94,6 +115,8 @@ Namespace Microsoft.Office.Interop.Excel
                 Return v
             Catch ex As Unreadable
                 Return CellError.Name_
+            Catch ex As Exception When TypeOf ex Is OverflowException OrElse TypeOf ex Is ArgumentException OrElse TypeOf ex Is InvalidCastException
+                Return CellError.Value
             Finally
                 mDepth -= 1
             End Try

@@ -556,7 +556,13 @@ Namespace Microsoft.Office.Interop.Excel
                     If sign < 0 AndAlso c >= C1 AndAlso c <= C2 Then Continue For
                     If c >= C1 Then c += If(sign < 0, -n, n)
                 End If
-                moved(Worksheet.Key(r, c)) = kv.Value
+                Dim v As Object = kv.Value
+                If TypeOf v Is CellFormula Then
+                    Dim lo As Integer = If(vertical, C1, R1), hi As Integer = If(vertical, C2, R2)
+                    Dim at As Integer = If(vertical, If(sign < 0, R2 + 1, R1), If(sign < 0, C2 + 1, C1))
+                    v = New CellFormula(Global.Microsoft.Office.Interop.Excel.Formula.Moved(CType(v, CellFormula).Text, vertical, lo, hi, at, sign * n))
+                End If
+                moved(Worksheet.Key(r, c)) = v
             Next
             Sheet.Cells_.Clear()
             Worksheet.Changes += 1
