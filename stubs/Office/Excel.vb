@@ -261,6 +261,7 @@ Namespace Microsoft.Office.Interop.Excel
         Private mName As String
         Friend ReadOnly Cells_ As New Dictionary(Of Long, Object)
         Friend ReadOnly Styles As New List(Of FormatEntry)
+        Friend ReadOnly Validations As New List(Of KeyValuePair(Of Range, Validation))
         Friend ReadOnly ColumnWidths As New Dictionary(Of Integer, Double)
         Friend ReadOnly RowHeights As New Dictionary(Of Integer, Double)
         Friend ReadOnly Merged As New List(Of Range)

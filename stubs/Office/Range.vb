@@ -474,11 +474,20 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Private mValidation As Validation
+        ''' <summary>The data validation of these cells, kept on the sheet: the one given to this block,
+        ''' else the last one given to a block holding the first cell, else a new one for this block.</summary>
         Public ReadOnly Property Validation As Validation
             Get
-                If mValidation Is Nothing Then mValidation = New Validation()
-                Return mValidation
+                Dim found As KeyValuePair(Of Range, Validation) = Sheet.Validations.FindLast(
+                    Function(kv) kv.Key.R1 = R1 AndAlso kv.Key.C1 = C1 AndAlso kv.Key.R2 = R2 AndAlso kv.Key.C2 = C2)
+                If found.Value Is Nothing Then
+                    found = Sheet.Validations.FindLast(Function(kv) R1 >= kv.Key.R1 AndAlso R1 <= kv.Key.R2 AndAlso C1 >= kv.Key.C1 AndAlso C1 <= kv.Key.C2)
+                    If found.Value Is Nothing OrElse R1 <> R2 OrElse C1 <> C2 Then
+                        found = New KeyValuePair(Of Range, Validation)(Me, New Validation())
+                        Sheet.Validations.Add(found)
+                    End If
+                End If
+                Return found.Value
             End Get
         End Property
 

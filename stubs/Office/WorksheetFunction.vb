@@ -107,6 +107,14 @@ Namespace Microsoft.Office.Interop.Excel
             Return If(l.Count = 0, 0, l.Min())
         End Function
 
+        Public Function Sum(ParamArray Args() As Object) As Double
+            Return Numbers(Args, "Sum").Sum()
+        End Function
+
+        Public Function Pi() As Double
+            Return Math.PI
+        End Function
+
         Public Function Average(ParamArray Args() As Object) As Double
             Dim l As List(Of Double) = Numbers(Args, "Average")
             Check(l.Count > 0, "Average")
