@@ -45,9 +45,16 @@ Namespace Microsoft.Office.Interop.Excel
         Private ReadOnly mAxes As New Dictionary(Of Integer, Axis)
         Private ReadOnly mGroups As New List(Of ChartGroup)
 
+        Friend ReadOnly Property Book As Workbook
+            Get
+                Return mBook
+            End Get
+        End Property
+
         Friend Sub New(book As Workbook)
             mBook = book
             mSeries = New SeriesCollection(Me)
+            Legend = New Legend(Me)
         End Sub
 
         ''' <summary>The ChartObject that holds the chart once it sits on a sheet.</summary>
@@ -58,7 +65,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property DisplayBlanksAs As XlDisplayBlanksAs = XlDisplayBlanksAs.xlNotPlotted
         Public Property PlotVisibleOnly As Boolean = True
         Public ReadOnly Property ChartTitle As New ChartTitle()
-        Public ReadOnly Property Legend As New Legend()
+        Public ReadOnly Property Legend As Legend
         Public ReadOnly Property PlotArea As New ChartFormatArea()
         Public ReadOnly Property ChartArea As New ChartFormatArea()
         Public Property Name As String = ""
@@ -182,6 +189,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Top As Double
         Public Property Width As Double = 360
         Public Property Height As Double = 216
+        Public Property Locked As Boolean = True
         Public Sub Delete()
             mOwner.List.Remove(Me)
         End Sub
@@ -193,6 +201,11 @@ Namespace Microsoft.Office.Interop.Excel
     Partial Public Class SeriesCollection
         Implements IEnumerable
         Private ReadOnly mChart As Chart
+        Friend ReadOnly Property Chart As Chart
+            Get
+                Return mChart
+            End Get
+        End Property
         Friend ReadOnly List As New List(Of Series)
 
         Friend Sub New(c As Chart)
@@ -244,6 +257,9 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property MarkerForegroundColor As Object
         Public Property Smooth As Boolean
         Public Property HasDataLabels As Boolean
+        ''' <summary>False once its legend entry is deleted.</summary>
+        Public Property InLegend As Boolean = True
+        Friend ReadOnly LegendFont As New Font()
         Public ReadOnly Property Border As New Border()
         Public ReadOnly Property Interior As New Interior()
         Public ReadOnly Property Format As New ChartFormat()
@@ -277,15 +293,34 @@ Namespace Microsoft.Office.Interop.Excel
 
         ''' <summary>The numbers the series plots: its Values, read from a range where it is one.</summary>
         Public Function ValueList() As Double()
-            Return ToDoubles(Values)
+            Return ToDoubles(Source(Values))
         End Function
 
         Public Function XValueList() As Double()
-            Return ToDoubles(XValues)
+            Return ToDoubles(Source(XValues))
+        End Function
+
+        ''' <summary>The range a reference text stands for: "='Sheet'!Name" (a defined name of that
+        ''' sheet) or "=Sheet!$A$1:$A$9"; other values as they are.</summary>
+        Private Function Source(v As Object) As Object
+            If Not TypeOf v Is String OrElse Not CStr(v).StartsWith("=") OrElse CStr(v).StartsWith("={") Then Return v
+            Dim t As String = CStr(v).Substring(1)
+            Dim bang As Integer = t.LastIndexOf("!"c)
+            If bang < 0 Then Return v
+            Dim sheetName As String = t.Substring(0, bang).Trim("'"c), ref As String = t.Substring(bang + 1)
+            Dim ws As Worksheet = mOwner.Chart.Book.Sheets.List.Find(Function(w) String.Equals(w.Name, sheetName, StringComparison.OrdinalIgnoreCase))
+            If ws Is Nothing Then Return v
+            Dim n As Name = ws.Names.Find(Function(x) String.Equals(x.Name, ref, StringComparison.OrdinalIgnoreCase))
+            If n IsNot Nothing Then Return Formula.EvaluateReference(ws, n.RefersTo)
+            Try
+                Return ws.Range(ref)
+            Catch ex As System.Runtime.InteropServices.COMException
+                Return v
+            End Try
         End Function
 
         Friend Shared Function ToDoubles(v As Object) As Double()
-            If TypeOf v Is Range Then v = CType(v, Range).Value
+            If TypeOf v Is Range Then v = CType(v, Range).Value2
             Dim list As New List(Of Double)
             If TypeOf v Is String AndAlso CStr(v).StartsWith("={") Then
                 ' An array constant such as "={0,1}", as Excel takes it for Values and XValues.
@@ -297,9 +332,11 @@ Namespace Microsoft.Office.Interop.Excel
             End If
             If TypeOf v Is Array Then
                 For Each x As Object In CType(v, Array)
+                    ' An error value (#N/A) is a gap, as Excel plots it.
+                    If TypeOf x Is Integer AndAlso CInt(x) <= CellError.NA.Code Then Continue For
                     If x IsNot Nothing AndAlso IsNumeric(x) Then list.Add(CDbl(x))
                 Next
-            ElseIf v IsNot Nothing AndAlso IsNumeric(v) Then
+            ElseIf v IsNot Nothing AndAlso IsNumeric(v) AndAlso Not (TypeOf v Is Integer AndAlso CInt(v) <= CellError.NA.Code) Then
                 list.Add(CDbl(v))
             End If
             Return list.ToArray()
@@ -315,6 +352,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property DataLabel As New DataLabel()
         Public ReadOnly Property Border As New Border()
         Public ReadOnly Property Interior As New Interior()
+        Public ReadOnly Property Format As New ChartFormat()
         Public Property DataLabelShow As DataLabelOptions
         Public Function ApplyDataLabels(Optional Type As Object = Nothing, Optional LegendKey As Object = Nothing,
                                         Optional AutoText As Object = Nothing, Optional HasLeaderLines As Object = Nothing,
@@ -376,6 +414,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property ReversePlotOrder As Boolean
         Public ReadOnly Property TickLabels As New TickLabels()
         Public ReadOnly Property Border As New Border()
+        Public ReadOnly Property Format As New ChartFormat()
     End Class
 
     Partial Public Class TickLabels
@@ -414,8 +453,13 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Top As Double
     End Class
 
+    ''' <summary>The legend: one entry for each series not taken out of it, in series order, so
+    ''' that deleting an entry moves the later ones up, as in Excel.</summary>
     Partial Public Class Legend
-        Private ReadOnly mEntries As New Dictionary(Of Integer, LegendEntry)
+        Private ReadOnly mChart As Chart
+        Friend Sub New(c As Chart)
+            mChart = c
+        End Sub
         Public Property Position As XlLegendPosition = XlLegendPosition.xlLegendPositionRight
         Public ReadOnly Property Font As New Font()
         Public ReadOnly Property Border As New Border()
@@ -424,38 +468,44 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Width As Double
         Public Property Height As Double
         Public Function LegendEntries(Optional Index As Object = Nothing) As Object
-            If Index Is Nothing Then Return mEntries.Values
-            Dim e As LegendEntry = Nothing
-            If Not mEntries.TryGetValue(CInt(Index), e) Then
-                e = New LegendEntry(Me, CInt(Index))
-                mEntries(CInt(Index)) = e
-            End If
-            Return e
+            Dim shown As List(Of Series) = CType(mChart.SeriesCollection(), SeriesCollection).List.FindAll(Function(x) x.InLegend)
+            If Index Is Nothing Then Return shown.ConvertAll(Function(x) New LegendEntry(x))
+            Return New LegendEntry(shown(CInt(Index) - 1))
         End Function
-        Friend Sub Remove(i As Integer)
-            mEntries.Remove(i)
-        End Sub
-        Public Property Deleted As New List(Of Integer)
     End Class
 
+    ''' <summary>A legend entry: its key shows its series' line and marker.</summary>
     Partial Public Class LegendEntry
-        Private ReadOnly mLegend As Legend
-        Private ReadOnly mIndex As Integer
-        Friend Sub New(l As Legend, i As Integer)
-            mLegend = l
-            mIndex = i
+        Private ReadOnly mSeries As Series
+        Friend Sub New(s As Series)
+            mSeries = s
         End Sub
-        Public ReadOnly Property Font As New Font()
-        Public ReadOnly Property LegendKey As New ChartFormatArea()
+        Public ReadOnly Property Font As Font
+            Get
+                Return mSeries.LegendFont
+            End Get
+        End Property
+        Public ReadOnly Property LegendKey As ChartFormatArea
+            Get
+                Return New ChartFormatArea(mSeries.Border, mSeries.Interior)
+            End Get
+        End Property
         Public Sub Delete()
-            mLegend.Deleted.Add(mIndex)
+            mSeries.InLegend = False
         End Sub
     End Class
 
     ''' <summary>A chart's plot or chart area, or a legend key: size and colours as set.</summary>
     Partial Public Class ChartFormatArea
-        Public ReadOnly Property Border As New Border()
-        Public ReadOnly Property Interior As New Interior()
+        Public Sub New()
+            Me.New(New Border(), New Interior())
+        End Sub
+        Friend Sub New(b As Border, i As Interior)
+            Border = b
+            Interior = i
+        End Sub
+        Public ReadOnly Property Border As Border
+        Public ReadOnly Property Interior As Interior
         Public ReadOnly Property Font As New Font()
         Public ReadOnly Property Format As New ChartFormat()
         Public Property AutoScaleFont As Object

@@ -11,6 +11,9 @@ Namespace Microsoft.Office.Interop.Excel
     ''' <summary>What a cell holds when it was given a formula.</summary>
     Friend Class CellFormula
         Friend ReadOnly Text As String
+        ''' <summary>The last result, valid while Version equals Worksheet.Changes.</summary>
+        Friend Result As Object
+        Friend Version As Long
         Friend Sub New(text As String)
             Me.Text = text
         End Sub
@@ -38,6 +41,38 @@ Namespace Microsoft.Office.Interop.Excel
             Inherits Exception
         End Class
 
+        ''' <summary>The formula as filled down by rows: references without "$" before the row move
+        ''' with it (A3 becomes A4 one row down); texts in quotes and [table references] stay.</summary>
+        Friend Shared Function Shift(text As String, rows As Integer) As String
+            Dim parts() As String = System.Text.RegularExpressions.Regex.Split(text, "(""[^""]*""|\[[^\]]*\]\]?)")
+            For i As Integer = 0 To parts.Length - 1 Step 2
+                parts(i) = System.Text.RegularExpressions.Regex.Replace(parts(i), "(?<![A-Za-z0-9_.$])(\$?[A-Za-z]{1,3})(\d+)(?![A-Za-z0-9_(])",
+                    Function(m) m.Groups(1).Value & (CInt(m.Groups(2).Value) + rows).ToString())
+            Next
+            Return String.Concat(parts)
+        End Function
+
+        ''' <summary>The formula after rows (vertical) or columns were inserted or deleted: each
+        ''' reference in columns (rows) lo..hi at row (column) at or beyond moves by delta, with or
+        ''' without "$", as Excel keeps references on the cells they named.</summary>
+        Friend Shared Function Moved(text As String, vertical As Boolean, lo As Integer, hi As Integer, at As Integer, delta As Integer) As String
+            Dim parts() As String = System.Text.RegularExpressions.Regex.Split(text, "(""[^""]*""|\[[^\]]*\]\]?)")
+            For i As Integer = 0 To parts.Length - 1 Step 2
+                parts(i) = System.Text.RegularExpressions.Regex.Replace(parts(i), "(?<![A-Za-z0-9_.$])(\$?)([A-Za-z]{1,3})(\$?)(\d+)(?![A-Za-z0-9_(])",
+                    Function(m)
+                        Dim c As Integer = 0
+                        For Each ch As Char In m.Groups(2).Value.ToUpperInvariant()
+                            c = c * 26 + (AscW(ch) - 64)
+                        Next
+                        Dim r As Integer = CInt(m.Groups(4).Value)
+                        If vertical AndAlso c >= lo AndAlso c <= hi AndAlso r >= at Then r += delta
+                        If Not vertical AndAlso r >= lo AndAlso r <= hi AndAlso c >= at Then c += delta
+                        Return m.Groups(1).Value & Range.ColumnLetter(c) & m.Groups(3).Value & r.ToString()
+                    End Function)
+            Next
+            Return String.Concat(parts)
+        End Function
+
         ''' <summary>A blank argument, as in IF(a,,b).</summary>
         Private Shared ReadOnly Missing As New Object()
         Private Shared mDepth As Integer
@@ -45,18 +80,34 @@ Namespace Microsoft.Office.Interop.Excel
         Private ReadOnly mSheet As Worksheet
         Private ReadOnly s As String
         Private p As Integer
+        ''' <summary>Above 0 while reading an IF branch that is not taken: read, not computed.</summary>
+        Private mSkip As Integer
 
-        Private Sub New(ws As Worksheet, text As String)
+        ''' <summary>The cell the formula sits in, for a table's [@Column] references.</summary>
+        Private ReadOnly mRow As Integer, mCol As Integer
+
+        Private Sub New(ws As Worksheet, text As String, row As Integer, col As Integer)
             mSheet = ws
             s = text
+            mRow = row : mCol = col
         End Sub
 
+        ''' <summary>The range a reference formula gives (a defined name's OFFSET(...)), or Nothing.</summary>
+        Friend Shared Function EvaluateReference(ws As Worksheet, text As String) As Range
+            Try
+                Dim f As New Formula(ws, text.TrimStart("="c), 0, 0)
+                Return TryCast(f.Comparison(), Range)
+            Catch ex As Unreadable
+                Return Nothing
+            End Try
+        End Function
+
         ''' <summary>The result of the formula text (without its "="): a Double, String, Boolean or CellError.</summary>
-        Friend Shared Function Evaluate(ws As Worksheet, text As String) As Object
-            If mDepth > 200 Then Return CellError.Ref
+        Friend Shared Function Evaluate(ws As Worksheet, text As String, row As Integer, col As Integer) As Object
+            If mDepth > 1000 Then Return CellError.Ref
             mDepth += 1
             Try
-                Dim f As New Formula(ws, text)
+                Dim f As New Formula(ws, text, row, col)
                 Dim v As Object = f.Scalar(f.Comparison())
                 f.Blank()
                 If f.p < f.s.Length Then Return CellError.Name_
@@ -64,6 +115,8 @@ Namespace Microsoft.Office.Interop.Excel
                 Return v
             Catch ex As Unreadable
                 Return CellError.Name_
+            Catch ex As Exception When TypeOf ex Is OverflowException OrElse TypeOf ex Is ArgumentException OrElse TypeOf ex Is InvalidCastException
+                Return CellError.Value
             Finally
                 mDepth -= 1
             End Try
@@ -191,6 +244,7 @@ Namespace Microsoft.Office.Interop.Excel
                 p += m.Length
                 Return Double.Parse(m.Value, CultureInfo.InvariantCulture)
             End If
+            If ch = "["c Then Return TableCell()
             If ch = "#"c Then
                 For Each e As CellError In CellError.All
                     If Take(e.Name) Then Return e
@@ -202,6 +256,7 @@ Namespace Microsoft.Office.Interop.Excel
             p += id.Length
             Dim name As String = id.Value.ToUpperInvariant()
             If Take("(") Then
+                If name = "IF" Then Return ReadIf()
                 Dim args As New List(Of Object)
                 If Not Take(")") Then
                     Do
@@ -210,6 +265,7 @@ Namespace Microsoft.Office.Interop.Excel
                         If Not Take(",") Then Throw New Unreadable()
                     Loop
                 End If
+                If mSkip > 0 Then Return Nothing
                 Return CallFunction(name, args)
             End If
             If name = "TRUE" Then Return True
@@ -225,6 +281,40 @@ Namespace Microsoft.Office.Interop.Excel
             End If
             If a.R1 <> a.R2 Then Throw New Unreadable()
             Return a
+        End Function
+
+        ''' <summary>[@Column] or [@[Column Name]]: this row's cell of that column of the table the
+        ''' formula sits in.</summary>
+        Private Function TableCell() As Range
+            Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(s.Substring(p), "^\[@(\[([^\]]*)\]|([^\]\[]*))\]")
+            If Not m.Success Then Throw New Unreadable()
+            p += m.Length
+            Dim name As String = If(m.Groups(2).Success, m.Groups(2).Value, m.Groups(3).Value)
+            For Each t As ListObject In mSheet.ListObjects
+                Dim a As Range = t.Range
+                If mRow > a.R1 AndAlso mRow <= a.R2 AndAlso mCol >= a.C1 AndAlso mCol <= a.C2 Then
+                    For c As Integer = a.C1 To a.C2
+                        If String.Equals(Convert.ToString(mSheet.Raw(a.R1, c)), name, StringComparison.OrdinalIgnoreCase) Then Return New Range(mSheet, mRow, c, mRow, c)
+                    Next
+                End If
+            Next
+            Throw New Unreadable()
+        End Function
+
+        ''' <summary>IF(test, then, else), computing only the branch taken, as Excel does.</summary>
+        Private Function ReadIf() As Object
+            Dim c As Object = ToBool(Scalar(Comparison()))
+            Dim res As Object = If(TypeOf c Is CellError, c, CObj(CBool(c)))
+            Dim taken As Boolean = TypeOf c Is Boolean AndAlso CBool(c)
+            For branch As Integer = 1 To 2
+                If Not Take(",") Then Exit For
+                Dim isTaken As Boolean = TypeOf c Is Boolean AndAlso taken = (branch = 1)
+                If Not isTaken Then mSkip += 1
+                Dim v As Object = If(Peek(",") OrElse Peek(")"), Nothing, Scalar(Comparison()))
+                If Not isTaken Then mSkip -= 1 Else res = v
+            Next
+            If Not Take(")") Then Throw New Unreadable()
+            Return res
         End Function
 
         ''' <summary>A1, $A$1, a whole column (C) or a whole row (3) given before or after ":".</summary>
@@ -255,6 +345,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         ''' <summary>One value from a reference (Nothing for a blank cell); a block gives #VALUE!.</summary>
         Private Function Scalar(v As Object) As Object
+            If mSkip > 0 Then Return Nothing
             If TypeOf v Is Range Then
                 Dim a As Range = CType(v, Range)
                 If a.R1 <> a.R2 OrElse a.C1 <> a.C2 Then Return CellError.Value
@@ -418,12 +509,6 @@ Namespace Microsoft.Office.Interop.Excel
             Dim wf As New WorksheetFunction()
             Dim failed As CellError = Nothing
             Select Case name
-                Case "IF"
-                    Dim c As Object = ToBool(Arg(args, 0))
-                    If TypeOf c Is CellError Then Return c
-                    Dim i As Integer = If(CBool(c), 1, 2)
-                    If i >= args.Count Then Return CBool(c)
-                    Return Scalar(args(i))
                 Case "AND", "OR"
                     Dim res As Boolean = (name = "AND")
                     For Each a As Object In args
@@ -488,6 +573,20 @@ Namespace Microsoft.Office.Interop.Excel
                     If Not l.Contains(CDbl(x)) Then Return CellError.NA
                     Dim ascending As Boolean = args.Count > 2 AndAlso CDbl(ToNumber(Arg(args, 2))) <> 0
                     Return CDbl(1 + l.Where(Function(v) If(ascending, v < CDbl(x), v > CDbl(x))).Count())
+                Case "OFFSET"
+                    Dim a As Range = TryCast(args(0), Range)
+                    If a Is Nothing Then Return CellError.Value
+                    Dim n As New List(Of Double)
+                    For i As Integer = 1 To args.Count - 1
+                        Dim v As Object = If(args(i) Is Missing, Nothing, NumArg(args, i))
+                        If TypeOf v Is CellError Then Return v
+                        n.Add(If(v Is Nothing, Double.NaN, CDbl(v)))
+                    Next
+                    Dim r1 As Integer = a.R1 + CInt(n(0)), c1 As Integer = a.C1 + CInt(n(1))
+                    Dim h As Integer = If(n.Count > 2 AndAlso Not Double.IsNaN(n(2)), CInt(n(2)), a.R2 - a.R1 + 1)
+                    Dim w As Integer = If(n.Count > 3 AndAlso Not Double.IsNaN(n(3)), CInt(n(3)), a.C2 - a.C1 + 1)
+                    If r1 < 1 OrElse c1 < 1 OrElse h < 1 OrElse w < 1 Then Return CellError.Ref
+                    Return New Range(mSheet, r1, c1, r1 + h - 1, c1 + w - 1)
                 Case "ABS" : Return Stat(args, Function(a) Math.Abs(a(0)))
                 Case "INT" : Return Stat(args, Function(a) Math.Floor(a(0)))
                 Case "ROUND" : Return Stat(args, Function(a) RoundExcel(a(0), CInt(Math.Truncate(a(1)))))
