@@ -1,0 +1,221 @@
+Imports System.Windows.Forms
+Imports Excel = Microsoft.Office.Interop.Excel
+
+''' <summary>
+''' The Graphs, DOE and Reliability menus' tools and the templates that ask for their sizes, each
+''' through frmDialog as the menu opens it: the dialog is built for the caption, its inputs are set
+''' by control name, Submit is pressed, and the result sheet and its charts are read.
+''' </summary>
+Public Class DialogGraphTests
+
+    ' Weibull-like lifetimes (shape 2, scale 100 at the median ranks), every seventh censored "C".
+    Private ReadOnly LifeTimes() As Double = {12.96, 22.65, 29.5, 35.22, 40.31, 45, 49.42, 53.64, 57.72, 61.71, 65.63, 69.53, 73.42, 77.32, 81.26, 85.27, 89.36, 93.57, 97.92, 102.46, 107.23, 112.3, 117.74, 123.67, 130.25, 137.74, 146.58, 157.64, 173.08, 202.34}
+
+    ''' <summary>Opens the dialog of a caption on the active sheet, sets name=value inputs (check
+    ''' boxes true/false, combo boxes by item text, tabs by index) and presses Submit (the helper
+    ''' of DialogStatisticsTests, which is private there).</summary>
+    Private Function Submit(ByVal caption As String, ByVal ParamArray inputs() As String) As Form
+        Dim f As New MelriMex.frmDialog
+        f.PassformName = caption
+        f.Show()
+        For Each pair As String In inputs
+            Dim k As Integer = pair.IndexOf("="c)
+            Dim c As Control = f.Controls.Find(pair.Substring(0, k), True)(0)
+            Dim value As String = pair.Substring(k + 1)
+            If TypeOf c Is CheckBox Then
+                CType(c, CheckBox).Checked = Boolean.Parse(value)
+            ElseIf TypeOf c Is ComboBox Then
+                CType(c, ComboBox).SelectedIndex = CType(c, ComboBox).FindStringExact(value)
+            ElseIf TypeOf c Is TabControl Then
+                CType(c, TabControl).SelectedIndex = Integer.Parse(value)
+            Else
+                c.Text = value
+            End If
+        Next
+        Messages.Clear()
+        CType(f.Controls.Find("butSubmit", True)(0), Button).PerformClick()
+        Return f
+    End Function
+
+    ''' <summary>The newest result sheet the tool wrote: prefix(n) with the highest n.</summary>
+    Private Function Result(ByVal prefix As String) As Excel.Worksheet
+        Dim best As Excel.Worksheet = Nothing, bestN As Integer = 0
+        For Each ws As Excel.Worksheet In App.ActiveWorkbook.Sheets
+            If ws.Name.StartsWith(prefix & "(") AndAlso CInt(ws.Name.Substring(prefix.Length + 1).TrimEnd(")"c)) > bestN Then
+                best = ws : bestN = CInt(ws.Name.Substring(prefix.Length + 1).TrimEnd(")"c))
+            End If
+        Next
+        Return best
+    End Function
+
+    ''' <summary>The value offset columns right of the first cell of ws whose text is label.</summary>
+    Private Function ValueBeside(ByVal ws As Excel.Worksheet, ByVal label As String, Optional ByVal offset As Integer = 1) As Object
+        For r As Integer = 1 To 80
+            For c As Integer = 1 To 20
+                If CStr(ws.Cells(r, c).Value) = label Then Return ws.Cells(r, c + offset).Value
+            Next
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>Series n of the first chart on ws.</summary>
+    Private Function Series(ByVal ws As Excel.Worksheet, ByVal n As Integer) As Excel.Series
+        Return CType(CType(ws.ChartObjects(1), Excel.ChartObject).Chart.SeriesCollection(n), Excel.Series)
+    End Function
+
+    Private Function LifeSheet() As Excel.Worksheet
+        Dim rows(LifeTimes.Length - 1)() As Object
+        For i As Integer = 0 To LifeTimes.Length - 1
+            rows(i) = New Object() {LifeTimes(i), If(i Mod 7 = 6, "C", "F"), {40, 60, 80}(i Mod 3), Math.Round(LifeTimes(i) * 0.9, 2)}
+        Next
+        Return NewSheet({"Time", "Censor", "Stress", "Start"}, rows)
+    End Function
+
+    <Fact>
+    Public Sub HistogramCountsTheValuesOfEachBin()
+        NewColumns({"Weight"}, New Double() {1.2, 2.3, 2.9, 3.1, 3.4, 4.4, 5.2, 5.9, 7.3, 9.5, 11.0, 12.5})
+        Submit("Histogram", "txtc1=A   - Weight")
+        Dim s As Excel.Series = Series(Result("Histogram"), 1)
+        Assert.Equal(New Double() {2, 4, 6, 8, 10, 12}, s.XValueList())
+        Assert.Equal(New Double() {3, 3, 2, 1, 1, 2}, s.ValueList())
+    End Sub
+
+    <Fact>
+    Public Sub RunChartDrawsTheMedianAndMeanLines()
+        NewColumns({"Weight"}, New Double() {3, 1, 4, 1, 5, 9, 2, 6})
+        Submit("Run Chart", "txtc1=A   - Weight", "ck1=true")
+        Dim res As Excel.Worksheet = Result("RUN")
+        Assert.Equal(New Double() {3.5, 3.5}, Series(res, 2).ValueList())
+        Assert.Equal(New Double() {3.875, 3.875}, Series(res, 3).ValueList())
+    End Sub
+
+    <Fact>
+    Public Sub ParetoChartRanksTheCategoriesByCount()
+        NewSheet({"Defect"}, {"Dent"}, {"Scratch"}, {"Chip"}, {"Scratch"}, {"Dent"}, {"Scratch"})
+        Submit("Pareto Chart", "txtc1=A   - Defect")
+        Dim res As Excel.Worksheet = Result("Pareto")
+        Assert.Equal(New Double() {3, 2, 1}, Series(res, 1).ValueList())
+        Assert.Equal(New Double() {0.5, 0.8333, 1}, Series(res, 2).ValueList().Select(Function(v) Math.Round(v, 4)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub PieChartShowsEachCategorysFrequency()
+        NewSheet({"Defect", "Count"}, {"Dent", 2}, {"Scratch", 5}, {"Chip", 1})
+        Submit("Pie Chart", "txtc1=A   - Defect", "txtc2=B   - Count")
+        Assert.Equal(New Double() {5, 2, 1}, Series(Result("Pie"), 1).ValueList())
+    End Sub
+
+    <Fact>
+    Public Sub MultiVariPlotsTheMeanOfEachLevel()
+        NewSheet({"Y", "Machine", "Shift"}, {1, "a", "x"}, {3, "a", "y"}, {5, "b", "x"}, {11, "b", "y"})
+        Submit("Multi-Vari", "txtc1=A   - Y", "txtc2=B   - Machine", "txtc3=C   - Shift")
+        Dim res As Excel.Worksheet = Result("MultiVari")
+        ' Machine means within each shift, then the shift means.
+        Assert.Equal(New Double() {1, 5, 3, 11}, Series(res, 1).ValueList())
+        Assert.Equal(New Double() {3, 7}, Series(res, 2).ValueList())
+    End Sub
+
+    <Fact>
+    Public Sub TimeSeriesPlotTakesTheTimeStampsAsX()
+        NewColumns({"Sales", "Week"}, New Double() {5, 7, 6}, New Double() {10, 11, 12})
+        Submit("Time Series Plot", "txtc1=A   - Sales", "txtc2=B   - Week")
+        Dim s As Excel.Series = Series(Result("Time"), 1)
+        Assert.Equal(New Double() {10, 11, 12}, s.XValueList())
+        Assert.Equal(New Double() {5, 7, 6}, s.ValueList())
+    End Sub
+
+    <Fact>
+    Public Sub ScatterPlotPairsYWithX()
+        NewColumns({"Length", "Weight"}, New Double() {4, 8, 6}, New Double() {2, 4, 3})
+        Submit("Scatter Plot", "txtc1=A   - Length", "txtc2=B   - Weight")
+        Dim s As Excel.Series = Series(Result("Scatter"), 1)
+        Assert.Equal(New Double() {2, 4, 3}, s.XValueList())
+        Assert.Equal(New Double() {4, 8, 6}, s.ValueList())
+    End Sub
+
+    <Fact>
+    Public Sub DotplotPutsOneDotPerValue()
+        NewColumns({"Weight"}, New Double() {2, 4, 4, 7})
+        Submit("Dotplot", "txtc1=A   - Weight")
+        Assert.Equal(4, Series(Result("Dotplot"), 1).ValueList().Length)
+    End Sub
+
+    <Fact>
+    Public Sub BoxplotOfTwoColumnsMarksTheirMediansAndMeans()
+        NewColumns({"A", "B"}, New Double() {1, 2, 3, 6}, New Double() {4, 5, 6, 7})
+        Submit("Boxplot", "tab1=1", "txtcm1=A   - A, B   - B")
+        Dim res As Excel.Worksheet = Result("Boxplot")
+        Assert.Equal(New Double() {2.5, 5.5}, Series(res, 3).ValueList())
+        Assert.Equal(New Double() {3, 5.5}, Series(res, 4).ValueList())
+    End Sub
+
+    <Fact>
+    Public Sub MatrixPlotPlotsEveryPairOfColumns()
+        NewColumns({"A", "B", "C"}, New Double() {1, 2, 3}, New Double() {3, 1, 2}, New Double() {5, 6, 4})
+        Submit("Matrix Plot", "txtcm1=A   - A, B   - B, C   - C")
+        ' Three columns give six panels of three points each.
+        Assert.Equal(18, Series(Result("Matrix"), 1).ValueList().Length)
+    End Sub
+
+    <Fact>
+    Public Sub ProbabilityPlotFitsAWeibullByMaximumLikelihood()
+        NewColumns({"Weight"}, New Double() {1.2, 2.3, 2.9, 3.1, 3.4, 3.8, 4.0, 4.1, 4.4, 4.6, 5.0, 5.2, 5.5, 5.9, 6.1, 6.6, 7.0, 7.3, 7.9, 8.8, 9.5, 10.2, 11.0, 12.5})
+        Submit("Probability Plot", "txtc1=A   - Weight", "cb1=Weibull")
+        Dim res As Excel.Worksheet = Result("Probability")
+        ' Shape and scale solve the Weibull likelihood equations for these values.
+        Assert.Equal(2.2366, CDbl(res.Range("A3").Value))
+        Assert.Equal(6.7106, CDbl(res.Range("B3").Value))
+    End Sub
+
+    <Fact>
+    Public Sub ParametricAnalysisFitsTheWeibullOfRightCensoredLives()
+        LifeSheet()
+        Submit("Parametric Distribution Analysis (R)", "txtc1=A   - Time", "txtc3=B   - Censor", "cb2=C", "cb3=Maximum likelihood")
+        Dim res As Excel.Worksheet = Result("Reliability")
+        ' The censored likelihood's solution for these lives.
+        Assert.Equal(1.9787, CDbl(ValueBeside(res, "Shape")))
+        Assert.Equal(106.6478, CDbl(ValueBeside(res, "Scale")))
+        Assert.Equal(4.0, CDbl(ValueBeside(res, "Censor")))
+    End Sub
+
+    <Fact>
+    Public Sub NonparametricAnalysisGivesTheKaplanMeierEstimates()
+        LifeSheet()
+        Submit("Nonparametric Distribution Analysis (R)", "txtc1=A   - Time", "txtc3=B   - Censor", "cb2=C")
+        Dim res As Excel.Worksheet = Result("Reliability")
+        ' After the censored life at 49.42, 23 units are at risk at 53.64: 1 - 0.8 * 22/23.
+        Assert.Equal(0.2348, CDbl(ValueBeside(res, "53.64", 3)))
+        Assert.Equal(123.67 - 57.72, CDbl(ValueBeside(res, "IQR")), 2)
+    End Sub
+
+    <Fact>
+    Public Sub NonparametricArbitraryCensoringGivesTheTurnbullIntervals()
+        LifeSheet()
+        Submit("Nonparametric Distribution Analysis (A)", "txtc1=D   - Start", "txtc2=A   - Time")
+        Dim res As Excel.Worksheet = Result("Reliability")
+        Assert.Equal(30.0, CDbl(ValueBeside(res, "Interval censored")))
+        ' The first interval, under the table's header.
+        Assert.Equal("Lower Interval", CStr(res.Range("A9").Value))
+        Assert.Equal(11.66, CDbl(res.Range("A10").Value))
+        Assert.Equal(12.96, CDbl(res.Range("B10").Value))
+    End Sub
+
+    <Fact>
+    Public Sub TheCEMatrixTemplateHasTheSizesAsked()
+        Submit("C and E Matrix", "txtp1=3", "txtp2=4")
+        Dim res As Excel.Worksheet = Result("C&E")
+        ' Three output columns, then the total, which sums each input's scores by importance.
+        Assert.Equal("Total", CStr(res.Cells(3, 5).Value))
+        Assert.StartsWith("=SUMPRODUCT(B4:D4", CStr(res.Cells(4, 5).Formula))
+        Assert.StartsWith("=SUMPRODUCT(B7:D7", CStr(res.Cells(7, 5).Formula))
+    End Sub
+
+    <Fact>
+    Public Sub TheSizeOfATemplateMustBeAWholeNumber()
+        Dim f As Form = Submit("Pugh Matrix", "txtp1=two", "txtp2=3")
+        Assert.Single(Messages)
+        Assert.True(f.Visible)
+        f.Close()
+    End Sub
+
+End Class
