@@ -306,8 +306,9 @@ Partial Public Class frmDialog
             AddTextbox2(txtp1, 7, "0.95")
             AddLabel(lblp2, 8, "Design Values (optional)")
             AddTextbox2(txtp2, 8)
-            AddLabel(lblp3, 9, "Percents (optional)")
-            AddTextbox2(txtp3, 9)
+            ' The routine always works out the percentiles of some percents.
+            AddLabel(lblp3, 9, "Percents")
+            AddTextbox2(txtp3, 9, "50")
             AddLabel(lblp4, 10, "Times (optional)")
             AddTextbox2(txtp4, 10)
             AddLabel(lblck1, 7, "Relation plot")
@@ -573,7 +574,7 @@ Partial Public Class frmDialog
             End If
             If Not CheckInputP(txtp1, lblp1, True, "Numeric", 0, False, 1, False) Then Return -1
             If Not CheckInputP(txtp2, lblp2, False, "Numeric", , , , , True) Then Return -1
-            If Not CheckInputP(txtp3, lblp3, False, "Numeric", 0, False, 100, False, True) Then Return -1
+            If Not CheckInputP(txtp3, lblp3, True, "Numeric", 0, False, 100, False, True) Then Return -1
             If Not CheckInputP(txtp4, lblp4, False, "Numeric", 0, False, , , True) Then Return -1
             PMAALT(aWS, txtc1.Text, txtc2.Text, txtc3.Text, txtc4.Text, cb3.Text, cb1.Text, cb2.Text, CDbl(txtp1.Text), Trim(txtp2.Text), Trim(txtp3.Text), Trim(txtp4.Text), _
                    ck1.Checked, ck2.Checked, ck3.Checked, ck4.Checked, ck5.Checked, ck6.Checked)

@@ -218,4 +218,74 @@ Public Class DialogGraphTests
         f.Close()
     End Sub
 
+    <Fact>
+    Public Sub ParametricArbitraryCensoringFitsTheIntervals()
+        LifeSheet()
+        Submit("Parametric Distribution Analysis (A)", "txtc1=D   - Start", "txtc2=A   - Time", "cb3=Maximum likelihood")
+        Dim res As Excel.Worksheet = Result("Reliability")
+        ' The likelihood of the intervals (0.9 t, t) is largest at these.
+        Assert.Equal(30.0, CDbl(ValueBeside(res, "Interval censored")))
+        Assert.Equal(2.0504, CDbl(ValueBeside(res, "Shape")))
+        Assert.Equal(94.722, CDbl(ValueBeside(res, "Scale")), 3)
+    End Sub
+
+    <Fact>
+    Public Sub AcceleratedLifeTestingFitsTheLifeStressRelation()
+        LifeSheet()
+        Submit("Accelerated Life Testing", "txtc1=A   - Time", "txtc2=C   - Stress", "txtc4=B   - Censor", "cb3=C", "txtp2=50")
+        Dim res As Excel.Worksheet = Result("ALT")
+        ' log(scale) = b0 + b1 * stress with a common shape, fitted to the censored lives.
+        Assert.Equal("Linear", CStr(ValueBeside(res, "Relationship")))
+        Assert.Equal(4.5165, CDbl(ValueBeside(res, "Intercept")))
+        Assert.Equal(0.0025, CDbl(ValueBeside(res, "Stress")))
+        Assert.Equal(1.9934, CDbl(ValueBeside(res, "Shape")))
+    End Sub
+
+    <Fact>
+    Public Sub RegressionWithLifeDataFitsTheCovariate()
+        LifeSheet()
+        Submit("Regression with Life Data", "txtc1=A   - Time", "txtc12=B   - Censor", "cb12=C", "txtc2=C   - Stress", "cb2=Cov", "txtcm1=Stress")
+        Dim res As Excel.Worksheet = Result("LifeReg")
+        ' The same censored Weibull regression as the accelerated life test's linear relation.
+        Assert.Equal(4.5165, CDbl(ValueBeside(res, "Constant")))
+        Assert.Equal(0.0025, CDbl(ValueBeside(res, "Stress")))
+        Assert.Equal(1.9934, CDbl(ValueBeside(res, "Shape")))
+    End Sub
+
+    <Fact>
+    Public Sub ACreatedTwoCubedDesignAnalysedGivesBackTheEffectsBuiltIn()
+        Dim design As Excel.Worksheet, res As Excel.Worksheet
+        Dim a As Double, b As Double
+        NewColumns({"X"}, New Double() {1})
+        Submit("Create Factorial Design", "cb2=3", "cb3=Full Factorial, 8 Runs, 2^3", "ck1=false")
+        design = App.ActiveSheet
+        Assert.Equal("Std Order", CStr(design.Range("A1").Value))
+        ' y = 10 + 3A - 2B + 1.5AB in coded units: effects 6, -4 and 3.
+        design.Range("H1").Value = "Y"
+        For r As Integer = 2 To 9
+            a = CDbl(design.Cells(r, 5).Value) : b = CDbl(design.Cells(r, 6).Value)
+            design.Cells(r, 8).Value = 10 + 3 * a - 2 * b + 1.5 * a * b
+        Next r
+        Submit("Analyze Factorial Design", "txtc1=H   - Y")
+        res = Result("DOE_A")
+        Assert.Equal(New String() {}, Messages)
+        Assert.Equal(6.0, CDbl(ValueBeside(res, "A")), 6)
+        Assert.Equal(-4.0, CDbl(ValueBeside(res, "B")), 6)
+        Assert.Equal(3.0, CDbl(ValueBeside(res, "AB")), 6)
+        Assert.Equal(0.0, CDbl(ValueBeside(res, "C")), 6)
+        design.Activate()
+        Submit("Factorial Plots", "txtc1=H   - Y", "txtcm1=E   - A, F   - B")
+        Assert.Equal(New String() {}, Messages)
+    End Sub
+
+    <Fact>
+    Public Sub TheOtherSizedTemplatesAreBuilt()
+        Submit("Pugh Matrix", "txtp1=3", "txtp2=4")
+        Assert.Equal("Net Score", CStr(ValueBeside(Result("Pugh"), "Net Score", 0)))
+        Submit("Pair-wise Comparison", "txtp1=4")
+        Assert.NotNull(Result("Pairwise"))
+        Submit("QFD", "txtp1=3", "txtp2=4")
+        Assert.NotNull(Result("QFD"))
+    End Sub
+
 End Class
