@@ -265,7 +265,7 @@ Partial Public Class frmDialog
                 AddCombo(cb1, 4, "Weibull|Lognormal|Exponential|Normal|Smallest Extreme Value|Logistic|Loglogistic")
                 AddTab1(5, "Estimate|Results|Graphs")
                 AddLabel(lblcb3, 6, "Estimation Method")
-                AddCombo(cb3, 6, "Least squares|Maximum likelihood")
+                AddCombo(cb3, 6, "Maximum likelihood|Least squares")
                 AddLabel(lblp1, 7, "Confidence Level")
                 AddTextbox2(txtp1, 7, "0.95")
                 AddReliabilityResults(6)

@@ -275,7 +275,9 @@ Public Class DialogGraphTests
         Assert.Equal(0.0, CDbl(ValueBeside(res, "C")), 6)
         design.Activate()
         Submit("Factorial Plots", "txtc1=H   - Y", "txtcm1=E   - A, F   - B")
-        Assert.Equal(New String() {}, Messages)
+        ' The main effects plot joins the mean response at each level: A 7 and 13, B 12 and 8.
+        Dim plots As Excel.Worksheet = Result("DOE_F")
+        Assert.Equal(New Double() {7, 13, 12, 8}, {plots.Range("AB2").Value, plots.Range("AB4").Value, plots.Range("AB5").Value, plots.Range("AB7").Value}.Select(Function(v) CDbl(v)).ToArray())
     End Sub
 
     <Fact>
