@@ -15,6 +15,8 @@ Public Class DialogGraphTests
     ''' boxes true/false, combo boxes by item text, tabs by index) and presses Submit (the helper
     ''' of DialogStatisticsTests, which is private there).</summary>
     Private Function Submit(ByVal caption As String, ByVal ParamArray inputs() As String) As Form
+        ' The add-in is started (TestHost.App) before the form reads its Application.
+        Dim host As Excel.Application = App
         Dim f As New MelriMex.frmDialog
         f.PassformName = caption
         f.Show()
@@ -288,6 +290,27 @@ Public Class DialogGraphTests
         Assert.NotNull(Result("Pairwise"))
         Submit("QFD", "txtp1=3", "txtp2=4")
         Assert.NotNull(Result("QFD"))
+    End Sub
+
+    <Fact>
+    Public Sub TheFactorTableKeepsEachFactorsNameWhileItScrolls()
+        Dim f As MelriMex.frmDialog
+        Dim bar As VScrollBar
+        NewColumns({"X"}, New Double() {1})
+        f = New MelriMex.frmDialog
+        f.PassformName = "Create Factorial Design"
+        f.Show()
+        CType(f.Controls.Find("cb2", True)(0), ComboBox).SelectedIndex = 4
+        f.Controls.Find("txtName1", True)(0).Text = "Temp"
+        ' Two steps down the table shows factors C to F; the fourth row is then F.
+        bar = CType(f.Controls.Find("vsTable", True)(0), VScrollBar)
+        GetType(ScrollBar).GetMethod("OnScroll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(bar, {New ScrollEventArgs(ScrollEventType.SmallIncrement, 0, 2)})
+        Assert.Equal("F", f.Controls.Find("txtFactor4", True)(0).Text)
+        f.Controls.Find("txtName4", True)(0).Text = "Speed"
+        CType(f.Controls.Find("butSubmit", True)(0), Button).PerformClick()
+        Dim design As Excel.Worksheet = App.ActiveSheet
+        Assert.Equal("Temp", CStr(design.Range("E1").Value))
+        Assert.Equal("Speed", CStr(design.Range("J1").Value))
     End Sub
 
 End Class
