@@ -107,7 +107,7 @@ Partial Public Class clsMethod
         For i = 1 To UBound(SA)
             If EA(i) = 1E+99 Then
                 NPA(1) = NPA(1) + FA(i)
-            ElseIf SA(i) <> 1E+99 And SA(i) <> 1E+99 Then
+            ElseIf SA(i) <> 1E+99 And SA(i) <> EA(i) Then
                 NPA(2) = NPA(2) + FA(i)
             ElseIf SA(i) = 1E+99 Then
                 NPA(3) = NPA(3) + FA(i)

@@ -191,14 +191,23 @@ Public Class DialogGraphTests
     End Sub
 
     <Fact>
-    Public Sub NonparametricArbitraryCensoringGivesTheTurnbullIntervals()
-        LifeSheet()
-        Submit("Nonparametric Distribution Analysis (A)", "txtc1=D   - Start", "txtc2=A   - Time")
+    Public Sub NonparametricArbitraryCensoringCountsEachKindOfInterval()
+        ' Each life lies in (0.9 t, t]; the first is left censored ("*" start), the last right
+        ' censored ("*" end), the 6th and 11th exact.
+        Dim rows(LifeTimes.Length - 1)() As Object
+        For i As Integer = 0 To LifeTimes.Length - 1
+            rows(i) = New Object() {If(i = 0, "*", If(i = 5 Or i = 10, LifeTimes(i), Math.Round(LifeTimes(i) * 0.9, 2))), If(i = 29, "*", LifeTimes(i))}
+        Next
+        NewSheet({"Start", "End"}, rows)
+        Submit("Nonparametric Distribution Analysis (A)", "txtc1=A   - Start", "txtc2=B   - End")
         Dim res As Excel.Worksheet = Result("Reliability")
-        Assert.Equal(30.0, CDbl(ValueBeside(res, "Interval censored")))
-        ' The first interval, under the table's header.
+        Assert.Equal(2.0, CDbl(ValueBeside(res, "Exact")))
+        Assert.Equal(1.0, CDbl(ValueBeside(res, "Right censored")))
+        Assert.Equal(26.0, CDbl(ValueBeside(res, "Interval censored")))
+        Assert.Equal(1.0, CDbl(ValueBeside(res, "Left censored")))
+        ' The first interval of the table, under its header, is the left-censored one.
         Assert.Equal("Lower Interval", CStr(res.Range("A9").Value))
-        Assert.Equal(11.66, CDbl(res.Range("A10").Value))
+        Assert.Equal("*", CStr(res.Range("A10").Value))
         Assert.Equal(12.96, CDbl(res.Range("B10").Value))
     End Sub
 
