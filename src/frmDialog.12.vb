@@ -692,7 +692,7 @@ Partial Public Class frmDialog
             End If
 
         ElseIf formName = "Analyze Factorial Design" And sender Is cb1 Then
-            DOETerms(CInt(aWS.Range("CA3").Value))
+            If IsNumeric(aWS.Range("CA3").Value) Then DOETerms(CInt(aWS.Range("CA3").Value))
         End If
 
     End Sub
