@@ -94,15 +94,15 @@ Partial Public Class clsMethod
                 ElseIf (j = UBound(tempArray) - 1) Then
                     If SortTemp(1) < (1 - a) Then
                         j = 1
-                        LCL(i) = tempArray(i)
-                        UCL(i) = tempArray(UBound(tempArray) - i + 1)
+                        LCL(i) = tempArray(j)
+                        UCL(i) = tempArray(UBound(tempArray) - j + 1)
                         Exit For
                     End If
                     For jj = UBound(SortTemp) To 1 Step -1
                         If SortTemp(jj) > 0 Then
                             j = jj
-                            LCL(i) = tempArray(i)
-                            UCL(i) = tempArray(UBound(tempArray) - i + 1)
+                            LCL(i) = tempArray(j)
+                            UCL(i) = tempArray(UBound(tempArray) - j + 1)
                             Exit For
                         End If
                     Next

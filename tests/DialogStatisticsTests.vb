@@ -9,11 +9,9 @@ Imports Excel = Microsoft.Office.Interop.Excel
 Public Class DialogStatisticsTests
 
     ''' <summary>Opens the dialog of a caption on the active sheet, sets name=value inputs (check
-    ''' boxes true/false, combo boxes by item text, tab1/tab2 by index) and presses Submit.</summary>
+    ''' boxes true/false, combo boxes by item text, tab1 by index) and presses Submit.</summary>
     Private Function Submit(ByVal caption As String, ByVal ParamArray inputs() As String) As Form
-        Dim f As New MelriMex.frmDialog
-        f.PassformName = caption
-        f.Show()
+        Dim f As Form = Open(caption)
         For Each pair As String In inputs
             Dim k As Integer = pair.IndexOf("="c)
             Dim c As Control = f.Controls.Find(pair.Substring(0, k), True)(0)
@@ -33,6 +31,14 @@ Public Class DialogStatisticsTests
         Return f
     End Function
 
+    ''' <summary>The dialog of a caption as the menu opens it, built on the active sheet.</summary>
+    Private Function Open(ByVal caption As String) As Form
+        Dim f As New MelriMex.frmDialog
+        f.PassformName = caption
+        f.Show()
+        Return f
+    End Function
+
     ''' <summary>The newest result sheet the tool wrote: prefix(n) with the highest n.</summary>
     Private Function Result(ByVal prefix As String) As Excel.Worksheet
         Dim best As Excel.Worksheet = Nothing, bestN As Integer = 0
@@ -44,31 +50,373 @@ Public Class DialogStatisticsTests
         Return best
     End Function
 
-    ''' <summary>The value offset columns right of the first cell of ws whose text is label.</summary>
-    Private Function ValueBeside(ByVal ws As Excel.Worksheet, ByVal label As String, Optional ByVal offset As Integer = 1) As Object
+    ''' <summary>The value offset columns right of (or rows below, with down) the first cell of
+    ''' the tool's newest result sheet whose text is label.</summary>
+    Private Function Beside(ByVal prefix As String, ByVal label As String, Optional ByVal offset As Integer = 1, Optional ByVal down As Boolean = False) As Double
+        Dim ws As Excel.Worksheet = Result(prefix)
+        Assert.Empty(Messages)
         For r As Integer = 1 To 80
-            For c As Integer = 1 To 20
-                If CStr(ws.Cells(r, c).Value) = label Then Return ws.Cells(r, c + offset).Value
+            For c As Integer = 1 To 40
+                If CStr(ws.Cells(r, c).Value) = label Then
+                    If down Then Return CDbl(ws.Cells(r + offset, c).Value)
+                    Return CDbl(ws.Cells(r, c + offset).Value)
+                End If
             Next
         Next
-        Return Nothing
+        Throw New Exception(label & " not on " & ws.Name)
     End Function
+
+    ''' <summary>Weight in three groups a, b, c, a second measure Y2, counts, a second factor B
+    ''' and a yes/no outcome.</summary>
+    Private Sub Data()
+        NewSheet({"Weight", "Group", "Y2", "Cnt", "B", "Pass"},
+                 New Object() {2, "a", 3, 10, "x", "yes"}, New Object() {4, "a", 5, 20, "x", "no"}, New Object() {4, "a", 4, 30, "y", "yes"},
+                 New Object() {4, "b", 6, 15, "y", "yes"}, New Object() {5, "b", 8, 25, "x", "no"}, New Object() {5, "b", 7, 12, "y", "yes"},
+                 New Object() {7, "c", 9, 22, "x", "no"}, New Object() {9, "c", 12, 18, "y", "yes"})
+    End Sub
 
     <Fact>
     Public Sub DescriptiveStatistics()
-        NewColumns({"Weight"}, New Double() {2, 4, 4, 4, 5, 5, 7, 9})
+        Data()
         Submit("Descriptive Statistics", "txtc1=A   - Weight")
-        Dim res As Excel.Worksheet = Result("DSTAT")
-        Assert.Equal(5.0, CDbl(ValueBeside(res, "Mean")))
-        Assert.Equal(8.0, CDbl(ValueBeside(res, "Count")))
+        Assert.Equal(5.0, Beside("DSTAT", "Mean"))
+        Assert.Equal(2.1381, Beside("DSTAT", "Std Dev"))
+        Assert.Equal(4.5, Beside("DSTAT", "Median"))
+    End Sub
+
+    <Fact>
+    Public Sub OneSampleZ()
+        Data()
+        Submit("1-Sample Z", "txtc1=A   - Weight", "txtp1=4", "txtp3=2")
+        Assert.Equal(1.4142, Beside("1Z", "Z"))
+        Assert.Equal(0.1573, Beside("1Z", "P Value"))
+    End Sub
+
+    <Fact>
+    Public Sub OneSampleTAndCallLastDialogSetting()
+        Data()
+        Submit("1-Sample T", "txtc1=A   - Weight", "txtp1=4", "cb1=Greater than")
+        Assert.Equal(1.3229, Beside("1T", "T"))
+        Assert.Equal(0.1137, Beside("1T", "P Value"), 3)
+        Assert.Equal("1-Sample T", GetSetting("ALDERIO", "LAST", "TOOL", ""))
+    End Sub
+
+    <Fact>
+    Public Sub TwoSampleT()
+        Data()
+        Submit("2-Sample T", "txtc1=A   - Weight", "txtc2=C   - Y2")
+        Assert.Equal(-1.3691, Beside("2T", "T"), 3)
+        Assert.Equal(12.0, Beside("2T", "DoF"))
+    End Sub
+
+    <Fact>
+    Public Sub TwoSampleTWithSubscripts()
+        Data()
+        App.ActiveSheet.Range("G1").Value = "Two"
+        For r As Integer = 2 To 9 : App.ActiveSheet.Cells(r, 7).Value = If(r < 6, "p", "q") : Next
+        Submit("2-Sample T", "tab1=1", "txtc3=A   - Weight", "txtc4=G   - Two", "ck1=true")
+        ' 2, 4, 4, 4 against 5, 5, 7, 9, pooled sd 1.5275: t = -3 / (1.5275 * 0.7071) = -2.7775
+        Assert.Equal(-2.7775, Beside("2T", "T"), 3)
+        Assert.Equal(6.0, Beside("2T", "DoF"))
+    End Sub
+
+    <Fact>
+    Public Sub PairedT()
+        Data()
+        Submit("Paired T", "txtc1=A   - Weight", "txtc2=C   - Y2")
+        Assert.Equal(-4.7819, Beside("PT", "T"), 3)
+    End Sub
+
+    <Fact>
+    Public Sub OneProportion()
+        Data()
+        Submit("1 Proportion", "txtp1=50", "txtp2=30")
+        Assert.Equal(0.6, Beside("1P", "Sample p"))
+        Assert.Equal(1.4142, Beside("1P", "Z"))
+    End Sub
+
+    <Fact>
+    Public Sub TwoProportions()
+        Data()
+        Submit("2 Proportions", "txtp1=50", "txtp2=30", "txtp3=60", "txtp4=24")
+        Assert.Equal(0.2, Beside("2P", "Est for p1-p2"))
+        Assert.Equal(2.132, Beside("2P", "Z"), 3)
+    End Sub
+
+    <Fact>
+    Public Sub ChiSquareContingencyTable()
+        NewColumns({"Men", "Women"}, New Double() {20, 30}, New Double() {30, 20})
+        Submit("Chi-Square and Contingency Tables", "txtcm1=A   - Men, B   - Women")
+        ' Expected 25 in each cell: chi-square 4 * 25 / 25 = 4.
+        Assert.Equal(4.0, Beside("CHI2", "Chi-Square"))
+    End Sub
+
+    <Fact>
+    Public Sub ChiSquareGoodnessOfFit()
+        Data()
+        Submit("Chi-Square Goodness-of-Fit Test", "txtc1=B   - Group", "txtc2=D   - Cnt")
+        Assert.Equal(4.0, Beside("GOF", "Chi-Sq", 1, True))
+        Assert.Equal(0.1353, Beside("GOF", "P Value", 1, True))
+    End Sub
+
+    <Fact>
+    Public Sub Correlation()
+        Data()
+        Submit("Correlation", "txtcm1=A   - Weight, C   - Y2")
+        Assert.Equal(0.9625, Beside("Correlation", "Weight"))
+    End Sub
+
+    <Fact>
+    Public Sub Covariance()
+        Data()
+        Submit("Covariance", "txtcm1=A   - Weight, C   - Y2")
+        Assert.Equal(4.5714, Beside("Covariance", "Weight", 1, True))
+        Assert.Equal(6.0, Beside("Covariance", "Y2", 1, True))
+    End Sub
+
+    <Fact>
+    Public Sub OneWayANOVA()
+        Data()
+        Submit("One-Way ANOVA", "txtc1=A   - Weight", "txtc2=B   - Group")
+        Assert.Equal(12.5, Beside("1ANOVA", "Factor", 4))
+    End Sub
+
+    <Fact>
+    Public Sub OneWayANOVAFromSeparateColumns()
+        NewColumns({"a", "b", "c"}, New Double() {2, 4, 4}, New Double() {4, 5, 5}, New Double() {7, 9})
+        Submit("One-Way ANOVA", "tab1=1", "txtcm1=A   - a, B   - b, C   - c")
+        Assert.Equal(12.5, Beside("1ANOVA", "Factor", 4))
+    End Sub
+
+    <Fact>
+    Public Sub TwoWayANOVA()
+        NewSheet({"Y", "A", "B"}, New Object() {1, "x", "p"}, New Object() {2, "x", "p"}, New Object() {3, "x", "q"}, New Object() {4, "x", "q"},
+                 New Object() {5, "y", "p"}, New Object() {6, "y", "p"}, New Object() {9, "y", "q"}, New Object() {10, "y", "q"})
+        Submit("Two-Way ANOVA", "txtc1=A   - Y", "txtc2=B   - A", "txtc3=C   - B")
+        ' Cell means 1.5, 3.5, 5.5, 9.5: SS(A) 50, SS(B) 18, interaction 2, error 2 on 4 DoF.
+        Assert.Equal(50.0, Beside("2ANOVA", "A", 2))
+        Assert.Equal(18.0, Beside("2ANOVA", "B", 2))
+        Assert.Equal(2.0, Beside("2ANOVA", "Interactions", 2))
+        Assert.Equal(100.0, Beside("2ANOVA", "A", 4))
+    End Sub
+
+    <Fact>
+    Public Sub FullyNestedANOVA()
+        Data()
+        Submit("Fully Nested ANOVA", "txtc1=A   - Weight", "txtcm1=B   - Group, E   - B")
+        Assert.Equal(26.6667, Beside("FNANOVA", "Group", 2))
+        Assert.Equal(2.5, Beside("FNANOVA", "Error", 2))
+    End Sub
+
+    <Fact>
+    Public Sub GeneralLinearModel()
+        Data()
+        Submit("General Linear Model", "txtc1=A   - Weight", "txtc2=B   - Group", "txtc3=C   - Y2", "cb3=Cov", "txtcm1=Group, Y2")
+        Assert.Equal(26.6667, Beside("GLM", "Group", 2))
+        Assert.Equal(1.098, Beside("GLM", "Error", 2))
+    End Sub
+
+    <Fact>
+    Public Sub AnalysisOfMeans()
+        Data()
+        Submit("Analysis of Means", "txtc1=A   - Weight", "txtc2=B   - Group")
+        ' The chart's table: each level's mean, and the centre line at the grand mean.
+        Assert.Equal(3.3333, Beside("ANOM", "a"), 3)
+        Assert.Equal(5.0, Beside("ANOM", "CDL", 1, True))
+    End Sub
+
+    <Fact>
+    Public Sub TestOfEqualVariances()
+        Data()
+        Submit("Test of Equal Variances", "txtc1=A   - Weight", "txtc2=B   - Group")
+        Assert.Equal(1.3333, Beside("TEV", "a", 2))
+        Assert.Equal(0.4062, Beside("TEV", "Levene's Test", 2, True))
+    End Sub
+
+    <Fact>
+    Public Sub RegressionSinglePredictor()
+        Data()
+        Submit("Regression (Single Predictor)", "txtc1=C   - Y2", "txtc2=A   - Weight")
+        Assert.Equal(1.3125, Beside("RegressionS", "Weight"))
+        Assert.Equal(75.6, Beside("RegressionS", "Regression", 4))
+    End Sub
+
+    <Fact>
+    Public Sub RegressionMultiplePredictors()
+        Data()
+        Submit("Regression (Multiple Predictors)", "txtc1=C   - Y2", "txtcm1=A   - Weight, D   - Cnt")
+        Assert.Equal(0.94, Beside("Regression", "R-Sq"))
+        Assert.Equal(-0.0518, Beside("Regression", "Cnt"))
+    End Sub
+
+    <Fact>
+    Public Sub BinaryLogisticRegression()
+        Data()
+        Submit("Binary Logistic Regression", "txtc1=F   - Pass", "cb1=yes", "txtc2=A   - Weight", "cb2=Cov", "txtcm1=Weight")
+        ' Maximum likelihood by Newton-Raphson on the same data: -0.13253 and log L -5.22628.
+        Assert.Equal(-0.1325, Beside("Binary", "Weight"))
+        Assert.Equal(-5.2263, Beside("Binary", "Log-Likelihood"))
+    End Sub
+
+    <Fact>
+    Public Sub OrdinalLogisticRegression()
+        Data()
+        Submit("Ordinal Logistic Regression", "txtc1=B   - Group", "txtc2=A   - Weight", "cb2=Cov", "txtcm1=Weight")
+        Assert.True(Beside("Ordinal", "Weight") < 0)
+        Assert.True(Beside("Ordinal", "Log-Likelihood") < 0)
+    End Sub
+
+    <Fact>
+    Public Sub NominalLogisticRegression()
+        Data()
+        Submit("Nominal Logistic Regression", "txtc1=B   - Group", "cb1=a", "txtc2=A   - Weight", "cb2=Cov", "txtcm1=Weight")
+        Assert.Equal("b/a", CStr(Result("Nominal").Range("A4").Value))
+        Assert.True(Beside("Nominal", "Log-Likelihood") < 0)
+    End Sub
+
+    <Fact>
+    Public Sub OneSampleSign()
+        Data()
+        Submit("1-Sample Sign", "txtc1=A   - Weight", "txtp1=4")
+        ' One below 4, three equal, four above: P = 2 * P(X <= 1 | 5, 0.5) = 0.375.
+        Assert.Equal(0.375, Beside("1S", "P Value"))
+    End Sub
+
+    <Fact>
+    Public Sub OneSampleWilcoxon()
+        Data()
+        Submit("1-Sample Wilcoxon", "txtc1=A   - Weight", "txtp1=4")
+        Assert.Equal(12.0, Beside("1W", "W Statistics"))
+    End Sub
+
+    <Fact>
+    Public Sub TwoSampleMannWhitney()
+        Data()
+        Submit("2-Sample Mann-Whitney", "txtc1=A   - Weight", "txtc2=C   - Y2")
+        Assert.Equal(56.5, Beside("MW", "W"))
+    End Sub
+
+    <Fact>
+    Public Sub KruskalWallis()
+        Data()
+        Submit("Kruskal-Wallis", "txtc1=A   - Weight", "txtc2=B   - Group")
+        Assert.Equal(5.3611, Beside("KW", "Not Adjusted"))
+    End Sub
+
+    <Fact>
+    Public Sub MoodsMedianTest()
+        Data()
+        Submit("Mood's Median Test", "txtc1=A   - Weight", "txtc2=B   - Group")
+        ' Counts at or below / above the median 4.5: a 3/0, b 1/2, c 0/2.
+        Assert.Equal(5.3333, Beside("Moods", "Chi-Square", 1, True))
+    End Sub
+
+    <Fact>
+    Public Sub Friedman()
+        NewSheet({"Y", "T", "Blk"}, New Object() {1, "a", 1}, New Object() {2, "b", 1}, New Object() {3, "c", 1},
+                 New Object() {2, "a", 2}, New Object() {3, "b", 2}, New Object() {1, "c", 2},
+                 New Object() {1, "a", 3}, New Object() {3, "b", 3}, New Object() {2, "c", 3},
+                 New Object() {1, "a", 4}, New Object() {2, "b", 4}, New Object() {3, "c", 4})
+        Submit("Friedman", "txtc1=A   - Y", "txtc2=B   - T", "txtc3=C   - Blk")
+        ' Rank sums 5, 10, 9: S = 12 / 48 * 206 - 48 = 3.5.
+        Assert.Equal(3.5, Beside("Friedman", "S", 1, True))
+    End Sub
+
+    <Fact>
+    Public Sub PowerAndSampleSize()
+        Data()
+        Submit("Power and Sample Size", "cb1=1-Sample Z", "txtp1=10", "txtp2=1", "txtp4=2")
+        Assert.Equal(0.3524, Beside("PASS", "Power", 1, True), 3)
+    End Sub
+
+    <Fact>
+    Public Sub NormalityTest()
+        Data()
+        Submit("Normality Test", "txtc1=A   - Weight")
+        Assert.Equal(0.4563, Beside("Normality", "AD"))
+    End Sub
+
+    <Fact>
+    Public Sub GenerateRandomData()
+        Dim ws As Excel.Worksheet = NewColumns({"x"}, New Double() {1})
+        Submit("Generate Random Data", "cb1=Integer", "txtp1=50", "cb2=C", "txtp2=3", "txtp3=6")
+        Assert.Empty(Messages)
+        Assert.Equal("Integer", ws.Range("C1").Value)
+        For r As Integer = 2 To 51
+            Assert.InRange(CDbl(ws.Cells(r, 3).Value), 3.0, 6.0)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SampleDataColumn()
+        Dim ws As Excel.Worksheet = NewColumns({"x"}, New Double() {1, 2, 3, 4, 5, 6})
+        Submit("Sample Data Column", "txtc1=A   - x", "txtp1=4")
+        Assert.Equal("x(4)", ws.Range("B1").Value)
+        Dim picked = Enumerable.Range(2, 4).Select(Function(r) CDbl(ws.Cells(r, 2).Value)).ToList()
+        Assert.Equal(4, picked.Distinct().Count())
+        Assert.All(picked, Sub(v) Assert.InRange(v, 1.0, 6.0))
+    End Sub
+
+    <Fact>
+    Public Sub StackAndUnstackColumns()
+        NewColumns({"a", "b"}, New Double() {1, 2}, New Double() {3})
+        Submit("Stack columns", "txtcm1=A   - a, B   - b")
+        Dim st As Excel.Worksheet = App.ActiveSheet
+        Assert.Equal(3.0, CDbl(st.Range("A4").Value))
+        Assert.Equal("b", st.Range("B4").Value)
+        Submit("Unstack columns", "txtc1=A   - " & CStr(st.Range("A1").Value), "txtc2=B   - Subscript")
+        Dim un As Excel.Worksheet = App.ActiveSheet
+        Assert.Equal(2.0, CDbl(un.Range("A3").Value))
+        Assert.Equal(3.0, CDbl(un.Range("B2").Value))
+    End Sub
+
+    <Fact>
+    Public Sub SettingSavesTheDecimalPlaces()
+        Data()
+        Submit("Setting", "txtp1=2")
+        Submit("Descriptive Statistics", "txtc1=A   - Weight")
+        Submit("Setting", "txtp1=4")
+        Assert.Equal(2.14, Beside("DSTAT", "Std Dev"))
+    End Sub
+
+    <Fact>
+    Public Sub RegisterRefusesAnInvalidKeyAndStaysOpen()
+        Dim f As Form = Submit("Register", "txtp1=ABCDE-12345-12345-12345-12345-12345", "txtp2=Ann", "txtp4=a@b.c")
+        Assert.Equal({"Invalid license key"}, Messages)
+        Assert.True(f.Visible)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsTheTrial()
+        Dim f As Form = Open("About")
+        Assert.Equal("License: Trial", f.Controls.Find("lbl1", True)(0).Text)
+        f.Close()
     End Sub
 
     <Fact>
     Public Sub AnEmptyCompulsoryColumnIsRefusedAndTheDialogStaysOpen()
-        NewColumns({"Weight"}, New Double() {2, 4, 4})
+        Data()
         Dim f As Form = Submit("Descriptive Statistics")
         Assert.Equal({"Select data column for 'Variable'"}, Messages)
         Assert.True(f.Visible)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ANonNumericParameterIsRefused()
+        Data()
+        Dim f As Form = Submit("1-Sample T", "txtc1=A   - Weight", "txtp1=abc")
+        Assert.Equal({"'Test Mean' must be Numeric"}, Messages)
+        Assert.True(f.Visible)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ATextColumnWhereNumbersAreNeededIsRefused()
+        Data()
+        Dim f As Form = Submit("1-Sample T", "txtc1=B   - Group", "txtp1=4")
+        Assert.Equal({"'Variable' must be Numeric"}, Messages)
         f.Close()
     End Sub
 
