@@ -420,4 +420,25 @@ Public Class DialogStatisticsTests
         f.Close()
     End Sub
 
+    <Fact>
+    Public Sub PickedColumnsFillAMultiColumnBoxAndBackspaceDropsTheTouchedOne()
+        Data()
+        Dim f As Form = Open("Correlation")
+        Dim lb As ListBox = CType(f.Controls.Find("lbCol", True)(0), ListBox)
+        Dim box As TextBox = CType(f.Controls.Find("txtcm1", True)(0), TextBox)
+        Raise(box, "OnEnter", EventArgs.Empty)
+        lb.SelectedIndex = 0 : Raise(lb, "OnDoubleClick", EventArgs.Empty)
+        lb.SelectedIndex = 2 : Raise(lb, "OnDoubleClick", EventArgs.Empty)
+        Assert.Equal("A   - Weight, C   - Y2", box.Text)
+        box.Text = box.Text.Substring(0, box.Text.Length - 1)
+        Raise(box, "OnKeyUp", New KeyEventArgs(Keys.Back))
+        Assert.Equal("A   - Weight", box.Text)
+        f.Close()
+    End Sub
+
+    ''' <summary>Raises a control's event as Windows Forms does for the user's action.</summary>
+    Private Sub Raise(ByVal c As Control, ByVal method As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
+    End Sub
+
 End Class
