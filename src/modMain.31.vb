@@ -1,6 +1,11 @@
 Imports Microsoft.Office.Interop
 
 Partial Module modMain
+    ' The slots of Pack (and so the columns of the Data sheet) of the three sets indexed by name,
+    ' between Marketing in slot 9 and Temperature in slot 13.
+    Private Const CONST_PROCESS As Integer = 10
+    Private Const CONST_THICKNESS As Integer = 11
+    Private Const CONST_ORGANISM As Integer = 12
     ''' <summary>
     ''' Builds every sample data set as one pipe-delimited string, then writes each set down its own
     ''' column of a new "Data" sheet. Set r goes to column r, its first field is the header in row

@@ -5,6 +5,9 @@ Partial Module modMain
 
 #Region " DV Worksheet "
 
+    ' The format type the templates pass to DV for a heading: Arial 8, colour index 1 and bold.
+    Private Const cHead2 As Integer = 2
+
 #End Region
 
 #Region " Fishbone_M "
