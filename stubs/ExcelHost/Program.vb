@@ -174,9 +174,9 @@ Imports Excel = Microsoft.Office.Interop.Excel
         Private Sub WriteSheet(ws As Excel.Worksheet, outDir As String)
             Dim used As Excel.Range = ws.UsedRange
             Dim lines As New List(Of String)
-            For r As Integer = 1 To used.Rows.Count
+            For r As Integer = 1 To used.Row + used.Rows.Count - 1
                 Dim cells As New List(Of String)
-                For c As Integer = 1 To used.Columns.Count
+                For c As Integer = 1 To used.Column + used.Columns.Count - 1
                     cells.Add(Quote(ws.Cells(r, c).Value))
                 Next
                 lines.Add(String.Join(",", cells))
