@@ -42,12 +42,15 @@ Public Class TemplateTests
     End Sub
 
     <Fact>
-    Public Sub SigmaCalculatorGivesTheSigmaLevelOfADefectRate()
+    Public Sub SigmaCalculatorAdvancedUsesThePrefilledShift()
+        ' 20 defects in 100 units of 10 opportunities: DPU 0.2, DPMO 20000, sigma NORMSINV(0.98) + 1.5.
         Dim ws As Excel.Worksheet = Click("Sigma Calculator")
-        ws.Cells(6, 4).Value = 1000
-        ws.Cells(7, 4).Value = 5
-        Assert.Equal(5000, CDbl(ws.Cells(12, 4).Value), 6)
-        Assert.Equal(4.0758, CDbl(ws.Cells(13, 4).Value), 4)
+        ws.Cells(20, 4).Value = 100
+        ws.Cells(21, 4).Value = 10
+        ws.Cells(22, 4).Value = 20
+        Assert.Equal(0.2, CDbl(ws.Cells(28, 4).Value), 6)
+        Assert.Equal(20000, CDbl(ws.Cells(29, 4).Value), 6)
+        Assert.Equal(3.5537, CDbl(ws.Cells(30, 4).Value), 4)
     End Sub
 
     <Fact>
