@@ -14,10 +14,70 @@ Public Class ThisAddIn
         Dim nCheck As Integer
         nCheck = CheckColor()
         AddMenuBar(nCheck)
+        AddHandler Application.SheetChange, AddressOf Application_SheetChange
+    End Sub
+
+    ''' <summary>
+    ''' Excel's sheet change event, for the sheets the drawing tools leave to be typed on. On a mind
+    ''' map (also the fishbone and 5 Whys), text typed in the cell below a node adds a child to it,
+    ''' "\text" renames the node and "#" deletes it. On the task Gantt chart an edited task is
+    ''' written through (GCWrite) and the chart refreshed (GCRefresh); a new start date, interval or
+    ''' non-working days in C1:E1 redraws it (ManualChangeAll). Events stay off meanwhile, since
+    ''' these routines write cells themselves.
+    ''' </summary>
+    Private Sub Application_SheetChange(ByVal Sh As Object, ByVal Target As Microsoft.Office.Interop.Excel.Range)
+        Dim oWS As Microsoft.Office.Interop.Excel.Worksheet = Sh
+        Dim sText As String
+        Dim i As Integer
+        Dim NonWD As String
+        Dim Interval As String
+
+        If Target.Count <> 1 Then Exit Sub
+        sText = CStr(Target.Value)
+        If Left(oWS.Name, 8) = "MindMap(" Then
+            If sText = "" Then Exit Sub
+            ' Column B holds each node's "row|column", so only the cell below a node is taken.
+            i = 1
+            Do While CStr(oWS.Cells(i, 2).Value) <> ""
+                If oWS.Cells(i, 2).Value = Target.Row - 1 & "|" & Target.Column Then
+                    Application.EnableEvents = False
+                    If Left(sText, 1) = "#" Then
+                        DeleteMM(oWS, Target.Row, Target.Column)
+                    ElseIf Left(sText, 1) = "\" Then
+                        ChangeMM(oWS, Target.Row, Target.Column, Mid(sText, 2))
+                    Else
+                        AddMM(oWS, Target.Row, Target.Column, sText)
+                    End If
+                    Application.EnableEvents = True
+                    Exit Do
+                End If
+                i = i + 1
+            Loop
+        ElseIf Left(oWS.Name, 6) = "Gantt(" And CStr(oWS.Cells(1, 1).Value) = "Gantt Chart" Then
+            ' E1 names the non-working days, passed on as Monday-based weekday digits.
+            Select Case UCase(CStr(oWS.Cells(1, 5).Value))
+                Case "SUN ONLY"
+                    NonWD = "7"
+                Case "SAT & SUN"
+                    NonWD = "67"
+                Case Else
+                    NonWD = "0"
+            End Select
+            Interval = UCase(CStr(oWS.Cells(1, 4).Value))
+            Application.EnableEvents = False
+            If Target.Row = 1 And Target.Column >= 3 And Target.Column <= 5 Then
+                ManualChangeAll(oWS, NonWD, Interval, oWS.Cells(1, 3).Value)
+            ElseIf Target.Row >= 4 Then
+                GCWrite(oWS, Target.Row, Target.Column, NonWD, Interval, oWS.Cells(1, 3).Value)
+                GCRefresh(oWS, NonWD, Interval, oWS.Cells(1, 3).Value)
+            End If
+            Application.EnableEvents = True
+        End If
     End Sub
 
     Private Sub ThisAddIn_Shutdown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shutdown
         RemoveMenubar()
+        RemoveHandler Application.SheetChange, AddressOf Application_SheetChange
     End Sub
 
 End Class

@@ -10,8 +10,27 @@ Namespace Microsoft.Office.Core
 
         Public Sub New()
             mList.Add(New CommandBar("Worksheet Menu Bar"))
-            mList.Add(New CommandBar("Drawing"))
+            mList.Add(NewDrawingBar())
         End Sub
+
+        ''' <summary>The Drawing bar with the built-in buttons the add-in executes: the straight,
+        ''' elbow and curved connector tools (one of them on at a time) and Snap to Grid.</summary>
+        Private Shared Function NewDrawingBar() As CommandBar
+            Dim bar As New CommandBar("Drawing")
+            Dim tools As New List(Of CommandBarButton)
+            Dim captions() As String = {"Straight Connector", "Elbow Connector", "Curved Connector"}
+            Dim ids() As Integer = {2640, 2642, 2644}
+            For i As Integer = 0 To 2
+                Dim b As CommandBarButton = CType(bar.Controls.Add(Id:=ids(i)), CommandBarButton)
+                b.Caption = captions(i)
+                b.ToolGroup = tools
+                tools.Add(b)
+            Next
+            Dim snap As CommandBarButton = CType(bar.Controls.Add(Id:=549), CommandBarButton)
+            snap.Caption = "Snap to Grid"
+            snap.IsToggle = True
+            Return bar
+        End Function
 
         Public ReadOnly Property ActiveMenuBar As CommandBar
             Get
@@ -162,11 +181,25 @@ Namespace Microsoft.Office.Core
         Public Property FaceId As Integer
         Public Property State As MsoButtonState = MsoButtonState.msoButtonUp
 
+        ''' <summary>Built-in tools that exclude each other (the connector tools), or Nothing.</summary>
+        Friend ToolGroup As List(Of CommandBarButton)
+        ''' <summary>A built-in on/off button (Snap to Grid).</summary>
+        Friend IsToggle As Boolean
+
         Public Event Click As _CommandBarButtonEvents_ClickEventHandler
 
-        ''' <summary>As a user's click: raises Click with this button.</summary>
+        ''' <summary>As a user's click: a built-in tool goes down (the others of its group up), a
+        ''' built-in toggle flips; then Click is raised with this button.</summary>
         Public Overrides Sub Execute()
             Dim cancel As Boolean = False
+            If ToolGroup IsNot Nothing Then
+                For Each b As CommandBarButton In ToolGroup
+                    b.State = MsoButtonState.msoButtonUp
+                Next
+                State = MsoButtonState.msoButtonDown
+            ElseIf IsToggle Then
+                State = If(State = MsoButtonState.msoButtonUp, MsoButtonState.msoButtonDown, MsoButtonState.msoButtonUp)
+            End If
             RaiseEvent Click(Me, cancel)
         End Sub
     End Class
@@ -250,8 +283,11 @@ Namespace Microsoft.Office.Core
     End Enum
     Public Enum MsoAutoShapeType
         msoShapeRectangle = 1
+        msoShapeIsoscelesTriangle = 7
+        msoShapeOval = 9
         msoShapeArc = 25
         msoShapeRightArrow = 33
+        msoShapeExplosion1 = 89
         msoShape16pointStar = 94
         msoShapeFlowchartProcess = 61
         msoShapeFlowchartAlternateProcess = 62

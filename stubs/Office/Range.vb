@@ -275,6 +275,7 @@ Namespace Microsoft.Office.Interop.Excel
                         Next
                     Next
                 End If
+                Sheet.Application.RaiseSheetChange(Sheet, Me)
             End Set
         End Property
 

@@ -1,0 +1,122 @@
+Imports Microsoft.Office.Core
+Imports Excel = Microsoft.Office.Interop.Excel
+
+Public Class DrawingTests
+
+    Private Shared Sub ClickToolbar(ByVal bar As MelriMex.ucToolbar, ByVal index As Integer)
+        bar.Controls.OfType(Of System.Windows.Forms.Button).First(Function(b) CInt(b.Tag) = index).PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub NewMapWritesItsSettings()
+        NewSheet({"x"})
+        MenuButton("New Map").Execute()
+        Dim ws As Excel.Worksheet = App.ActiveSheet
+        Assert.StartsWith("Map(", ws.Name)
+        Assert.Equal("On", ws.Range("I1").Value)
+        Assert.Equal("4", ws.Range("I2").Value)
+        Assert.Equal("6", ws.Range("I3").Value)
+    End Sub
+
+    <Fact>
+    Public Sub ToolbarButtonDrawsAtTheActiveCellAndColourButtonRecolours()
+        Dim ws As Excel.Worksheet = NewSheet({"x"})
+        MenuButton("Toolbar").Execute()
+        Dim pane As Microsoft.Office.Tools.CustomTaskPane = AddIn.CustomTaskPanes(AddIn.CustomTaskPanes.Count - 1)
+        Dim bar As MelriMex.ucToolbar = pane.Control
+        Assert.True(pane.Visible)
+        Assert.Equal(66, bar.Controls.OfType(Of System.Windows.Forms.Button).Count())
+        ws.Range("C5").Select()
+        ClickToolbar(bar, 0)
+        Dim s As Excel.Shape = ws.Shapes(1)
+        Dim stepwidth As Single = ws.Cells(1, 1).Width
+        Assert.Equal(MsoAutoShapeType.msoShapeFlowchartProcess, s.AutoShapeType)
+        Assert.Equal(CSng(ws.Range("C5").Left), s.Left)
+        Assert.Equal(CSng(ws.Range("C5").Top), s.Top)
+        Assert.Equal(stepwidth * 6, s.Width)
+        Assert.Equal(stepwidth * 4, s.Height)
+        Assert.Equal(RGB(255, 255, 255), s.Fill.ForeColor.RGB)
+        s.Select()
+        ClickToolbar(bar, 55)
+        Assert.Equal(RGB(153, 204, 255), s.Fill.ForeColor.RGB)
+    End Sub
+
+    <Fact>
+    Public Sub ToolbarValueStreamButtonDrawsItsSymbol()
+        Dim ws As Excel.Worksheet = NewSheet({"x"})
+        MenuButton("Toolbar").Execute()
+        Dim bar As MelriMex.ucToolbar = AddIn.CustomTaskPanes(AddIn.CustomTaskPanes.Count - 1).Control
+        ws.Range("B2").Select()
+        ClickToolbar(bar, 51)
+        Dim s As Excel.Shape = ws.Shapes(1)
+        Assert.Equal(MsoAutoShapeType.msoShapeExplosion1, s.AutoShapeType)
+        Assert.Equal(CSng(ws.Range("B2").Left), s.Left)
+    End Sub
+
+    <Fact>
+    Public Sub MindMapTextBelowANodeAddsAChild()
+        NewSheet({"x"})
+        MenuButton("Mind Mapping").Execute()
+        Dim ws As Excel.Worksheet = App.ActiveSheet
+        ws.Cells(11, 4).Value = "Idea"
+        Assert.Equal("#101#Idea", ws.Cells(2, 1).Value)
+        Assert.Equal("Title", ws.Cells(10, 4).Value)
+        Assert.Equal("Idea", ws.Cells(10, 5).Value)
+        Assert.Null(ws.Cells(11, 4).Value)
+    End Sub
+
+    <Fact>
+    Public Sub FishboneDrawsSixBonesOnTheProblem()
+        NewSheet({"x"})
+        MenuButton("Fishbone").Execute()
+        Dim ws As Excel.Worksheet = App.ActiveSheet
+        Dim bones() As String = {"Measurement", "Material", "Method", "Machine", "Manpower", "Environment"}
+        Assert.Equal("Problem", ws.Cells(17, 4).Value)
+        For i As Integer = 0 To 5
+            Assert.Equal(bones(i), ws.Cells(10 + 3 * i, 5).Value)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub FishboneHashBelowABoneDeletesIt()
+        NewSheet({"x"})
+        MenuButton("Fishbone").Execute()
+        Dim ws As Excel.Worksheet = App.ActiveSheet
+        ws.Cells(11, 5).Value = "#"
+        Assert.Equal("Material", ws.Cells(10, 5).Value)
+        Assert.Equal("#102#Material", ws.Cells(2, 1).Value)
+        Assert.Equal(6, ws.Range("A1", ws.Range("A1").End(Excel.XlDirection.xlDown)).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub FiveWhysRenamesTheTitleAndHeadsTheWhys()
+        NewSheet({"x"})
+        MenuButton("5 Whys").Execute()
+        Dim ws As Excel.Worksheet = App.ActiveSheet
+        Assert.Equal("#1#Problem", ws.Cells(1, 1).Value)
+        Assert.Equal("Problem", ws.Cells(10, 4).Value)
+        For i As Integer = 1 To 5
+            Assert.Equal("Why " & i, ws.Cells(5, 4 + i).Value)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub GanttChartLaysOutTheTaskAndItsBars()
+        NewSheet({"x"})
+        MenuButton("Gantt Chart").Execute()
+        Dim ws As Excel.Worksheet = App.ActiveSheet
+        Assert.StartsWith("Gantt(", ws.Name)
+        Assert.Equal("Task 1", ws.Cells(2, 2).Value)
+        Assert.Equal(Today, ws.Cells(2, 3).Value)
+        Assert.Equal(1, CInt(ws.Cells(2, 4).Value))
+        Dim co As Excel.ChartObject = ws.ChartObjects(1)
+        Dim names() As String = {"Start", "GC", "GR", "M", "SC", "SR"}
+        Dim ranges() As String = {"GCStart", "GCGC", "GCGR", "GCM", "GCSC", "GCSR"}
+        For i As Integer = 0 To 5
+            Dim ser As Excel.Series = co.Chart.SeriesCollection(i + 1)
+            Assert.Equal(names(i), ser.Name)
+            Assert.Equal("='" & ws.Name & "'!" & ranges(i), ser.Values)
+        Next
+        Assert.Equal(CSng(ws.Cells(1, 16).Left), CSng(co.Left))
+    End Sub
+End Class
