@@ -441,18 +441,18 @@ Partial Module modMain
 
         stepwidth = nWS.Cells(1, 1).width
 
-        ' The low step of the time line, 6 cell widths long and 2 below the high steps, with its
-        ' time written above it.
-        nShape = nWS.Shapes.BuildFreeform(MsoEditingType.msoEditingAuto, xloc, yloc)
+        ' The low step of the time line: it drops from the high steps' level, one cell width
+        ' down, by 2 cell widths over 6 across, with its time written inside the step.
+        nShape = nWS.Shapes.BuildFreeform(MsoEditingType.msoEditingAuto, xloc, yloc + stepwidth)
         With nShape
-            .AddNodes(MsoSegmentType.msoSegmentLine, MsoEditingType.msoEditingAuto, xloc, yloc + stepwidth * 2)
-            .AddNodes(MsoSegmentType.msoSegmentLine, MsoEditingType.msoEditingAuto, xloc + stepwidth * 6, yloc + stepwidth * 2)
-            .AddNodes(MsoSegmentType.msoSegmentLine, MsoEditingType.msoEditingAuto, xloc + stepwidth * 6, yloc)
+            .AddNodes(MsoSegmentType.msoSegmentLine, MsoEditingType.msoEditingAuto, xloc, yloc + stepwidth * 3)
+            .AddNodes(MsoSegmentType.msoSegmentLine, MsoEditingType.msoEditingAuto, xloc + stepwidth * 6, yloc + stepwidth * 3)
+            .AddNodes(MsoSegmentType.msoSegmentLine, MsoEditingType.msoEditingAuto, xloc + stepwidth * 6, yloc + stepwidth)
             jag2 = .ConvertToShape
         End With
         ColourShape(jag2, colcode)
         jag2.Fill.Visible = False
-        xja = nWS.Shapes.AddTextbox(MsoTextOrientation.msoTextOrientationHorizontal, xloc + stepwidth, yloc + stepwidth, stepwidth * 4, stepwidth)
+        xja = nWS.Shapes.AddTextbox(MsoTextOrientation.msoTextOrientationHorizontal, xloc + stepwidth, yloc + stepwidth * 2, stepwidth * 4, stepwidth)
         ColourShape(xja, 99)
         WriteinShape(xja, des)
         jag2 = Nothing
@@ -470,10 +470,11 @@ Partial Module modMain
 
         stepwidth = nWS.Cells(1, 1).width
 
-        ' The high step of the time line, 6 cell widths long, with its time written above it.
-        linething = nWS.Shapes.AddLine(xloc, yloc, xloc + stepwidth * 6, yloc)
+        ' The high step of the time line, one cell width down and 6 across, with its time written
+        ' above it.
+        linething = nWS.Shapes.AddLine(xloc, yloc + stepwidth, xloc + stepwidth * 6, yloc + stepwidth)
         ColourShape(linething, colcode)
-        xja = nWS.Shapes.AddTextbox(MsoTextOrientation.msoTextOrientationHorizontal, xloc + stepwidth, yloc - stepwidth, stepwidth * 4, stepwidth)
+        xja = nWS.Shapes.AddTextbox(MsoTextOrientation.msoTextOrientationHorizontal, xloc + stepwidth, yloc, stepwidth * 4, stepwidth)
         ColourShape(xja, 99)
         WriteinShape(xja, des)
         linething = Nothing
