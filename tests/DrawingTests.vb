@@ -54,6 +54,18 @@ Public Class DrawingTests
     End Sub
 
     <Fact>
+    Public Sub ToolbarColourWithNoShapeSelectedAsksForOne()
+        Dim ws As Excel.Worksheet = NewSheet({"x"})
+        MenuButton("Toolbar").Execute()
+        Dim bar As MelriMex.ucToolbar = AddIn.CustomTaskPanes(AddIn.CustomTaskPanes.Count - 1).Control
+        ws.Range("B2").Select()
+        Messages.Clear()
+        ClickToolbar(bar, 56)
+        Assert.Contains("Select a valid shape first", Messages)
+        Assert.Equal(0, ws.Shapes.Count)
+    End Sub
+
+    <Fact>
     Public Sub MindMapTextBelowANodeAddsAChild()
         NewSheet({"x"})
         MenuButton("Mind Mapping").Execute()
