@@ -1,6 +1,6 @@
 ''' <summary>
-''' The add-in class that the host loads. Start-up runs the licence check and builds the menu for
-''' its result; shut-down removes the menu.
+''' The add-in class that the host loads. Start-up runs the licence check, builds the menu for
+''' its result and listens to sheet changes; shut-down removes the menu and stops listening.
 ''' </summary>
 Public Class ThisAddIn
     Inherits Microsoft.Office.Tools.AddInBase
@@ -20,10 +20,10 @@ Public Class ThisAddIn
     ''' <summary>
     ''' Excel's sheet change event, for the sheets the drawing tools leave to be typed on. On a mind
     ''' map (also the fishbone and 5 Whys), text typed in the cell below a node adds a child to it,
-    ''' "\text" renames the node and "#" deletes it. On the task Gantt chart an edited task is
-    ''' written through (GCWrite) and the chart refreshed (GCRefresh); a new start date, interval or
-    ''' non-working days in C1:E1 redraws it (ManualChangeAll). Events stay off meanwhile, since
-    ''' these routines write cells themselves.
+    ''' "\text" renames the node and "#" deletes it. On the Gantt chart drawn in cells (PMAGanttNew2,
+    ''' "Gantt Chart" in A1) an edited task is written through (GCWrite) and the chart refreshed
+    ''' (GCRefresh); a new start date, interval or non-working days in C1:E1 redraws it
+    ''' (ManualChangeAll). Events stay off meanwhile, since these routines write cells themselves.
     ''' </summary>
     Private Sub Application_SheetChange(ByVal Sh As Object, ByVal Target As Microsoft.Office.Interop.Excel.Range)
         Dim oWS As Microsoft.Office.Interop.Excel.Worksheet = Sh
