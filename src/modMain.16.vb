@@ -166,7 +166,6 @@ Partial Module modMain
         If strTest = "" Then
             strTest = "3>9>6>14>2>4>15>8"
         End If
-        strTest = "3>9>6>14>2>4>15>8"
         ' The ">"-separated string holds one parameter per test: position 0 for Test1 up to
         ' position 7 for Test8. A test that is not selected leaves its variable as Nothing.
         tLCL1 = Split(strTest, ">")
