@@ -37,7 +37,7 @@ Partial Module modMain
             cls1.GageCrossedOutput(Measurement, Part, Temp, 6, "", "ANOVA", Indep1, Indep2, msg)
             ' This jumps to the same handler as "GoTo 123", because the two labels sit together.
             If msg <> "" Then GoTo L1
-            Process_variation = Indep2(UBound(Indep2), 5)
+            Process_variation = Indep2(UBound(Indep2), 4)
         End If
         cls1.GageLBOutput(Measurement, Part, Reference, Process_variation, Gageinfo, Results, msg)
         If msg <> "" Then GoTo 123
