@@ -325,6 +325,15 @@ Public Class DialogQualityTests
     End Sub
 
     <Fact>
+    Public Sub GageLinearityWithNoProcessVariationTakesTheStudyVariation()
+        GageSheet()
+        Submit("Gage Linearity and Bias Study", "txtc1=A   - Part", "txtc2=E   - Reference", "txtc3=C   - Measurement")
+        ' One-way ANOVA over the parts: part variance (62.424 - 0.00812) / 6 plus repeatability
+        ' 0.00812 gives a total SD of 3.2266, study variation 6 x SD = 19.3594.
+        Assert.Equal(0.02 * 19.3594, ValueBeside(Result("GageLB"), "Linearity"), 3)
+    End Sub
+
+    <Fact>
     Public Sub GageRandR()
         GageSheet()
         Submit("Gage R and R", "txtc1=A   - Part", "txtc2=B   - Operator", "txtc3=C   - Measurement")
@@ -342,8 +351,11 @@ Public Class DialogQualityTests
         NewColumns({"Part", "Reference", "Accepted"}, New Double() {1, 2, 3, 4, 5, 6, 7, 8}, _
                    New Double() {-0.05, -0.045, -0.04, -0.035, -0.03, -0.025, -0.02, -0.015}, New Double() {0, 1, 3, 6, 10, 14, 17, 20})
         Submit("Attribute Gage Study", "txtc1=A   - Part", "txtc2=B   - Reference", "txtc3=C   - Accepted", "txtp1=20", "txtp2=-0.02")
+        ' AIAG: z of (a + 0.5) / 20 below a half, (a - 0.5) / 20 above, fitted on the reference:
+        ' z = 3.2193 + 104.5927 x; bias = -0.02 + 3.2193 / 104.5927, repeatability 5.152 / b / 1.08.
         Dim ws As Excel.Worksheet = Result("GageAtt")
-        Assert.InRange(ValueBeside(ws, "Bias"), -0.02, 0.02)
+        Assert.Equal(0.0108, ValueBeside(ws, "Bias"), 4)
+        Assert.Equal(0.0456, ValueBeside(ws, "Repeatability"), 4)
     End Sub
 
     <Fact>
