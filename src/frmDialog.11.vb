@@ -273,7 +273,7 @@ Partial Public Class frmDialog
             AddLabel(lblp8, 11, "Tolerance (sigmas)")
             AddTextbox2(txtp8, 11, "6")
             AddEstimate(7, "Pooled Std Dev|Rbar|Sbar")
-            AddDisplay(7)
+            AddDisplay(7, "Cp & Pp|Z")
             AddButtons(12)
             tab1_TabIndexChanged(tab1, EventArgs.Empty)
 
@@ -292,7 +292,7 @@ Partial Public Class frmDialog
             AddTextbox2(txtp7, 6)
             AddLabel(lblp8, 7, "Tolerance (sigmas)")
             AddTextbox2(txtp8, 7, "6")
-            AddDisplay(5)
+            AddDisplay(5, "Pp|Z & Sigma")
             AddButtons(9)
             tab1_TabIndexChanged(tab1, EventArgs.Empty)
 
@@ -721,12 +721,12 @@ Partial Public Class frmDialog
     End Sub
 
     ''' <summary>
-    ''' The Options tab of the capability analyses: indices as Cp and Pp or as Z, and rates in
-    ''' parts per million or percent.
+    ''' The Options tab of the capability analyses: the indices shown (sList, as the routine names
+    ''' them), and rates in parts per million or percent.
     ''' </summary>
-    Private Sub AddDisplay(ByVal dNum As Single)
+    Private Sub AddDisplay(ByVal dNum As Single, ByVal sList As String)
         AddLabel(lblcb3, dNum, "Display")
-        AddCombo(cb3, dNum, "Cp & Pp|Z")
+        AddCombo(cb3, dNum, sList)
         AddLabel(lblcb4, dNum + 1, "Rates")
         AddCombo(cb4, dNum + 1, "Parts per million|Percent")
     End Sub

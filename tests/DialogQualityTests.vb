@@ -266,11 +266,16 @@ Public Class DialogQualityTests
         Near(6 / (6 * Math.Sqrt(within ^ 2 + between ^ 2)), ValueBeside(ws, "Cp"), 0.002)
     End Sub
 
-    <Fact(Skip:="Weibull fit needs LBFGSMinimize's helpers (issue 5)")>
+    <Fact>
     Public Sub CapabilityWeibull()
         NewColumns({"Weight"}, W)
         Submit("Capability Analysis (Weibull)", Var, "txtp2=7", "txtp3=13")
-        Assert.True(ValueBeside(Result("CapabilityW"), "Pp") > 0)
+        ' Maximum likelihood shape 10.2775, scale 10.4596; Pp = 6 / (x(0.99865) - x(0.00135)),
+        ' Ppk = (median - 7) / (median - x(0.00135)) with the Weibull percentiles.
+        Dim ws As Excel.Worksheet = Result("CapabilityW")
+        Assert.Equal(10.2775, ValueBeside(ws, "Shape"), 3)
+        Assert.Equal(0.8487, ValueBeside(ws, "Pp"), 3)
+        Assert.Equal(0.6734, ValueBeside(ws, "Ppk"), 3)
     End Sub
 
     <Fact>
