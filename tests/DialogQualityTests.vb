@@ -253,6 +253,15 @@ Public Class DialogQualityTests
     End Sub
 
     <Fact>
+    Public Sub CapabilityWithNoSpecificationLimitIsRefusedAndTheDialogStaysOpen()
+        NewColumns({"Weight"}, W)
+        Dim f As Form = Submit("Capability Analysis (Normal)", Var, "txtp1=4")
+        Assert.Equal({"Enter data for 'Lower Spec' or 'Upper Spec'"}, Messages)
+        Assert.True(f.Visible)
+        f.Close()
+    End Sub
+
+    <Fact>
     Public Sub CapabilityBetweenWithin()
         NewColumns({"Weight"}, W)
         Submit("Capability Analysis (Between/Within)", Var, "txtp1=4", "txtp2=7", "txtp3=13", "cb1=Sbar")
