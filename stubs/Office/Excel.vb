@@ -105,6 +105,11 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Sub New(app As Application)
             mApp = app
         End Sub
+        Public ReadOnly Property Selection As Object
+            Get
+                Return mApp.Selection
+            End Get
+        End Property
         Public Property FreezePanes As Boolean
             Get
                 Dim ws As Worksheet = TryCast(mApp.ActiveSheet, Worksheet)
@@ -255,7 +260,8 @@ Namespace Microsoft.Office.Interop.Excel
     Partial Public Class Worksheet
         Private mName As String
         Friend ReadOnly Cells_ As New Dictionary(Of Long, Object)
-        Friend ReadOnly Formats As New Dictionary(Of Long, String)
+        Friend ReadOnly Styles As New List(Of FormatEntry)
+        Friend ReadOnly Validations As New List(Of KeyValuePair(Of Range, Validation))
         Friend ReadOnly ColumnWidths As New Dictionary(Of Integer, Double)
         Friend ReadOnly RowHeights As New Dictionary(Of Integer, Double)
         Friend ReadOnly Merged As New List(Of Range)
@@ -423,6 +429,18 @@ Namespace Microsoft.Office.Interop.Excel
             Return CLng(r) * (MaxColumns + 1) + c
         End Function
 
+        ''' <summary>A format setting of a cell ("Interior.ColorIndex"), or unset when never given.</summary>
+        Friend Function GetFormat(r As Integer, c As Integer, name As String, unset As Object) As Object
+            For i As Integer = Styles.Count - 1 To 0 Step -1
+                Dim e As FormatEntry = Styles(i)
+                If r >= e.R1 AndAlso r <= e.R2 AndAlso c >= e.C1 AndAlso c <= e.C2 Then
+                    If e.Name = name Then Return e.Value
+                    If e.Name = "*" Then Return unset
+                End If
+            Next
+            Return unset
+        End Function
+
         ''' <summary>What the cell shows: its constant, or its formula's result (an error as Excel's CVErr number).</summary>
         Friend Function GetValue(r As Integer, c As Integer) As Object
             Dim v As Object = Result(r, c)
@@ -433,9 +451,19 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>The cell's constant, or its formula computed now (an error as a CellError).</summary>
         Friend Function Result(r As Integer, c As Integer) As Object
             Dim v As Object = Raw(r, c)
-            If TypeOf v Is CellFormula Then Return Formula.Evaluate(Me, CType(v, CellFormula).Text.Substring(1))
+            If TypeOf v Is CellFormula Then
+                Dim f As CellFormula = CType(v, CellFormula)
+                If f.Version <> Changes Then
+                    f.Result = Formula.Evaluate(Me, f.Text.Substring(1), r, c)
+                    f.Version = Changes
+                End If
+                Return f.Result
+            End If
             Return v
         End Function
+
+        ''' <summary>Counts the changes to any cell, so a formula computes again only after one.</summary>
+        Friend Shared Changes As Long = 1
 
         ''' <summary>What the cell holds: a constant, a CellFormula, or Nothing when blank.</summary>
         Friend Function Raw(r As Integer, c As Integer) As Object
@@ -449,21 +477,42 @@ Namespace Microsoft.Office.Interop.Excel
         ''' number (or TRUE/FALSE) becomes that number, unless the cell is formatted as text ("@").</summary>
         Friend Sub Enter(r As Integer, c As Integer, v As Object)
             If TypeOf v Is String Then
-                Dim t As String = CStr(v), d As Double, fmt As String = Nothing
-                Formats.TryGetValue(Key(r, c), fmt)
-                If fmt = "@" Then
+                Dim t As String = CStr(v), d As Double
+                If CStr(GetFormat(r, c, "NumberFormat", "General")) = "@" Then
                 ElseIf t.StartsWith("'") Then
                     v = t.Substring(1)
                 ElseIf t.Length > 1 AndAlso t.StartsWith("=") Then
                     v = New CellFormula(t)
+                    ' A formula put in a table column fills the whole column, as Excel's calculated columns.
+                    For Each lo As ListObject In ListObjects
+                        Dim a As Range = lo.Range
+                        If a IsNot Nothing AndAlso r > a.R1 AndAlso r <= a.R2 AndAlso c >= a.C1 AndAlso c <= a.C2 Then
+                            For i As Integer = a.R1 + 1 To a.R2
+                                If i <> r Then SetValue(i, c, New CellFormula(Formula.Shift(t, i - r)))
+                            Next
+                        End If
+                    Next
                 ElseIf ParseNumber(t, d) Then
                     v = d
+                ElseIf ParseDate(t, v) Then
                 ElseIf String.Equals(t, "TRUE", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(t, "FALSE", StringComparison.OrdinalIgnoreCase) Then
                     v = String.Equals(t, "TRUE", StringComparison.OrdinalIgnoreCase)
                 End If
             End If
             SetValue(r, c, v)
         End Sub
+
+        ''' <summary>A text that Excel reads as a date or time (digits with / - or :, as "15/03/2026",
+        ''' "3/15/2026 10:30:00 AM" or "15 Mar 2026" in the current culture).</summary>
+        Friend Shared Function ParseDate(t As String, ByRef v As Object) As Boolean
+            Dim d As Date
+            If Not t.Any(Function(ch) Char.IsDigit(ch)) OrElse t.IndexOfAny("/-:".ToCharArray()) < 0 AndAlso Not Text.RegularExpressions.Regex.IsMatch(t, "^\s*\d{1,2}\s+[A-Za-z]{3,9}\s+\d{2,4}\s*$") Then Return False
+            If t.Contains(" - ") OrElse Not Date.TryParse(t, Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.AllowWhiteSpaces, d) Then Return False
+            ' A time alone is a fraction of a day, on Excel's day 0.
+            If Not t.Any(Function(ch) Char.IsLetter(ch) OrElse ch = "/"c OrElse ch = "-"c) Then d = Date.FromOADate(d.TimeOfDay.TotalDays)
+            v = d
+            Return True
+        End Function
 
         ''' <summary>A text that Excel reads as a number: digits with sign, point, exponent or a trailing %.</summary>
         Friend Shared Function ParseNumber(t As String, ByRef d As Double) As Boolean
@@ -477,6 +526,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
 
         Friend Sub SetValue(r As Integer, c As Integer, v As Object)
+            Changes += 1
             If v Is Nothing OrElse (TypeOf v Is String AndAlso CStr(v) = "") Then
                 Cells_.Remove(Key(r, c))
             Else

@@ -38,8 +38,10 @@ Namespace Microsoft.Office.Interop.Excel
                 i += 1
             Loop
             Dim row As Integer = 0
-            If i < s.Length Then row = Integer.Parse(s.Substring(i))
-            If col = 0 AndAlso row = 0 Then Throw New System.Runtime.InteropServices.COMException("Method 'Range' of object '_Worksheet' failed")
+            If i < s.Length AndAlso Char.IsDigit(s(i)) AndAlso Not Integer.TryParse(s.Substring(i), row) Then row = Worksheet.MaxRows + 1
+            If (col = 0 AndAlso row = 0) OrElse col > Worksheet.MaxColumns OrElse row > Worksheet.MaxRows OrElse i < s.Length AndAlso Not Char.IsDigit(s(i)) Then
+                Throw New System.Runtime.InteropServices.COMException("Method 'Range' of object '_Worksheet' failed")
+            End If
             If col = 0 Then col = If(first, 1, Worksheet.MaxColumns)
             If row = 0 Then row = If(first, 1, Worksheet.MaxRows)
             Return New Integer() {row, col}
@@ -237,17 +239,11 @@ Namespace Microsoft.Office.Interop.Excel
             Return r >= 1 AndAlso c >= 1 AndAlso r <= Worksheet.MaxRows AndAlso c <= Worksheet.MaxColumns
         End Function
 
-        ''' <summary>One cell: its value. Several: a 1-based 2-D array.</summary>
+        ''' <summary>One cell: its value. Several: a 1-based 2-D array. A number in a cell with a
+        ''' date format comes as a Date, as Excel's Value gives it (Value2 gives the number).</summary>
         Public Property Value As Object
             Get
-                If R1 = R2 AndAlso C1 = C2 Then Return Sheet.GetValue(R1, C1)
-                Dim a(,) As Object = CType(Array.CreateInstance(GetType(Object), New Integer() {R2 - R1 + 1, C2 - C1 + 1}, New Integer() {1, 1}), Object(,))
-                For r As Integer = R1 To R2
-                    For c As Integer = C1 To C2
-                        a(r - R1 + 1, c - C1 + 1) = Sheet.GetValue(r, c)
-                    Next
-                Next
-                Return a
+                Return Values(True)
             End Get
             Set(value As Object)
                 If TypeOf value Is Range Then value = CType(value, Range).Value
@@ -279,9 +275,42 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        Private Function Values(dates As Boolean) As Object
+            If R1 = R2 AndAlso C1 = C2 Then Return CellValue(R1, C1, dates)
+            Dim a(,) As Object = CType(Array.CreateInstance(GetType(Object), New Integer() {R2 - R1 + 1, C2 - C1 + 1}, New Integer() {1, 1}), Object(,))
+            For r As Integer = R1 To R2
+                For c As Integer = C1 To C2
+                    a(r - R1 + 1, c - C1 + 1) = CellValue(r, c, dates)
+                Next
+            Next
+            Return a
+        End Function
+
+        Private Function CellValue(r As Integer, c As Integer, dates As Boolean) As Object
+            Dim v As Object = Sheet.GetValue(r, c)
+            If dates AndAlso TypeOf v Is Double Then
+                If IsDateFormat(CStr(Sheet.GetFormat(r, c, "NumberFormat", "General"))) Then
+                    Try
+                        Return Date.FromOADate(CDbl(v))
+                    Catch ex As ArgumentException
+                    End Try
+                End If
+            ElseIf Not dates AndAlso TypeOf v Is Date Then
+                Return CDate(v).ToOADate()
+            End If
+            Return v
+        End Function
+
+        ''' <summary>A number format that shows a date: d, m or y outside quotes (not "General").</summary>
+        Private Shared Function IsDateFormat(fmt As String) As Boolean
+            If fmt Is Nothing OrElse fmt = "General" Then Return False
+            Dim plain As String = System.Text.RegularExpressions.Regex.Replace(fmt, """[^""]*""|\\.|\[[^\]]*\]", "")
+            Return plain.IndexOfAny("dmyDMY".ToCharArray()) >= 0
+        End Function
+
         Public Property Value2 As Object
             Get
-                Return Value
+                Return Values(False)
             End Get
             Set(value As Object)
                 Me.Value = value
@@ -294,38 +323,34 @@ Namespace Microsoft.Office.Interop.Excel
                 Dim v As Object = Sheet.Result(R1, C1)
                 If v Is Nothing Then Return ""
                 If TypeOf v Is CellError Then Return CType(v, CellError).Name
-                Dim fmt As String = Nothing
-                Sheet.Formats.TryGetValue(Worksheet.Key(R1, C1), fmt)
-                If fmt IsNot Nothing AndAlso fmt <> "General" AndAlso fmt <> "@" AndAlso IsNumeric(v) Then
-                    Try
-                        Return CDbl(v).ToString(fmt.Replace("""", ""))
-                    Catch
-                    End Try
-                End If
+                Dim fmt As String = CStr(NumberFormat)
+                Try
+                    If IsDateFormat(fmt) AndAlso (TypeOf v Is Date OrElse TypeOf v Is Double) Then
+                        Dim d As Date = If(TypeOf v Is Date, CDate(v), Date.FromOADate(CDbl(v)))
+                        If fmt.IndexOfAny("hs".ToCharArray()) < 0 Then fmt = fmt.Replace("m", "M")
+                        Return d.ToString(fmt.Replace("""", ""))
+                    End If
+                    If fmt <> "General" AndAlso fmt <> "@" AndAlso TypeOf v Is Double Then Return CDbl(v).ToString(fmt.Replace("""", ""))
+                Catch ex As FormatException
+                End Try
                 Return Convert.ToString(v, Globalization.CultureInfo.CurrentCulture)
             End Get
         End Property
 
+        ''' <summary>The number format of the first cell; kept on the sheet for the whole block set.</summary>
         Public Property NumberFormat As Object
             Get
-                Dim fmt As String = Nothing
-                If Sheet.Formats.TryGetValue(Worksheet.Key(R1, C1), fmt) Then Return fmt
-                Return "General"
+                Return Sheet.GetFormat(R1, C1, "NumberFormat", "General")
             End Get
             Set(value As Object)
-                If Count > 100000 Then Return
-                For r As Integer = R1 To R2
-                    For c As Integer = C1 To C2
-                        Sheet.Formats(Worksheet.Key(r, c)) = CStr(value)
-                    Next
-                Next
+                Sheet.Styles.Add(New FormatEntry(Me, "NumberFormat", CStr(value)))
             End Set
         End Property
 
         Public Property ColumnWidth As Object
             Get
-                Dim w As Double = 8.43
-                Sheet.ColumnWidths.TryGetValue(C1, w)
+                Dim w As Double
+                If Not Sheet.ColumnWidths.TryGetValue(C1, w) Then w = 8.43
                 Return w
             End Get
             Set(value As Object)
@@ -337,8 +362,8 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public Property RowHeight As Object
             Get
-                Dim h As Double = 15
-                Sheet.RowHeights.TryGetValue(R1, h)
+                Dim h As Double
+                If Not Sheet.RowHeights.TryGetValue(R1, h) Then h = 15
                 Return h
             End Get
             Set(value As Object)
@@ -428,7 +453,7 @@ Namespace Microsoft.Office.Interop.Excel
         Private mFont As Font
         Public ReadOnly Property Font As Font
             Get
-                If mFont Is Nothing Then mFont = New Font()
+                If mFont Is Nothing Then mFont = New Font(Me)
                 Return mFont
             End Get
         End Property
@@ -436,7 +461,7 @@ Namespace Microsoft.Office.Interop.Excel
         Private mInterior As Interior
         Public ReadOnly Property Interior As Interior
             Get
-                If mInterior Is Nothing Then mInterior = New Interior()
+                If mInterior Is Nothing Then mInterior = New Interior(Me)
                 Return mInterior
             End Get
         End Property
@@ -450,11 +475,20 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Private mValidation As Validation
+        ''' <summary>The data validation of these cells, kept on the sheet: the one given to this block,
+        ''' else the last one given to a block holding the first cell, else a new one for this block.</summary>
         Public ReadOnly Property Validation As Validation
             Get
-                If mValidation Is Nothing Then mValidation = New Validation()
-                Return mValidation
+                Dim found As KeyValuePair(Of Range, Validation) = Sheet.Validations.FindLast(
+                    Function(kv) kv.Key.R1 = R1 AndAlso kv.Key.C1 = C1 AndAlso kv.Key.R2 = R2 AndAlso kv.Key.C2 = C2)
+                If found.Value Is Nothing Then
+                    found = Sheet.Validations.FindLast(Function(kv) R1 >= kv.Key.R1 AndAlso R1 <= kv.Key.R2 AndAlso C1 >= kv.Key.C1 AndAlso C1 <= kv.Key.C2)
+                    If found.Value Is Nothing OrElse R1 <> R2 OrElse C1 <> C2 Then
+                        found = New KeyValuePair(Of Range, Validation)(Me, New Validation())
+                        Sheet.Validations.Add(found)
+                    End If
+                End If
+                Return found.Value
             End Get
         End Property
 
@@ -479,6 +513,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
 
         Public Function ClearContents() As Object
+            Worksheet.Changes += 1
             For Each k As Long In Keys()
                 Sheet.Cells_.Remove(k)
             Next
@@ -486,9 +521,10 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
 
         Public Function Clear() As Object
+            Worksheet.Changes += 1
+            Sheet.Styles.Add(New FormatEntry(Me, "*", Nothing))
             For Each k As Long In Keys()
                 Sheet.Cells_.Remove(k)
-                Sheet.Formats.Remove(k)
             Next
             Return True
         End Function
@@ -530,9 +566,16 @@ Namespace Microsoft.Office.Interop.Excel
                     If sign < 0 AndAlso c >= C1 AndAlso c <= C2 Then Continue For
                     If c >= C1 Then c += If(sign < 0, -n, n)
                 End If
-                moved(Worksheet.Key(r, c)) = kv.Value
+                Dim v As Object = kv.Value
+                If TypeOf v Is CellFormula Then
+                    Dim lo As Integer = If(vertical, C1, R1), hi As Integer = If(vertical, C2, R2)
+                    Dim at As Integer = If(vertical, If(sign < 0, R2 + 1, R1), If(sign < 0, C2 + 1, C1))
+                    v = New CellFormula(Global.Microsoft.Office.Interop.Excel.Formula.Moved(CType(v, CellFormula).Text, vertical, lo, hi, at, sign * n))
+                End If
+                moved(Worksheet.Key(r, c)) = v
             Next
             Sheet.Cells_.Clear()
+            Worksheet.Changes += 1
             For Each kv As KeyValuePair(Of Long, Object) In moved
                 Sheet.Cells_(kv.Key) = kv.Value
             Next
@@ -653,27 +696,199 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Shared Copied As Range
     End Class
 
+    ''' <summary>Format settings of a range, kept on its sheet so that another Range object for
+    ''' the same cells reads them back (as Excel keeps a cell's format); a chart's part keeps its own.</summary>
+    Public MustInherit Class FormatSettings
+        Private ReadOnly mOwner As Range
+        Private ReadOnly mPrefix As String
+        Private ReadOnly mLocal As New Dictionary(Of String, Object)
+
+        Friend Sub New(owner As Range, prefix As String)
+            mOwner = owner
+            mPrefix = prefix
+        End Sub
+
+        Friend Function GetSetting(name As String, unset As Object) As Object
+            If mOwner IsNot Nothing Then Return mOwner.Sheet.GetFormat(mOwner.R1, mOwner.C1, mPrefix & name, unset)
+            Dim v As Object = Nothing
+            If mLocal.TryGetValue(name, v) Then Return v
+            Return unset
+        End Function
+
+        Friend Sub SetSetting(name As String, value As Object)
+            If mOwner IsNot Nothing Then
+                mOwner.Sheet.Styles.Add(New FormatEntry(mOwner, mPrefix & name, value))
+            Else
+                mLocal(name) = value
+            End If
+        End Sub
+    End Class
+
+    ''' <summary>One format setting given to a block of cells; the last one covering a cell counts.</summary>
+    Friend Class FormatEntry
+        Friend ReadOnly R1 As Integer, C1 As Integer, R2 As Integer, C2 As Integer
+        Friend ReadOnly Name As String, Value As Object
+        ''' <summary>Name "*" clears every setting of the block (Range.Clear).</summary>
+        Friend Sub New(r As Range, name As String, value As Object)
+            R1 = r.R1 : C1 = r.C1 : R2 = r.R2 : C2 = r.C2
+            Me.Name = name : Me.Value = value
+        End Sub
+    End Class
+
     Partial Public Class Font
-        Public Property Name As Object = "Calibri"
-        Public Property Size As Object = 11
-        Public Property Bold As Object = False
-        Public Property Italic As Object = False
+        Inherits FormatSettings
+        Public Sub New()
+            MyBase.New(Nothing, "Font.")
+        End Sub
+        Friend Sub New(owner As Range)
+            MyBase.New(owner, "Font.")
+        End Sub
+        Public Property Name As Object
+            Get
+                Return GetSetting("Name", "Calibri")
+            End Get
+            Set(value As Object)
+                SetSetting("Name", value)
+            End Set
+        End Property
+        Public Property Size As Object
+            Get
+                Return GetSetting("Size", 11.0)
+            End Get
+            Set(value As Object)
+                SetSetting("Size", value)
+            End Set
+        End Property
+        Public Property Bold As Object
+            Get
+                Return GetSetting("Bold", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Bold", value)
+            End Set
+        End Property
+        Public Property Italic As Object
+            Get
+                Return GetSetting("Italic", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Italic", value)
+            End Set
+        End Property
         Public Property Underline As Object
+            Get
+                Return GetSetting("Underline", XlUnderlineStyle.xlUnderlineStyleNone)
+            End Get
+            Set(value As Object)
+                SetSetting("Underline", value)
+            End Set
+        End Property
         Public Property Strikethrough As Object
+            Get
+                Return GetSetting("Strikethrough", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Strikethrough", value)
+            End Set
+        End Property
         Public Property Superscript As Object
+            Get
+                Return GetSetting("Superscript", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Superscript", value)
+            End Set
+        End Property
         Public Property Subscript As Object
+            Get
+                Return GetSetting("Subscript", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Subscript", value)
+            End Set
+        End Property
         Public Property OutlineFont As Object
+            Get
+                Return GetSetting("OutlineFont", False)
+            End Get
+            Set(value As Object)
+                SetSetting("OutlineFont", value)
+            End Set
+        End Property
         Public Property Shadow As Object
+            Get
+                Return GetSetting("Shadow", False)
+            End Get
+            Set(value As Object)
+                SetSetting("Shadow", value)
+            End Set
+        End Property
         Public Property ColorIndex As Object
+            Get
+                Return GetSetting("ColorIndex", XlColorIndex.xlColorIndexAutomatic)
+            End Get
+            Set(value As Object)
+                SetSetting("ColorIndex", value)
+            End Set
+        End Property
         Public Property Color As Object
+            Get
+                Return GetSetting("Color", 0.0)
+            End Get
+            Set(value As Object)
+                SetSetting("Color", value)
+            End Set
+        End Property
         Public Property FontStyle As Object
+            Get
+                Return GetSetting("FontStyle", "Regular")
+            End Get
+            Set(value As Object)
+                SetSetting("FontStyle", value)
+            End Set
+        End Property
     End Class
 
     Partial Public Class Interior
+        Inherits FormatSettings
+        Public Sub New()
+            MyBase.New(Nothing, "Interior.")
+        End Sub
+        Friend Sub New(owner As Range)
+            MyBase.New(owner, "Interior.")
+        End Sub
         Public Property ColorIndex As Object
+            Get
+                Return GetSetting("ColorIndex", XlColorIndex.xlColorIndexNone)
+            End Get
+            Set(value As Object)
+                SetSetting("ColorIndex", value)
+            End Set
+        End Property
         Public Property Color As Object
+            Get
+                Return GetSetting("Color", 16777215.0)
+            End Get
+            Set(value As Object)
+                SetSetting("Color", value)
+            End Set
+        End Property
         Public Property Pattern As Object
+            Get
+                Return GetSetting("Pattern", XlPattern.xlPatternNone)
+            End Get
+            Set(value As Object)
+                SetSetting("Pattern", value)
+            End Set
+        End Property
         Public Property PatternColorIndex As Object
+            Get
+                Return GetSetting("PatternColorIndex", XlColorIndex.xlColorIndexAutomatic)
+            End Get
+            Set(value As Object)
+                SetSetting("PatternColorIndex", value)
+            End Set
+        End Property
     End Class
 
     Partial Public Class Borders
