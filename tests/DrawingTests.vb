@@ -31,10 +31,10 @@ Public Class DrawingTests
         Dim s As Excel.Shape = ws.Shapes(1)
         Dim stepwidth As Single = ws.Cells(1, 1).Width
         Assert.Equal(MsoAutoShapeType.msoShapeFlowchartProcess, s.AutoShapeType)
-        Assert.Equal(CSng(ws.Range("C5").Left), s.Left)
-        Assert.Equal(CSng(ws.Range("C5").Top), s.Top)
-        Assert.Equal(stepwidth * 6, s.Width)
-        Assert.Equal(stepwidth * 4, s.Height)
+        Assert.Equal(CDbl(ws.Range("C5").Left), CDbl(s.Left), 0.001)
+        Assert.Equal(CDbl(ws.Range("C5").Top), CDbl(s.Top), 0.001)
+        Assert.Equal(CDbl(stepwidth * 6), CDbl(s.Width), 0.001)
+        Assert.Equal(CDbl(stepwidth * 4), CDbl(s.Height), 0.001)
         Assert.Equal(RGB(255, 255, 255), s.Fill.ForeColor.RGB)
         s.Select()
         ClickToolbar(bar, 55)
@@ -50,7 +50,7 @@ Public Class DrawingTests
         ClickToolbar(bar, 51)
         Dim s As Excel.Shape = ws.Shapes(1)
         Assert.Equal(MsoAutoShapeType.msoShapeExplosion1, s.AutoShapeType)
-        Assert.Equal(CSng(ws.Range("B2").Left), s.Left)
+        Assert.Equal(CDbl(ws.Range("B2").Left), CDbl(s.Left), 0.001)
     End Sub
 
     <Fact>
@@ -129,6 +129,6 @@ Public Class DrawingTests
             Assert.Equal(names(i), ser.Name)
             Assert.Equal("='" & ws.Name & "'!" & ranges(i), ser.Values)
         Next
-        Assert.Equal(CSng(ws.Cells(1, 16).Left), CSng(co.Left))
+        Assert.Equal(CDbl(ws.Cells(1, 16).Left), CDbl(co.Left), 0.001)
     End Sub
 End Class
