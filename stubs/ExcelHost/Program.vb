@@ -44,11 +44,25 @@ Imports Excel = Microsoft.Office.Interop.Excel
             Next
             If inputs.Count > 0 Then
                 Dim t As New Timer() With {.Interval = 200}
+                Dim submitted As Boolean = False, answered As Boolean = False
+                ' As a user: fill the dialog and submit; answer each message box (its text goes to
+                ' standard error); a dialog still open after a message (a refused input) is closed.
                 AddHandler t.Tick, Sub()
-                                       For Each f As Form In Application.OpenForms
-                                           If f.Modal Then
-                                               t.Stop()
-                                               FillAndSubmit(f, inputs)
+                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                           If f.GetType().Name.Contains("MessageBox") Then
+                                               Dim text = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                               Console.Error.WriteLine("message: " & If(text IsNot Nothing, CStr(text.GetValue(f)), f.Text))
+                                               f.DialogResult = DialogResult.OK
+                                               f.Close()
+                                               answered = True
+                                               Exit For
+                                           ElseIf f.Modal AndAlso Not submitted Then
+                                               submitted = True
+                                               Dim dialog As Form = f
+                                               f.BeginInvoke(New Action(Sub() FillAndSubmit(dialog, inputs)))
+                                               Exit For
+                                           ElseIf f.Modal AndAlso answered Then
+                                               f.Close()
                                                Exit For
                                            End If
                                        Next
