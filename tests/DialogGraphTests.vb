@@ -11,45 +11,6 @@ Public Class DialogGraphTests
     ' Weibull-like lifetimes (shape 2, scale 100 at the median ranks), every seventh censored "C".
     Private ReadOnly LifeTimes() As Double = {12.96, 22.65, 29.5, 35.22, 40.31, 45, 49.42, 53.64, 57.72, 61.71, 65.63, 69.53, 73.42, 77.32, 81.26, 85.27, 89.36, 93.57, 97.92, 102.46, 107.23, 112.3, 117.74, 123.67, 130.25, 137.74, 146.58, 157.64, 173.08, 202.34}
 
-    ''' <summary>Opens the dialog of a caption on the active sheet, sets name=value inputs (check
-    ''' boxes true/false, combo boxes by item text, tabs by index) and presses Submit (the helper
-    ''' of DialogStatisticsTests, which is private there).</summary>
-    Private Function Submit(ByVal caption As String, ByVal ParamArray inputs() As String) As Form
-        ' The add-in is started (TestHost.App) before the form reads its Application.
-        Dim host As Excel.Application = App
-        Dim f As New MelriMex.frmDialog
-        f.PassformName = caption
-        f.Show()
-        For Each pair As String In inputs
-            Dim k As Integer = pair.IndexOf("="c)
-            Dim c As Control = f.Controls.Find(pair.Substring(0, k), True)(0)
-            Dim value As String = pair.Substring(k + 1)
-            If TypeOf c Is CheckBox Then
-                CType(c, CheckBox).Checked = Boolean.Parse(value)
-            ElseIf TypeOf c Is ComboBox Then
-                CType(c, ComboBox).SelectedIndex = CType(c, ComboBox).FindStringExact(value)
-            ElseIf TypeOf c Is TabControl Then
-                CType(c, TabControl).SelectedIndex = Integer.Parse(value)
-            Else
-                c.Text = value
-            End If
-        Next
-        Messages.Clear()
-        CType(f.Controls.Find("butSubmit", True)(0), Button).PerformClick()
-        Return f
-    End Function
-
-    ''' <summary>The newest result sheet the tool wrote: prefix(n) with the highest n.</summary>
-    Private Function Result(ByVal prefix As String) As Excel.Worksheet
-        Dim best As Excel.Worksheet = Nothing, bestN As Integer = 0
-        For Each ws As Excel.Worksheet In App.ActiveWorkbook.Sheets
-            If ws.Name.StartsWith(prefix & "(") AndAlso CInt(ws.Name.Substring(prefix.Length + 1).TrimEnd(")"c)) > bestN Then
-                best = ws : bestN = CInt(ws.Name.Substring(prefix.Length + 1).TrimEnd(")"c))
-            End If
-        Next
-        Return best
-    End Function
-
     ''' <summary>The value offset columns right of the first cell of ws whose text is label.</summary>
     Private Function ValueBeside(ByVal ws As Excel.Worksheet, ByVal label As String, Optional ByVal offset As Integer = 1) As Object
         For r As Integer = 1 To 80

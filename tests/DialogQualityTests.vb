@@ -12,40 +12,6 @@ Public Class DialogQualityTests
     Private Shared ReadOnly W As Double() = {11.29, 11.45, 10.07, 9.24, 8.91, 10.03, 8.98, 8.56, 10.2, 10.13, 10.55, 9.09, 10.01, 9.94, 8.49, 10.54, 10.32, 12.39, 10.2, 9.86}
     Private Const Var As String = "txtc1=A   - Weight"
 
-    ''' <summary>Opens the dialog of a caption on the active sheet, sets name=value inputs (check
-    ''' boxes true/false, combo boxes by item text) and presses Submit.</summary>
-    Private Function Submit(ByVal caption As String, ByVal ParamArray inputs() As String) As Form
-        Dim f As New MelriMex.frmDialog
-        f.PassformName = caption
-        f.Show()
-        For Each pair As String In inputs
-            Dim k As Integer = pair.IndexOf("="c)
-            Dim c As Control = f.Controls.Find(pair.Substring(0, k), True)(0)
-            If TypeOf c Is CheckBox Then
-                CType(c, CheckBox).Checked = Boolean.Parse(pair.Substring(k + 1))
-            ElseIf TypeOf c Is ComboBox Then
-                CType(c, ComboBox).SelectedIndex = CType(c, ComboBox).FindStringExact(pair.Substring(k + 1))
-            Else
-                c.Text = pair.Substring(k + 1)
-            End If
-        Next
-        Messages.Clear()
-        CType(f.Controls.Find("butSubmit", True)(0), Button).PerformClick()
-        Return f
-    End Function
-
-    ''' <summary>The newest result sheet the tool wrote: prefix(n) with the highest n.</summary>
-    Private Function Result(ByVal prefix As String) As Excel.Worksheet
-        Dim best As Excel.Worksheet = Nothing, bestN As Integer = 0
-        For Each ws As Excel.Worksheet In App.ActiveWorkbook.Sheets
-            If ws.Name.StartsWith(prefix & "(") AndAlso CInt(ws.Name.Substring(prefix.Length + 1).TrimEnd(")"c)) > bestN Then
-                best = ws : bestN = CInt(ws.Name.Substring(prefix.Length + 1).TrimEnd(")"c))
-            End If
-        Next
-        Assert.NotNull(best)
-        Return best
-    End Function
-
     ''' <summary>The value offset columns right of the first cell of ws whose text is label.</summary>
     Private Function ValueBeside(ByVal ws As Excel.Worksheet, ByVal label As String, Optional ByVal offset As Integer = 1) As Double
         For r As Integer = 1 To 60

@@ -8,48 +8,6 @@ Imports Excel = Microsoft.Office.Interop.Excel
 ''' </summary>
 Public Class DialogStatisticsTests
 
-    ''' <summary>Opens the dialog of a caption on the active sheet, sets name=value inputs (check
-    ''' boxes true/false, combo boxes by item text, tab1 by index) and presses Submit.</summary>
-    Private Function Submit(ByVal caption As String, ByVal ParamArray inputs() As String) As Form
-        Dim f As Form = Open(caption)
-        For Each pair As String In inputs
-            Dim k As Integer = pair.IndexOf("="c)
-            Dim c As Control = f.Controls.Find(pair.Substring(0, k), True)(0)
-            Dim value As String = pair.Substring(k + 1)
-            If TypeOf c Is CheckBox Then
-                CType(c, CheckBox).Checked = Boolean.Parse(value)
-            ElseIf TypeOf c Is ComboBox Then
-                CType(c, ComboBox).SelectedIndex = CType(c, ComboBox).FindStringExact(value)
-            ElseIf TypeOf c Is TabControl Then
-                CType(c, TabControl).SelectedIndex = Integer.Parse(value)
-            Else
-                c.Text = value
-            End If
-        Next
-        Messages.Clear()
-        CType(f.Controls.Find("butSubmit", True)(0), Button).PerformClick()
-        Return f
-    End Function
-
-    ''' <summary>The dialog of a caption as the menu opens it, built on the active sheet.</summary>
-    Private Function Open(ByVal caption As String) As Form
-        Dim f As New MelriMex.frmDialog
-        f.PassformName = caption
-        f.Show()
-        Return f
-    End Function
-
-    ''' <summary>The newest result sheet the tool wrote: prefix(n) with the highest n.</summary>
-    Private Function Result(ByVal prefix As String) As Excel.Worksheet
-        Dim best As Excel.Worksheet = Nothing, bestN As Integer = 0
-        For Each ws As Excel.Worksheet In App.ActiveWorkbook.Sheets
-            If ws.Name.StartsWith(prefix & "(") AndAlso CInt(ws.Name.Substring(prefix.Length + 1).TrimEnd(")"c)) > bestN Then
-                best = ws : bestN = CInt(ws.Name.Substring(prefix.Length + 1).TrimEnd(")"c))
-            End If
-        Next
-        Return best
-    End Function
-
     ''' <summary>The value offset columns right of (or rows below, with down) the first cell of
     ''' the tool's newest result sheet whose text is label.</summary>
     Private Function Beside(ByVal prefix As String, ByVal label As String, Optional ByVal offset As Integer = 1, Optional ByVal down As Boolean = False) As Double

@@ -97,4 +97,47 @@ Public Module TestHost
     Public Function Sheet(ByVal name As String) As Excel.Worksheet
         Return App.ActiveWorkbook.Sheets(name)
     End Function
+
+    ''' <summary>The dialog of a caption as the menu opens it, built on the active sheet.</summary>
+    Public Function Open(ByVal caption As String) As System.Windows.Forms.Form
+        Dim host As Excel.Application = App
+        Dim f As New MelriMex.frmDialog
+        f.PassformName = caption
+        f.Show()
+        Return f
+    End Function
+
+    ''' <summary>Opens the dialog of a caption on the active sheet, sets name=value inputs (check
+    ''' boxes true/false, combo boxes by item text, tabs by index) and presses Submit.</summary>
+    Public Function Submit(ByVal caption As String, ByVal ParamArray inputs() As String) As System.Windows.Forms.Form
+        Dim f As System.Windows.Forms.Form = Open(caption)
+        For Each pair As String In inputs
+            Dim k As Integer = pair.IndexOf("="c)
+            Dim c As System.Windows.Forms.Control = f.Controls.Find(pair.Substring(0, k), True)(0)
+            Dim value As String = pair.Substring(k + 1)
+            If TypeOf c Is System.Windows.Forms.CheckBox Then
+                CType(c, System.Windows.Forms.CheckBox).Checked = Boolean.Parse(value)
+            ElseIf TypeOf c Is System.Windows.Forms.ComboBox Then
+                CType(c, System.Windows.Forms.ComboBox).SelectedIndex = CType(c, System.Windows.Forms.ComboBox).FindStringExact(value)
+            ElseIf TypeOf c Is System.Windows.Forms.TabControl Then
+                CType(c, System.Windows.Forms.TabControl).SelectedIndex = Integer.Parse(value)
+            Else
+                c.Text = value
+            End If
+        Next
+        Messages.Clear()
+        CType(f.Controls.Find("butSubmit", True)(0), System.Windows.Forms.Button).PerformClick()
+        Return f
+    End Function
+
+    ''' <summary>The newest result sheet the tool wrote: prefix(n) with the highest n.</summary>
+    Public Function Result(ByVal prefix As String) As Excel.Worksheet
+        Dim best As Excel.Worksheet = Nothing, bestN As Integer = 0
+        For Each ws As Excel.Worksheet In App.ActiveWorkbook.Sheets
+            If ws.Name.StartsWith(prefix & "(") AndAlso CInt(ws.Name.Substring(prefix.Length + 1).TrimEnd(")"c)) > bestN Then
+                best = ws : bestN = CInt(ws.Name.Substring(prefix.Length + 1).TrimEnd(")"c))
+            End If
+        Next
+        Return best
+    End Function
 End Module
