@@ -42,7 +42,7 @@ Partial Public Class clsMethod
             a = 0.5
             b = 0.5 * df
             rxb = (1 - x) ^ b
-            albeta = LnGammaNC(a) + LnGammaNC(b) - LnGammaNC(a + b)
+            albeta = oExcel.WorksheetFunction.GammaLn(a) + oExcel.WorksheetFunction.GammaLn(b) - oExcel.WorksheetFunction.GammaLn(a + b)
             xodd = BetaRegNC(x, a, b)
             godd = 2 * rxb * Exp(a * Log(x) - albeta)
             xeven = 1 - rxb
@@ -63,7 +63,7 @@ Partial Public Class clsMethod
                 errbd = 2 * s * (xodd - godd)
             Loop While errbd > errmax And en <= itrmax
         End If
-        tnc = tnc + NormCdfNC(-del)
+        tnc = tnc + oExcel.WorksheetFunction.NormSDist(-del)
         If negdel Then tnc = 1 - tnc
         ' Rounding can push the sum a hair outside 0..1.
         If tnc > 1 Then tnc = 1
@@ -101,7 +101,7 @@ Partial Public Class clsMethod
         ' Downward from the centre, the centre term included.
         j = jc
         Do While j >= 0
-            lnw = -hl + j * Log(hl) - LnGammaNC(j + 1)
+            lnw = -hl + j * Log(hl) - oExcel.WorksheetFunction.GammaLn(j + 1)
             w = Exp(lnw)
             sum = sum + w * BetaRegNC(x, dfn / 2 + j, dfd / 2)
             wsum = wsum + w
@@ -111,7 +111,7 @@ Partial Public Class clsMethod
         ' Upward; the beta values fall with j, so the weights left bound the error.
         j = jc + 1
         Do
-            lnw = -hl + j * Log(hl) - LnGammaNC(j + 1)
+            lnw = -hl + j * Log(hl) - oExcel.WorksheetFunction.GammaLn(j + 1)
             w = Exp(lnw)
             sum = sum + w * BetaRegNC(x, dfn / 2 + j, dfd / 2)
             wsum = wsum + w
@@ -120,27 +120,6 @@ Partial Public Class clsMethod
         Loop
         If sum > 1 Then sum = 1
         cumfnc = sum
-    End Function
-
-    ''' <summary>
-    ''' ln Gamma(z) for z &gt; 0 by the Lanczos series (g = 7, 9 terms), about 15 digits; below 0.5
-    ''' through the reflection formula.
-    ''' </summary>
-    Private Function LnGammaNC(ByVal z As Double) As Double
-        Dim c() As Double = {0.99999999999980993, 676.5203681218851, -1259.1392167224028, 771.32342877765313, _
-            -176.61502916214059, 12.507343278686905, -0.13857109526572012, 0.0000099843695780195716, 0.00000015056327351493116}
-        Dim sum As Double, tg As Double, i As Integer
-        If z < 0.5 Then
-            LnGammaNC = Log(PI / Abs(Sin(PI * z))) - LnGammaNC(1 - z)
-            Exit Function
-        End If
-        z = z - 1
-        sum = c(0)
-        For i = 1 To 8
-            sum = sum + c(i) / (z + i)
-        Next i
-        tg = z + 7.5
-        LnGammaNC = 0.5 * Log(2 * PI) + (z + 0.5) * Log(tg) - tg + Log(sum)
     End Function
 
     ''' <summary>
@@ -157,7 +136,7 @@ Partial Public Class clsMethod
             BetaRegNC = 1
             Exit Function
         End If
-        bt = Exp(LnGammaNC(a + b) - LnGammaNC(a) - LnGammaNC(b) + a * Log(x) + b * Log(1 - x))
+        bt = Exp(oExcel.WorksheetFunction.GammaLn(a + b) - oExcel.WorksheetFunction.GammaLn(a) - oExcel.WorksheetFunction.GammaLn(b) + a * Log(x) + b * Log(1 - x))
         If x < (a + 1) / (a + b + 2) Then
             BetaRegNC = bt * BetaCFNC(x, a, b) / a
         Else
@@ -198,61 +177,6 @@ Partial Public Class clsMethod
             If Abs(del - 1) < eps Then Exit For
         Next m
         BetaCFNC = h
-    End Function
-
-    ''' <summary>
-    ''' Standard normal CDF through the regularized incomplete gamma Q(1/2, z^2/2): the series for
-    ''' small arguments and the continued fraction (modified Lentz) in the tails.
-    ''' </summary>
-    Private Function NormCdfNC(ByVal z As Double) As Double
-        Dim q As Double
-        q = GammaQNC(0.5, z * z / 2)
-        If z < 0 Then
-            NormCdfNC = 0.5 * q
-        Else
-            NormCdfNC = 1 - 0.5 * q
-        End If
-    End Function
-
-    Private Function GammaQNC(ByVal a As Double, ByVal x As Double) As Double
-        Const fpmin As Double = 1.0E-300
-        Const eps As Double = 0.0000000000000003
-        Dim sum As Double, del As Double, ap As Double, n As Integer
-        Dim b As Double, c As Double, d As Double, h As Double, an As Double
-        If x <= 0 Then
-            GammaQNC = 1
-            Exit Function
-        End If
-        If x < a + 1 Then
-            ap = a
-            sum = 1 / a
-            del = sum
-            For n = 1 To 100000
-                ap = ap + 1
-                del = del * x / ap
-                sum = sum + del
-                If Abs(del) < Abs(sum) * eps Then Exit For
-            Next n
-            GammaQNC = 1 - sum * Exp(-x + a * Log(x) - LnGammaNC(a))
-        Else
-            b = x + 1 - a
-            c = 1 / fpmin
-            d = 1 / b
-            h = d
-            For n = 1 To 100000
-                an = -n * (n - a)
-                b = b + 2
-                d = an * d + b
-                If Abs(d) < fpmin Then d = fpmin
-                c = b + an / c
-                If Abs(c) < fpmin Then c = fpmin
-                d = 1 / d
-                del = d * c
-                h = h * del
-                If Abs(del - 1) < eps Then Exit For
-            Next n
-            GammaQNC = Exp(-x + a * Log(x) - LnGammaNC(a)) * h
-        End If
     End Function
 
 #End Region

@@ -635,19 +635,6 @@ Partial Public Class frmDialog
     End Function
 
     ''' <summary>
-    ''' The combo boxes of the quality tools only choose a method; nothing else in their dialogs
-    ''' follows the choice.
-    ''' </summary>
-    Private Sub ComboQualityTool(ByVal sender As Object)
-    End Sub
-
-    ''' <summary>
-    ''' No quality tool has a second row of tabs.
-    ''' </summary>
-    Private Sub Tab2QualityTool()
-    End Sub
-
-    ''' <summary>
     ''' The Limits tab from row dNum: the sigma multiples K (comma-separated, "3" by default) and
     ''' the bounds of the first chart, of the second (I-MR, Xbar-R, Xbar-S, I-MR-R/S) and of the
     ''' third (I-MR-R/S). tab1_TabIndexChanged shows them and titles the bounds.

@@ -147,7 +147,6 @@ Partial Public Class frmDialog
     ''' </summary>
     Private Sub cb_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         ComboStatisticsTool(sender)
-        ComboQualityTool(sender)
         ComboGraphTool(sender)
     End Sub
 
@@ -156,7 +155,6 @@ Partial Public Class frmDialog
     ''' the tool shows the inputs of the selected tab.
     ''' </summary>
     Private Sub tab2_TabIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        Tab2QualityTool()
         Tab2GraphTool()
     End Sub
 

@@ -165,9 +165,6 @@ Namespace Microsoft.Office.Core
         Public Sub Delete(Optional Temporary As Object = Nothing)
             If mOwner IsNot Nothing Then mOwner.Remove(Me)
         End Sub
-
-        Public Overridable Sub Execute()
-        End Sub
     End Class
 
     Public Delegate Sub _CommandBarButtonEvents_ClickEventHandler(Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
@@ -190,7 +187,7 @@ Namespace Microsoft.Office.Core
 
         ''' <summary>As a user's click: a built-in tool goes down (the others of its group up), a
         ''' built-in toggle flips; then Click is raised with this button.</summary>
-        Public Overrides Sub Execute()
+        Public Sub Execute()
             Dim cancel As Boolean = False
             If ToolGroup IsNot Nothing Then
                 For Each b As CommandBarButton In ToolGroup
@@ -228,8 +225,6 @@ Namespace Microsoft.Office.Core
         Public Property Pattern As MsoPatternType
         Public Sub Patterned(Pattern As MsoPatternType)
             Me.Pattern = Pattern
-        End Sub
-        Public Sub Solid()
         End Sub
     End Class
 
