@@ -45,9 +45,11 @@ Imports Excel = Microsoft.Office.Interop.Excel
             If inputs.Count > 0 Then
                 Dim t As New Timer() With {.Interval = 200}
                 Dim submitted As Boolean = False, answered As Boolean = False
-                ' As a user: fill the dialog and submit; answer each message box (its text goes to
-                ' standard error); a dialog still open after a message (a refused input) is closed.
+                ' As a user: fill the dialog and submit; answer every open message box first (its text
+                ' goes to standard error); a dialog still open after a message (a refused input) is
+                ' closed only when no message box is left.
                 AddHandler t.Tick, Sub()
+                                       Dim boxes As Boolean = False
                                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                            If f.GetType().Name.Contains("MessageBox") Then
                                                Dim text = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
@@ -55,8 +57,12 @@ Imports Excel = Microsoft.Office.Interop.Excel
                                                f.DialogResult = DialogResult.OK
                                                f.Close()
                                                answered = True
-                                               Exit For
-                                           ElseIf f.Modal AndAlso Not submitted Then
+                                               boxes = True
+                                           End If
+                                       Next
+                                       If boxes Then Return
+                                       For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                           If f.Modal AndAlso Not submitted Then
                                                submitted = True
                                                Dim dialog As Form = f
                                                f.BeginInvoke(New Action(Sub() FillAndSubmit(dialog, inputs)))
@@ -127,6 +133,7 @@ Imports Excel = Microsoft.Office.Interop.Excel
 
         Private Function FindButton(controls As CommandBarControls, caption As String) As CommandBarButton
             For Each c As CommandBarControl In controls
+                If Not c.Visible Then Continue For
                 If TypeOf c Is CommandBarButton AndAlso c.Caption = caption Then Return CType(c, CommandBarButton)
                 If TypeOf c Is CommandBarPopup Then
                     Dim b As CommandBarButton = FindButton(CType(c, CommandBarPopup).Controls, caption)
