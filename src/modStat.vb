@@ -227,7 +227,7 @@ Module modStat
         If n - Int(n) = 0 Then
             ComP25 = getData(n)
         Else
-            ComP25 = getData(i) + 0.75 * (getData(q) - getData(i))
+            ComP25 = getData(i) + (n - i) * (getData(q) - getData(i))
         End If
 
     End Function
@@ -254,7 +254,7 @@ Module modStat
         Dim i As Double
         Dim q As Double
         ' Position 3(n+1)/4. For n = 7 it is 6. For n = 9 it is 7.5, which blends positions 7 and
-        ' 8 with a fixed 0.25 weight.
+        ' 8 with the position's own fraction 0.5.
         n = 3 * (ComCount(dataarray) + 1) / 4
         i = Int(n)
         q = Int(n) + 1
@@ -262,7 +262,7 @@ Module modStat
         If n - Int(n) = 0 Then
             ComP75 = getData(n)
         Else
-            ComP75 = getData(i) + 0.25 * (getData(q) - getData(i))
+            ComP75 = getData(i) + (n - i) * (getData(q) - getData(i))
         End If
 
     End Function

@@ -399,4 +399,13 @@ Public Class DialogStatisticsTests
         GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
     End Sub
 
+    <Fact>
+    Public Sub QuartilesTakeTheFractionOfTheirPosition()
+        NewColumns({"x"}, New Double() {1, 2, 3, 4, 5, 6, 7, 8, 9})
+        Submit("Descriptive Statistics", "txtc1=A   - x")
+        ' Positions (n + 1) / 4 = 2.5 and 3(n + 1) / 4 = 7.5.
+        Assert.Equal(2.5, Beside("DSTAT", "1st Quartile"))
+        Assert.Equal(7.5, Beside("DSTAT", "3rd Quartile"))
+    End Sub
+
 End Class
