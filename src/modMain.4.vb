@@ -193,11 +193,11 @@ ErrHandler:
         If UBound(dCovariance, 2) > 5 Then
             V = V + 2
             For J = 7 To 10
-                If J <= UBound(sVariables) Then
-                    DV(nWS, V, J - 5, sVariables(J), 1, False, 8, False)
+                If J - 1 <= UBound(sVariables) Then
+                    DV(nWS, V, J - 5, sVariables(J - 1), 1, False, 8, False)
                 End If
             Next
-            For i = 1 To UBound(sVariables) - 1
+            For i = 1 To UBound(sVariables)
                 V = V + 1
                 DV(nWS, V, 1, sVariables(i), 1, False, 8, False)
                 For J = 7 To 10

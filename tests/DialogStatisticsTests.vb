@@ -408,4 +408,29 @@ Public Class DialogStatisticsTests
         Assert.Equal(7.5, Beside("DSTAT", "3rd Quartile"))
     End Sub
 
+    <Fact>
+    Public Sub CovarianceOfSevenVariablesHeadsTheSecondBlockByItsOwnColumns()
+        NewColumns({"V1", "V2", "V3", "V4", "V5", "V6", "V7"}, New Double() {1, 2, 3}, New Double() {2, 1, 3}, New Double() {1, 3, 2},
+                   New Double() {3, 1, 1}, New Double() {2, 2, 5}, New Double() {1, 4, 2}, New Double() {4, 1, 5})
+        Submit("Covariance", "txtcm1=A   - V1, B   - V2, C   - V3, D   - V4, E   - V5, F   - V6, G   - V7")
+        Dim ws As Excel.Worksheet = Result("Covariance")
+        Assert.Equal("V6", ws.Range("B11").Value)
+        Assert.Equal("V7", ws.Range("C11").Value)
+        ' Var(V6) 7 / 3, Cov(V6, V7) -8 / 3, Var(V7) 13 / 3.
+        Assert.Equal(2.3333, ws.Range("B17").Value)
+        Assert.Equal(-2.6667, ws.Range("C17").Value)
+        Assert.Equal(4.3333, ws.Range("C18").Value)
+    End Sub
+
+    <Fact>
+    Public Sub TwoWayANOVAWithOneObservationPerCellLeavesTheInteractionFAndPBlank()
+        NewSheet({"Y", "A", "B"}, New Object() {3, "x", "p"}, New Object() {5, "x", "q"}, New Object() {4, "x", "r"},
+                 New Object() {6, "y", "p"}, New Object() {9, "y", "q"}, New Object() {10, "y", "r"})
+        Submit("Two-Way ANOVA", "txtc1=A   - Y", "txtc2=B   - A", "txtc3=C   - B")
+        ' No error degrees of freedom are left, so the interaction has no F and no P.
+        Assert.Equal(2.3333, Beside("2ANOVA", "Interactions", 2))
+        Assert.Null(Result("2ANOVA").Cells(5, 5).Value)
+        Assert.Null(Result("2ANOVA").Cells(5, 6).Value)
+    End Sub
+
 End Class
