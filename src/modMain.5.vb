@@ -97,12 +97,12 @@ Partial Module modMain
 		'F
 		If Not aResults(15) = 10 ^ 99 Then DV(nWS, 3, 5, Round(aResults(15), [Decimal]), 3, False, 8, False)
 		If Not aResults(16) = 10 ^ 99 Then DV(nWS, 4, 5, Round(aResults(16), [Decimal]), 3, False, 8, False)
-		If Not aResults(3) = 10 ^ 99 Then DV(nWS, 5, 5, Round(aResults(17), [Decimal]), 3, False, 8, False)
+		If Not aResults(17) = 10 ^ 99 Then DV(nWS, 5, 5, Round(aResults(17), [Decimal]), 3, False, 8, False)
 
 		'P Value
 		If Not aResults(18) = 10 ^ 99 Then DV(nWS, 3, 6, Round(aResults(18), [Decimal]), 3, False, 8, False)
 		If Not aResults(19) = 10 ^ 99 Then DV(nWS, 4, 6, Round(aResults(19), [Decimal]), 3, False, 8, False)
-		If Not aResults(3) = 10 ^ 99 Then DV(nWS, 5, 6, Round(aResults(20), [Decimal]), 3, False, 8, False)
+		If Not aResults(20) = 10 ^ 99 Then DV(nWS, 5, 6, Round(aResults(20), [Decimal]), 3, False, 8, False)
 
 		' Pooled Std Dev is the square root of the error mean square; e.g. an error MS of 4 gives
 		' 2.

@@ -433,4 +433,33 @@ Public Class DialogStatisticsTests
         Assert.Null(Result("2ANOVA").Cells(5, 6).Value)
     End Sub
 
+    <Fact>
+    Public Sub RegressionSinglePredictorBandsTakeTheResidualDegreesOfFreedom()
+        NewColumns({"X", "Y"}, New Double() {1, 2, 3, 4, 5, 6}, New Double() {3, 5, 7.5, 8, 11, 12.5})
+        Submit("Regression (Single Predictor)", "txtc1=B   - Y", "txtc2=A   - X", "ck2=true", "ck3=true")
+        ' At x = 1: fit 3.1190 -/+ t(0.975, 4) times the standard errors of the fit and of a new value.
+        Dim ws As Excel.Worksheet = Result("RegressionS")
+        Assert.Equal(2.063, CDbl(ws.Range("BD2").Value), 4)
+        Assert.Equal(1.3179, CDbl(ws.Range("BF2").Value), 4)
+    End Sub
+
+    <Fact>
+    Public Sub RegressionSinglePredictorResidualsFollowTheRowOrder()
+        NewColumns({"X", "Y"}, New Double() {4, 1, 6, 2, 5, 3}, New Double() {8, 3, 12.5, 5, 11, 7.5})
+        Submit("Regression (Single Predictor)", "txtc1=B   - Y", "txtc2=A   - X")
+        ' Fit 1.2333 + 1.8857x: the first row (4, 8) leaves -0.7762, the second (1, 3) -0.1190.
+        Dim ws As Excel.Worksheet = Result("RegressionS")
+        Assert.Equal(-0.7762, CDbl(ws.Range("AB2").Value), 4)
+        Assert.Equal(-0.119, CDbl(ws.Range("AB3").Value), 4)
+    End Sub
+
+    <Fact>
+    Public Sub VIFKeepsTheConstantInEachAuxiliaryRegression()
+        Data()
+        Submit("Regression (Multiple Predictors)", "txtc1=C   - Y2", "txtcm1=A   - Weight, D   - Cnt", "ck3=true")
+        ' r(Weight, Cnt) = 0.2095, so VIF = 1 / (1 - r^2) = 1.0459.
+        Assert.Equal(1.0459, Beside("Regression", "Weight", 5))
+        Assert.Equal(1.0459, Beside("Regression", "Cnt", 5))
+    End Sub
+
 End Class
