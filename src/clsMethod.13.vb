@@ -388,8 +388,8 @@ Lerror:
         ' runs on success.
         On Error GoTo Lerror
 
-        ' Degrees of freedom are rows minus columns plus one; 20 rows and 3 columns give 18.
-        dCorrT = oExcel.WorksheetFunction.TInv(1 - CLevel, UBound(M_Y, 1) - UBound(M_X, 2) + 1)
+        ' Degrees of freedom are rows minus columns; 20 rows and 3 columns give 17.
+        dCorrT = oExcel.WorksheetFunction.TInv(1 - CLevel, UBound(M_Y, 1) - UBound(M_X, 2))
         Dim M_XT As Double(,)
         M_XT = Transpose(M_X)
         Dim XTX As Double(,)
