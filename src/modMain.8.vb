@@ -25,7 +25,7 @@ Partial Module modMain
         Dim Predictor As String = ReadName(aWS, txtPredictor.Substring(0, 3), 1)
 
         ' This runs before the model terms are built from X. The order it leaves X and aData in
-        ' becomes the row order of Z, the fitted values and the plot columns.
+        ' becomes the row order of Z, the fitted values and the fitted line plot's columns.
         QuickSortS2(X, aData, 0, 0, True)
 
         'fit model
@@ -201,6 +201,10 @@ Partial Module modMain
                 DV(nWS, 1, 27, "Fitted Value", 0, False, 8, False)
                 DV(nWS, 1, 28, "Residual", 0, False, 8, False)
                 DV(nWS, 1, 29, "Order", 0, False, 8, False)
+                ' The residuals are computed again from the columns as read, so they follow the
+                ' sheet's row order rather than the sorted X.
+                cls1.GetNonLinear(ReadDoubles(aWS, txtPredictor, False), Predictor, model, Z, aNames)
+                cls1.RegSOutput(ReadDoubles(aWS, txtVariable, False), Z, sConfidence_Level, Fitted_v, Residuals_v, Order_v, LCI, UCI, LCP, UCP)
                 For j = 1 To UBound(Residuals_v)
                     DV(nWS, j + 1, 27, Fitted_v(j), 0, False, 8, False)
                     DV(nWS, j + 1, 28, Residuals_v(j), 0, False, 8, False)
