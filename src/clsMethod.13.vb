@@ -36,9 +36,9 @@ Partial Public Class clsMethod
             Next
             '
             Dim dRX As Double(,)
-            ' The intercept column is left out of the regressors; FitIntercept is passed to
-            ' RegOutput instead.
-            For iIndexC = FirstCol To UBound(M_X, 2)
+            ' The intercept column stays among the regressors, as RegOutput with FitIntercept
+            ' expects it in column 1.
+            For iIndexC = 1 To UBound(M_X, 2)
                 If iIndexC <> iColumn Then
                     iNewIndex = iNewIndex + 1
                     ReDim Preserve dRX(UBound(M_X, 1), iNewIndex)
