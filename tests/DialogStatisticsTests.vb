@@ -399,4 +399,67 @@ Public Class DialogStatisticsTests
         GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
     End Sub
 
+    <Fact>
+    Public Sub QuartilesTakeTheFractionOfTheirPosition()
+        NewColumns({"x"}, New Double() {1, 2, 3, 4, 5, 6, 7, 8, 9})
+        Submit("Descriptive Statistics", "txtc1=A   - x")
+        ' Positions (n + 1) / 4 = 2.5 and 3(n + 1) / 4 = 7.5.
+        Assert.Equal(2.5, Beside("DSTAT", "1st Quartile"))
+        Assert.Equal(7.5, Beside("DSTAT", "3rd Quartile"))
+    End Sub
+
+    <Fact>
+    Public Sub CovarianceOfSevenVariablesHeadsTheSecondBlockByItsOwnColumns()
+        NewColumns({"V1", "V2", "V3", "V4", "V5", "V6", "V7"}, New Double() {1, 2, 3}, New Double() {2, 1, 3}, New Double() {1, 3, 2},
+                   New Double() {3, 1, 1}, New Double() {2, 2, 5}, New Double() {1, 4, 2}, New Double() {4, 1, 5})
+        Submit("Covariance", "txtcm1=A   - V1, B   - V2, C   - V3, D   - V4, E   - V5, F   - V6, G   - V7")
+        Dim ws As Excel.Worksheet = Result("Covariance")
+        Assert.Equal("V6", ws.Range("B11").Value)
+        Assert.Equal("V7", ws.Range("C11").Value)
+        ' Var(V6) 7 / 3, Cov(V6, V7) -8 / 3, Var(V7) 13 / 3.
+        Assert.Equal(2.3333, ws.Range("B17").Value)
+        Assert.Equal(-2.6667, ws.Range("C17").Value)
+        Assert.Equal(4.3333, ws.Range("C18").Value)
+    End Sub
+
+    <Fact>
+    Public Sub TwoWayANOVAWithOneObservationPerCellLeavesTheInteractionFAndPBlank()
+        NewSheet({"Y", "A", "B"}, New Object() {3, "x", "p"}, New Object() {5, "x", "q"}, New Object() {4, "x", "r"},
+                 New Object() {6, "y", "p"}, New Object() {9, "y", "q"}, New Object() {10, "y", "r"})
+        Submit("Two-Way ANOVA", "txtc1=A   - Y", "txtc2=B   - A", "txtc3=C   - B")
+        ' No error degrees of freedom are left, so the interaction has no F and no P.
+        Assert.Equal(2.3333, Beside("2ANOVA", "Interactions", 2))
+        Assert.Null(Result("2ANOVA").Cells(5, 5).Value)
+        Assert.Null(Result("2ANOVA").Cells(5, 6).Value)
+    End Sub
+
+    <Fact>
+    Public Sub RegressionSinglePredictorBandsTakeTheResidualDegreesOfFreedom()
+        NewColumns({"X", "Y"}, New Double() {1, 2, 3, 4, 5, 6}, New Double() {3, 5, 7.5, 8, 11, 12.5})
+        Submit("Regression (Single Predictor)", "txtc1=B   - Y", "txtc2=A   - X", "ck2=true", "ck3=true")
+        ' At x = 1: fit 3.1190 -/+ t(0.975, 4) times the standard errors of the fit and of a new value.
+        Dim ws As Excel.Worksheet = Result("RegressionS")
+        Assert.Equal(2.063, CDbl(ws.Range("BD2").Value), 4)
+        Assert.Equal(1.3179, CDbl(ws.Range("BF2").Value), 4)
+    End Sub
+
+    <Fact>
+    Public Sub RegressionSinglePredictorResidualsFollowTheRowOrder()
+        NewColumns({"X", "Y"}, New Double() {4, 1, 6, 2, 5, 3}, New Double() {8, 3, 12.5, 5, 11, 7.5})
+        Submit("Regression (Single Predictor)", "txtc1=B   - Y", "txtc2=A   - X")
+        ' Fit 1.2333 + 1.8857x: the first row (4, 8) leaves -0.7762, the second (1, 3) -0.1190.
+        Dim ws As Excel.Worksheet = Result("RegressionS")
+        Assert.Equal(-0.7762, CDbl(ws.Range("AB2").Value), 4)
+        Assert.Equal(-0.119, CDbl(ws.Range("AB3").Value), 4)
+    End Sub
+
+    <Fact>
+    Public Sub VIFKeepsTheConstantInEachAuxiliaryRegression()
+        Data()
+        Submit("Regression (Multiple Predictors)", "txtc1=C   - Y2", "txtcm1=A   - Weight, D   - Cnt", "ck3=true")
+        ' r(Weight, Cnt) = 0.2095, so VIF = 1 / (1 - r^2) = 1.0459.
+        Assert.Equal(1.0459, Beside("Regression", "Weight", 5))
+        Assert.Equal(1.0459, Beside("Regression", "Cnt", 5))
+    End Sub
+
 End Class
