@@ -606,14 +606,14 @@ Partial Module modMain
         DV(ws, 52, 7, "=IF(B52<>" & sqsq & "," &
            "IF(B55=" & sLess & "," & sqsq & "," &
                    "IF(B55=" & sGreater & ",((I53*B52^2)/CHIINV((1-B56),I53))^0.5," &
-                         "IF(B55=" & sNotEquals & ",((I53*B52^2)/CHIINV(1-(1-B56)/2,I53))^0.5," &
+                         "IF(B55=" & sNotEquals & ",((I53*B52^2)/CHIINV((1-B56)/2,I53))^0.5," &
                              sqsq & ")))," &
                      sqsq & ")", 3)
         ws.Cells(52, 7).NumberFormat = "0.000"
 
         DV(ws, 53, 7, "=IF(B52<>" & sqsq & "," & "IF(B55=" & sLess & "," & "((I53*B52^2)/CHIINV(1-(1-B56),I53))^0.5" & "," &
                    "IF(B55=" & sGreater & "," & sqsq & "," &
-                   "IF(B55=" & sNotEquals & ",((I53*B52^2)/CHIINV((1-B56)/2,I53))^0.5," &
+                   "IF(B55=" & sNotEquals & ",((I53*B52^2)/CHIINV(1-(1-B56)/2,I53))^0.5," &
                        sqsq & ")))," &
                      sqsq & ")", 3)
 
@@ -633,20 +633,19 @@ Partial Module modMain
                 sqsq & ")", 3)
 
         ws.Cells(55, 7).NumberFormat = "0.000"
-        ' The statistic is df times the smaller squared ratio over the larger, so it never exceeds
-        ' I53; the p-value below depends on that orientation. Example: s=2, σ=4, n=11 gives
+        ' The statistic is df·s²/σ² whatever the order of s and σ. Example: s=2, σ=4, n=11 gives
         ' 10·4/16=2.5.
-        DV(ws, 52, 9, "=IF(I53<>" & sqsq & ",IF(B52<B54,I53*(B52^2/B54^2),I53*(B54^2/B52^2))," &
+        DV(ws, 52, 9, "=IF(I53<>" & sqsq & ",I53*(B52^2/B54^2)," &
                    sqsq & ")", 3)
 
         ws.Cells(52, 9).NumberFormat = "0.000"
         ' Degrees of freedom n-1.
         DV(ws, 53, 9, "=IF(B53<>" & sqsq & ",B53-1," & sqsq & ")", 3)
-        ' CHIDIST gives the right tail, so 1-CHIDIST is the left tail in which the statistic lies;
-        ' "Not equals" doubles it.
+        ' CHIDIST gives the right tail ("Greater than"), 1-CHIDIST the left ("Less than");
+        ' "Not equals" doubles the smaller.
         DV(ws, 54, 9, "=IF(I53<>" & sqsq & "," & "IF(B55=" & sLess & "," & _
-            "IF(B52<B54,MIN(CHIDIST(I52,I53),1-CHIDIST(I52,I53)),MAX(CHIDIST(I52,I53),1-CHIDIST(I52,I53))),IF(B55=" & sGreater & ",IF(B52>B54,MIN(CHIDIST(I52,I53),1-CHIDIST(I52,I53)),MAX(CHIDIST(I52,I53),1-CHIDIST(I52,I53)))," & _
-            "IF(B55=" & sNotEquals & ",(1-CHIDIST(I52,I53))*2," & sqsq & ")))," & _
+            "1-CHIDIST(I52,I53),IF(B55=" & sGreater & ",CHIDIST(I52,I53)," & _
+            "IF(B55=" & sNotEquals & ",MIN(CHIDIST(I52,I53),1-CHIDIST(I52,I53))*2," & sqsq & ")))," & _
            sqsq & ")", 3)
         ws.Cells(54, 9).NumberFormat = "0.000"
         DV(ws, 55, 9, "=IF(I54<>" & sqsq & "," &

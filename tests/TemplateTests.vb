@@ -127,4 +127,20 @@ Public Class TemplateTests
         Assert.Equal(1, CDbl(ws.Cells(5, 8).Value))
         Assert.Equal(2, CDbl(ws.Cells(6, 8).Value))
     End Sub
+
+    <Fact>
+    Public Sub HypothesisTestChiSquareOfOneSDGivesTheTailTheAlternativeNames()
+        ' s 2.5, n 20, sigma 2: (n-1)s^2/sigma^2 = 29.6875 on 19 DoF, right tail 0.0559.
+        Dim ws As Excel.Worksheet = Click("Hypothesis Test")
+        ws.Cells(52, 2).Value = 2.5
+        ws.Cells(53, 2).Value = 20
+        ws.Cells(54, 2).Value = 2
+        Assert.Equal(29.6875, CDbl(ws.Cells(52, 9).Value), 4)
+        Assert.Equal(0.1118, CDbl(ws.Cells(54, 9).Value), 4)
+        Assert.Equal(1.9012, CDbl(ws.Cells(52, 7).Value), 4)
+        Assert.Equal(3.6514, CDbl(ws.Cells(53, 7).Value), 4)
+        Assert.Equal(13.3329, CDbl(ws.Cells(55, 7).Value), 4)
+        ws.Cells(55, 2).Value = "Greater than"
+        Assert.Equal(0.0559, CDbl(ws.Cells(54, 9).Value), 4)
+    End Sub
 End Class
