@@ -23,7 +23,10 @@ Public Class ThisAddIn
     ''' "\text" renames the node and "#" deletes it. On the Gantt chart drawn in cells (PMAGanttNew2,
     ''' "Gantt Chart" in A1) an edited task is written through (GCWrite) and the chart refreshed
     ''' (GCRefresh); a new start date, interval or non-working days in C1:E1 redraws it
-    ''' (ManualChangeAll). Events stay off meanwhile, since these routines write cells themselves.
+    ''' (ManualChangeAll). On a New Map sheet ("Map(") with I1 "On", "prefix>text" typed with a
+    ''' toolbar prefix (PMPrefixList) draws that symbol at the cell through DrawNewPM, with the text
+    ''' in it and the height and width of I2/I3, and clears the cell; other entries stay as typed.
+    ''' Events stay off meanwhile, since these routines write cells themselves.
     ''' </summary>
     Private Sub Application_SheetChange(ByVal Sh As Object, ByVal Target As Microsoft.Office.Interop.Excel.Range)
         Dim oWS As Microsoft.Office.Interop.Excel.Worksheet = Sh
@@ -31,6 +34,10 @@ Public Class ThisAddIn
         Dim i As Integer
         Dim NonWD As String
         Dim Interval As String
+        Dim iKey As Integer
+        Dim iSerial As Integer
+        Dim sType As Microsoft.Office.Core.MsoAutoShapeType
+        Dim nShape As Object
 
         If Target.Count <> 1 Then Exit Sub
         sText = CStr(Target.Value)
@@ -71,6 +78,18 @@ Public Class ThisAddIn
                 GCWrite(oWS, Target.Row, Target.Column, NonWD, Interval, oWS.Cells(1, 3).Value)
                 GCRefresh(oWS, NonWD, Interval, oWS.Cells(1, 3).Value)
             End If
+            Application.EnableEvents = True
+        ElseIf Left(oWS.Name, 4) = "Map(" And CStr(oWS.Range("I1").Value) = "On" Then
+            i = InStr(sText, ">")
+            If i < 2 Then Exit Sub
+            ' The key is the prefix's place in the toolbar's list, as the toolbar button's Tag + 1.
+            iKey = Array.IndexOf(Split(PMPrefixList, ">"), Left(sText, i - 1)) + 1
+            If iKey = 0 Then Exit Sub
+            iSerial = 1
+            sType = PMShapeType(iKey, iSerial)
+            Application.EnableEvents = False
+            DrawNewPM(oWS, nShape, sType, iSerial, Target.Left, Target.Top, Mid(sText, i + 1), 1, oWS.Range("I2").Value, oWS.Range("I3").Value)
+            Target.ClearContents()
             Application.EnableEvents = True
         End If
     End Sub

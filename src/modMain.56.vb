@@ -45,4 +45,91 @@ Partial Module modMain
     FormatBorder(wks, 3, 9, 2, 1, 2, False, False)
 
   End Sub
+
+  ''' <summary>
+  ''' The prefix of each toolbar symbol, one per shape image of ucToolbar in ImageList order, for
+  ''' the toolbar's tooltips and for typing "prefix>text" on a Map sheet.
+  ''' </summary>
+  Public Const PMPrefixList As String = "p>pd>?>" &
+                                       "d>doc>db>dt>" &
+                                       "t>c>o>a>prep>mi>mo>mdoc>" &
+                                       "sd>pt>cd>dp>" &
+                                       "is>das>sas>" &
+                                       "e>m>sum>or>cl>s>" &
+                                       "vp>ves>vsm>vd>vi>vo>" &
+                                       "vpa>vc>ve>vm>" &
+                                       "vw>vf>vwk>vpk>vkb>vkp>vsk>vspb>" &
+                                       "vs>vb>vll>vsh>vgs>vk>" &
+                                       "vva>vnva"
+
+  ''' <summary>
+  ''' The symbol a toolbar key (image index + 1, 1 to 54) draws through DrawNewPM; iSerial is the
+  ''' serial DrawNewPM takes with it.
+  ''' </summary>
+  Function PMShapeType(ByVal iKey As Integer, ByRef iSerial As Integer) As Microsoft.Office.Core.MsoAutoShapeType
+    Dim sType As Microsoft.Office.Core.MsoAutoShapeType
+    If iKey = 1 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartProcess
+    ElseIf iKey = 2 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartPredefinedProcess
+    ElseIf iKey = 3 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartDecision
+    ElseIf iKey = 4 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartDelay
+    ElseIf iKey = 5 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartDocument
+    ElseIf iKey = 6 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartMagneticDisk
+    ElseIf iKey = 7 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartData
+    ElseIf iKey = 8 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartTerminator
+    ElseIf iKey = 9 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartConnector
+    ElseIf iKey = 10 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartOffpageConnector
+    ElseIf iKey = 11 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartAlternateProcess
+    ElseIf iKey = 12 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartPreparation
+    ElseIf iKey = 13 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartManualInput
+    ElseIf iKey = 14 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartManualOperation
+    ElseIf iKey = 15 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartMultidocument
+    ElseIf iKey = 16 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartStoredData
+    ElseIf iKey = 17 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartPunchedTape
+    ElseIf iKey = 18 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartCard
+    ElseIf iKey = 19 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartDisplay
+    ElseIf iKey = 20 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartInternalStorage
+    ElseIf iKey = 21 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartDirectAccessStorage
+    ElseIf iKey = 22 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartSequentialAccessStorage
+    ElseIf iKey = 23 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartExtract
+    ElseIf iKey = 24 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartMerge
+    ElseIf iKey = 25 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartSummingJunction
+    ElseIf iKey = 26 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartOr
+    ElseIf iKey = 27 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartCollate
+    ElseIf iKey = 28 Then
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeFlowchartSort
+    Else
+      ' Keys 29 to 54 all pass the 16-point-star type with their own key as the serial,
+      ' while flowchart keys pass serial 1.
+      sType = Microsoft.Office.Core.MsoAutoShapeType.msoShape16pointStar
+      iSerial = iKey
+    End If
+    Return sType
+  End Function
 End Module

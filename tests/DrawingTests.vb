@@ -131,4 +131,33 @@ Public Class DrawingTests
         Next
         Assert.Equal(CDbl(ws.Cells(1, 16).Left), CDbl(co.Left), 0.001)
     End Sub
+
+    <Fact>
+    Public Sub TypingPrefixOnAMapDrawsItsSymbolWhileDrawAsYouTypeIsOn()
+        NewSheet({"x"})
+        MenuButton("New Map").Execute()
+        Dim ws As Excel.Worksheet = App.ActiveSheet
+        Dim stepwidth As Single = ws.Cells(1, 1).Width
+        ws.Range("I2").Value = 3
+        ws.Range("I3").Value = 5
+        ws.Range("C5").Value = "p>Mix"
+        ws.Range("C12").Value = "?>Pass?"
+        Dim p As Excel.Shape = ws.Shapes(1), d As Excel.Shape = ws.Shapes(2)
+        Assert.Equal(MsoAutoShapeType.msoShapeFlowchartProcess, p.AutoShapeType)
+        Assert.Equal("Mix", p.TextFrame.Characters.Text)
+        Assert.Equal(CDbl(ws.Range("C5").Left), CDbl(p.Left), 0.001)
+        Assert.Equal(CDbl(ws.Range("C5").Top), CDbl(p.Top), 0.001)
+        Assert.Equal(CDbl(stepwidth * 5), CDbl(p.Width), 0.001)
+        Assert.Equal(CDbl(stepwidth * 3), CDbl(p.Height), 0.001)
+        Assert.Null(ws.Range("C5").Value)
+        Assert.Equal(MsoAutoShapeType.msoShapeFlowchartDecision, d.AutoShapeType)
+        Assert.Equal("Pass?", d.TextFrame.Characters.Text)
+        Assert.Equal(CDbl(ws.Range("C12").Top), CDbl(d.Top), 0.001)
+        Assert.Equal(CDbl(stepwidth * 5), CDbl(d.Width), 0.001)
+        Dim n As Integer = ws.Shapes.Count
+        ws.Range("I1").Value = "Off"
+        ws.Range("C20").Value = "p>Mix"
+        Assert.Equal(n, ws.Shapes.Count)
+        Assert.Equal("p>Mix", ws.Range("C20").Value)
+    End Sub
 End Class
