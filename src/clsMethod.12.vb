@@ -386,9 +386,9 @@ Partial Public Class clsMethod
             'Calculate p value
             For i = 1 To UBound(PVTmp)
                 ' Two-tailed p value on |t|, computed only while the df is positive.
-                If UBound(M_Y) - 1 - df_regression > 0.0# Then
+                If df_Residual > 0.0# Then
                     ' Calculate P value
-                    PVTmp(i) = oExcel.WorksheetFunction.TDist(Math.Abs(tStatTmp(i)), UBound(M_Y) - 1 - df_regression, 2)
+                    PVTmp(i) = oExcel.WorksheetFunction.TDist(Math.Abs(tStatTmp(i)), df_Residual, 2)
 
                 Else
                     PVTmp(i) = 1.0E+99

@@ -399,4 +399,12 @@ Public Class DialogStatisticsTests
         GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
     End Sub
 
+    <Fact>
+    Public Sub RegressionWithoutConstantTakesTheResidualDofForP()
+        NewColumns({"Y", "X1", "X2"}, New Double() {3.1, 4.9, 7.2, 8.8, 11.3, 12.6, 15.2, 16.7}, New Double() {1, 2, 3, 4, 5, 6, 7, 8}, New Double() {2, 1, 4, 3, 6, 5, 8, 6})
+        Submit("Regression (Multiple Predictors)", "txtc1=A   - Y", "txtcm1=B   - X1, C   - X2", "ck1=false", "ck6=false")
+        ' t = 1.8917 on the ANOVA's 8 - 2 = 6 residual df: two-tailed P = 0.1074.
+        Assert.Equal(0.1074, Beside("Regression", "X2", 4))
+    End Sub
+
 End Class
