@@ -329,10 +329,9 @@ Partial Module modMain
         ElseIf Distribution = "Ordinal Logistic Regression" Then
             'Get a sorted list of the response levels
             Level_Name = GetUniqueXs_S((Y_Matrix))
-            ' Sorting starts at index 1 with length UBound, so slot 0 is left alone and levels
-            ' 1..UBound are ordered as text, not as numbers. Responses 1, 2, 10 come out as 1, 10,
-            ' 2, and that order becomes the ordinal ranking in K.
-            System.Array.Sort(Of String)(Level_Name, 1, UBound(Level_Name, 1))
+            ' Levels 1..UBound are sorted as numbers when numeric (1, 2, 10), otherwise as text;
+            ' that order becomes the ordinal ranking in K.
+            QuickSort1S(Level_Name, 0, 0, True)
             'Generate the K matrix
             ReDim K(UBound(Y_Matrix, 1), 1)
             'K - matrix with the index of the response level

@@ -407,4 +407,13 @@ Public Class DialogStatisticsTests
         Assert.Equal(0.1074, Beside("Regression", "X2", 4))
     End Sub
 
+    <Fact>
+    Public Sub OrdinalLogisticRegressionOrdersNumericLevelsAsNumbers()
+        NewColumns({"Y", "X"}, New Double() {5, 5, 10, 5, 10, 15, 10, 15, 10, 15, 15, 5}, New Double() {1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 3})
+        Submit("Ordinal Logistic Regression", "txtc1=A   - Y", "txtc2=B   - X", "cb2=Cov", "txtcm1=X")
+        ' Cumulative logit fitted by maximum likelihood with levels 5 < 10 < 15 (not "10" < "15" < "5").
+        Assert.Equal(-0.8786, Beside("Ordinal", "X"))
+        Assert.Equal(-7.4593, Beside("Ordinal", "Log-Likelihood"))
+    End Sub
+
 End Class
