@@ -43,9 +43,6 @@ Partial Public Class clsMethod
         For i = 1 To UBound(lowerbound)
             If i = UBound(lowerbound) Then
                 lowerbound(UBound(lowerbound)) = 1
-            ElseIf i = UBound(lowerbound) - 1 Then
-                ' For count = 10 this gives 0.99 rather than 1.
-                lowerbound(UBound(lowerbound) - 1) = (count - 0.1) / count
             Else
                 lowerbound(i) = i / count     'Zu+1 區間的下限
             End If

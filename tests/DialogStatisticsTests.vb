@@ -291,7 +291,9 @@ Public Class DialogStatisticsTests
     Public Sub NormalityTest()
         Data()
         Submit("Normality Test", "txtc1=A   - Weight")
-        Assert.Equal(0.4563, Beside("Normality", "AD"))
+        ' Textbook A² (empirical CDF 1 after the last point), as scipy.stats.anderson: 0.4323.
+        Assert.Equal(0.4323, Beside("Normality", "AD"))
+        Assert.Equal(0.2233, Beside("Normality", "P Value"))
     End Sub
 
     <Fact>
