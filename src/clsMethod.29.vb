@@ -59,7 +59,7 @@ Partial Public Class clsMethod
 
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
-                    z(l, k) = oExcel.WorksheetFunction.ChiInv(Rnd(System.DateTime.Now.Second), a)
+                    z(l, k) = oExcel.WorksheetFunction.ChiInv(Rnd(), a)
                 Next
 
             Next
@@ -69,7 +69,7 @@ Partial Public Class clsMethod
                 For l = 1 To UBound(z)
                     ' Inverse standard normal scaled by b (standard deviation) and shifted by a
                     ' (mean).
-                    z(l, k) = oExcel.WorksheetFunction.NormSInv(Rnd(System.DateTime.Now.Second)) * b + a
+                    z(l, k) = oExcel.WorksheetFunction.NormSInv(Rnd()) * b + a
                 Next
             Next
 
@@ -77,7 +77,7 @@ Partial Public Class clsMethod
 
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
-                    z(l, k) = oExcel.WorksheetFunction.FInv(Rnd(System.DateTime.Now.Second), a, b)
+                    z(l, k) = oExcel.WorksheetFunction.FInv(Rnd(), a, b)
                 Next
             Next
 
@@ -87,7 +87,7 @@ Partial Public Class clsMethod
                 For l = 1 To UBound(z)
                     ' TInv returns a positive two-tailed quantile; the random sign makes the draw
                     ' symmetric around 0.
-                    z(l, k) = oExcel.WorksheetFunction.TInv(Rnd(System.DateTime.Now.Second), a) * Math.Sign(0.5 - Rnd(System.DateTime.Now.Second))
+                    z(l, k) = oExcel.WorksheetFunction.TInv(Rnd(), a) * Math.Sign(0.5 - Rnd())
                 Next
             Next
 
@@ -95,7 +95,7 @@ Partial Public Class clsMethod
 
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
-                    z(l, k) = Rnd(System.DateTime.Now.Second) * (b - a) + a
+                    z(l, k) = Rnd() * (b - a) + a
                 Next
             Next
 
@@ -103,7 +103,7 @@ Partial Public Class clsMethod
 
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
-                    If Rnd(System.DateTime.Now.Second) <= a Then
+                    If Rnd() <= a Then
                         z(l, k) = 1
                     Else
                         z(l, k) = 0
@@ -116,7 +116,7 @@ Partial Public Class clsMethod
                 For l = 1 To UBound(z)
                     ' Counts successes in a trials, each with probability b.
                     For d = 1 To a
-                        If Rnd(System.DateTime.Now.Second) <= b Then
+                        If Rnd() <= b Then
                             z(l, k) += 1
                         End If
                     Next
@@ -127,15 +127,14 @@ Partial Public Class clsMethod
         ElseIf Distribution = "Hypergeometric" Then
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
-                    ' Arguments are passed in reverse order, c, b, a.
-                    z(l, k) = RandHypergeometric(c, b, a)
+                    z(l, k) = RandHypergeometric(a, b, c)
                 Next
             Next
 
         ElseIf Distribution = "Discrete" Then
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
-                    dRand = Rnd(System.DateTime.Now.Second)
+                    dRand = Rnd()
 
                     For m = 1 To UBound(dComSum)
                         If dRand > dComSum(m, 1) And dRand <= dComSum(m, 2) Then
@@ -150,7 +149,7 @@ Partial Public Class clsMethod
                 For l = 1 To UBound(z)
                     ' Gives integers a..b inclusive: a=1, b=6 makes Int(r*6) range 0..5, so
                     ' results are 1..6.
-                    z(l, k) = Int(Rnd(System.DateTime.Now.Second) * (b - a + 1)) + a
+                    z(l, k) = Int(Rnd() * (b - a + 1)) + a
                 Next
             Next
 
@@ -164,7 +163,7 @@ Partial Public Class clsMethod
         ElseIf Distribution = "Beta" Then
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
-                    z(l, k) = oExcel.WorksheetFunction.BetaInv(Rnd(System.DateTime.Now.Second), a, b)
+                    z(l, k) = oExcel.WorksheetFunction.BetaInv(Rnd(), a, b)
                 Next
             Next
 
@@ -172,28 +171,28 @@ Partial Public Class clsMethod
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
                     ' Inverse exponential CDF, equal to -a*ln(1-r), so a is the mean.
-                    z(l, k) = Math.Log(1 - Rnd(System.DateTime.Now.Second)) / (-1 / a)
+                    z(l, k) = Math.Log(1 - Rnd()) / (-1 / a)
                 Next
             Next
 
         ElseIf Distribution = "Gamma" Then
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
-                    z(l, k) = oExcel.WorksheetFunction.GammaInv(Rnd(System.DateTime.Now.Second), a, b)
+                    z(l, k) = oExcel.WorksheetFunction.GammaInv(Rnd(), a, b)
                 Next
             Next
 
         ElseIf Distribution = "Lognormal" Then
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
-                    z(l, k) = oExcel.WorksheetFunction.LogInv(Rnd(System.DateTime.Now.Second), a, b)
+                    z(l, k) = oExcel.WorksheetFunction.LogInv(Rnd(), a, b)
                 Next
             Next
 
         ElseIf Distribution = "Triangular" Then
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
-                    dRand = Rnd(System.DateTime.Now.Second)
+                    dRand = Rnd()
                     ' Inverse triangular CDF with a as minimum, b as mode and c as maximum; the
                     ' first root applies below the mode, the second otherwise.
                     dRand1 = (dRand * (c - a) * (b - a)) ^ 0.5 + a
@@ -210,7 +209,7 @@ Partial Public Class clsMethod
             For k = 1 To UBound(z, 2)
                 For l = 1 To UBound(z)
                     ' Inverse Weibull CDF with shape a and scale b.
-                    z(l, k) = b * (-1 * Math.Log(1 - Rnd(System.DateTime.Now.Second))) ^ (1 / a)
+                    z(l, k) = b * (-1 * Math.Log(1 - Rnd())) ^ (1 / a)
                 Next
             Next
         End If

@@ -10,7 +10,7 @@ Partial Public Class clsMethod
         Dim xr As Double
         Dim counter As Integer
         Dim cum As Double
-        xr = Rnd(Second(Now))
+        xr = Rnd()
         counter = 1
         cum = 0
         ' Steps up the cumulative Poisson curve from 1 until it passes the draw, stopping after
@@ -22,8 +22,8 @@ Partial Public Class clsMethod
                 Exit Do
             End If
         Loop
-        ' Returns whichever of the two bracketing counts has the cumulative value nearer the draw.
-        If Abs(oExcel.WorksheetFunction.Poisson(counter - 1, mean, True) - xr) < Abs(oExcel.WorksheetFunction.Poisson(counter, mean, True) - xr) Then RandPoisson = counter - 1 Else RandPoisson = counter
+        ' Returns the least count whose cumulative value reaches the draw.
+        If xr <= oExcel.WorksheetFunction.Poisson(counter - 1, mean, True) Then RandPoisson = counter - 1 Else RandPoisson = counter
     End Function
 
     Private Function RandHypergeometric(ByVal SizeS As Double, ByVal SuccessP As Double, ByVal SizeP As Double) As Double
@@ -37,7 +37,7 @@ Partial Public Class clsMethod
         Dim i As Double
         Dim cum As Double
         Dim X As Double
-        X = Rnd(Second(Now))
+        X = Rnd()
         cum = 0
         i = 0
         counter = 0
@@ -46,11 +46,11 @@ Partial Public Class clsMethod
             If counter > 1000 Then Exit Do
             cum = cum + oExcel.WorksheetFunction.HypGeomDist(i, SizeS, SuccessP, SizeP)
             ' i never goes past the population size, the sample size or the success count.
-            If i + 1 <= SizeP And i + 1 <= SizeS And i + 1 <= SuccessP Then i = i + 1 Else GoTo ExitLine
+            If i + 1 <= SizeP And i + 1 <= SizeS And i + 1 <= SuccessP Then i = i + 1 Else Return i
         Loop
-ExitLine:
+        ' The loop stops one past the least count whose cumulative value reaches the draw.
         If i > 0 Then
-            If Abs(X - cum) < oExcel.WorksheetFunction.HypGeomDist(i, SizeS, SuccessP, SizeP) Then RandHypergeometric = i - 1 Else RandHypergeometric = i
+            RandHypergeometric = i - 1
         Else
             RandHypergeometric = i
         End If

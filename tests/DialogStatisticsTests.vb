@@ -418,4 +418,18 @@ Public Class DialogStatisticsTests
         Assert.Equal(-7.4593, Beside("Ordinal", "Log-Likelihood"))
     End Sub
 
+    <Fact>
+    Public Sub GenerateRandomDataPoissonAndHypergeometricHaveTheirMeans()
+        Dim ws As Excel.Worksheet = NewColumns({"x"}, New Double() {1})
+        Submit("Generate Random Data", "cb1=Poisson", "txtp1=2000", "cb2=B", "txtp2=4")
+        Submit("Generate Random Data", "cb1=Hypergeometric", "txtp1=2000", "cb2=C", "txtp2=10", "txtp3=30", "txtp4=100")
+        Assert.Empty(Messages)
+        ' Means 4 and 10 * 30 / 100 = 3, each within 4.5 standard errors (0.045, 0.031) of 2000 draws.
+        Dim p = Enumerable.Range(2, 2000).Select(Function(r) CDbl(ws.Cells(r, 2).Value)).ToList()
+        Dim h = Enumerable.Range(2, 2000).Select(Function(r) CDbl(ws.Cells(r, 3).Value)).ToList()
+        Assert.InRange(p.Average(), 3.8, 4.2)
+        Assert.InRange(h.Average(), 2.86, 3.14)
+        Assert.True(p.Distinct().Count() > 5)
+    End Sub
+
 End Class
