@@ -117,14 +117,14 @@ PROC_ERR:
             ' sample.
             varY = varX.Clone()
             ReDim Sample(n, s)
+            Randomize()
             For j2 = 1 To s
                 j1 = UBound(varX)
                 For j3 = LBound(Sample) To UBound(Sample)
-                    Dim dt = DateTime.Now
-                    f = Math.Round(Rnd(dt.Second - j2) * (j1 - 1 + 1) + 1, 0)  'New algorithm to give a diverse range of random numbers per loop
-                    'Catch the unlikelelyhood that the number is the last number or greater!!!
-                    If f >= j1 Then
-                        f = j1 - 1
+                    f = Int(Rnd() * j1) + 1    'Each position 1 to j1 with chance 1/j1
+                    'Catch the unlikelelyhood that the number is greater than the last number
+                    If f > j1 Then
+                        f = j1
                     End If
                     'Catch the unlikelyhood that a zero is produced
                     If f = 0 Then

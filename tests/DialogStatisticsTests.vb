@@ -432,4 +432,16 @@ Public Class DialogStatisticsTests
         Assert.True(p.Distinct().Count() > 5)
     End Sub
 
+    <Fact>
+    Public Sub SampleDataColumnGivesEveryValueItsChance()
+        Dim ws As Excel.Worksheet = NewColumns({"x"}, New Double() {1, 2, 3})
+        Submit("Sample Data Column", "txtc1=A   - x", "txtp1=1", "txtp2=300")
+        Assert.Empty(Messages)
+        ' 300 samples of one: each value about 100 times (standard deviation 8.2).
+        Dim picked = Enumerable.Range(2, 300).Select(Function(c) CDbl(ws.Cells(2, c).Value)).ToList()
+        For v As Double = 1 To 3
+            Assert.InRange(picked.Where(Function(x) x = v).Count(), 60, 140)
+        Next
+    End Sub
+
 End Class
