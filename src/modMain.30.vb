@@ -151,7 +151,7 @@ Error_Handler:
 
         'here we write to worksheet!
         If nWS Is Nothing Then
-            nWS = AddSheet("Unstack", 13.57, 13.57, 13.57, 13.57, 13.57, 13.57, 8.43, 8.43, 8.43, 8.43, 8.43, 8.43)
+            nWS = AddSheet("Stack", 13.57, 13.57, 13.57, 13.57, 13.57, 13.57, 8.43, 8.43, 8.43, 8.43, 8.43, 8.43)
         End If
 
         W = nWS.Cells(1, 1).End(Excel.XlDirection.xlToRight).Column

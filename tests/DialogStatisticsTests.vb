@@ -322,6 +322,7 @@ Public Class DialogStatisticsTests
         NewColumns({"a", "b"}, New Double() {1, 2}, New Double() {3})
         Submit("Stack columns", "txtcm1=A   - a, B   - b")
         Dim st As Excel.Worksheet = App.ActiveSheet
+        Assert.Same(Result("Stack"), st)
         Assert.Equal(3.0, CDbl(st.Range("A4").Value))
         Assert.Equal("b", st.Range("B4").Value)
         Submit("Unstack columns", "txtc1=A   - " & CStr(st.Range("A1").Value), "txtc2=B   - Subscript")
