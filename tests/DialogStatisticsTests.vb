@@ -291,7 +291,9 @@ Public Class DialogStatisticsTests
     Public Sub NormalityTest()
         Data()
         Submit("Normality Test", "txtc1=A   - Weight")
-        Assert.Equal(0.4563, Beside("Normality", "AD"))
+        ' Textbook A² (empirical CDF 1 after the last point), as scipy.stats.anderson: 0.4323.
+        Assert.Equal(0.4323, Beside("Normality", "AD"))
+        Assert.Equal(0.2233, Beside("Normality", "P Value"))
     End Sub
 
     <Fact>
@@ -320,6 +322,7 @@ Public Class DialogStatisticsTests
         NewColumns({"a", "b"}, New Double() {1, 2}, New Double() {3})
         Submit("Stack columns", "txtcm1=A   - a, B   - b")
         Dim st As Excel.Worksheet = App.ActiveSheet
+        Assert.Same(Result("Stack"), st)
         Assert.Equal(3.0, CDbl(st.Range("A4").Value))
         Assert.Equal("b", st.Range("B4").Value)
         Submit("Unstack columns", "txtc1=A   - " & CStr(st.Range("A1").Value), "txtc2=B   - Subscript")
@@ -460,6 +463,49 @@ Public Class DialogStatisticsTests
         ' r(Weight, Cnt) = 0.2095, so VIF = 1 / (1 - r^2) = 1.0459.
         Assert.Equal(1.0459, Beside("Regression", "Weight", 5))
         Assert.Equal(1.0459, Beside("Regression", "Cnt", 5))
+    End Sub
+
+    <Fact>
+    Public Sub RegressionWithoutConstantTakesTheResidualDofForP()
+        NewColumns({"Y", "X1", "X2"}, New Double() {3.1, 4.9, 7.2, 8.8, 11.3, 12.6, 15.2, 16.7}, New Double() {1, 2, 3, 4, 5, 6, 7, 8}, New Double() {2, 1, 4, 3, 6, 5, 8, 6})
+        Submit("Regression (Multiple Predictors)", "txtc1=A   - Y", "txtcm1=B   - X1, C   - X2", "ck1=false", "ck6=false")
+        ' t = 1.8917 on the ANOVA's 8 - 2 = 6 residual df: two-tailed P = 0.1074.
+        Assert.Equal(0.1074, Beside("Regression", "X2", 4))
+    End Sub
+
+    <Fact>
+    Public Sub OrdinalLogisticRegressionOrdersNumericLevelsAsNumbers()
+        NewColumns({"Y", "X"}, New Double() {5, 5, 10, 5, 10, 15, 10, 15, 10, 15, 15, 5}, New Double() {1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 3})
+        Submit("Ordinal Logistic Regression", "txtc1=A   - Y", "txtc2=B   - X", "cb2=Cov", "txtcm1=X")
+        ' Cumulative logit fitted by maximum likelihood with levels 5 < 10 < 15 (not "10" < "15" < "5").
+        Assert.Equal(-0.8786, Beside("Ordinal", "X"))
+        Assert.Equal(-7.4593, Beside("Ordinal", "Log-Likelihood"))
+    End Sub
+
+    <Fact>
+    Public Sub GenerateRandomDataPoissonAndHypergeometricHaveTheirMeans()
+        Dim ws As Excel.Worksheet = NewColumns({"x"}, New Double() {1})
+        Submit("Generate Random Data", "cb1=Poisson", "txtp1=2000", "cb2=B", "txtp2=4")
+        Submit("Generate Random Data", "cb1=Hypergeometric", "txtp1=2000", "cb2=C", "txtp2=10", "txtp3=30", "txtp4=100")
+        Assert.Empty(Messages)
+        ' Means 4 and 10 * 30 / 100 = 3, each within 4.5 standard errors (0.045, 0.031) of 2000 draws.
+        Dim p = Enumerable.Range(2, 2000).Select(Function(r) CDbl(ws.Cells(r, 2).Value)).ToList()
+        Dim h = Enumerable.Range(2, 2000).Select(Function(r) CDbl(ws.Cells(r, 3).Value)).ToList()
+        Assert.InRange(p.Average(), 3.8, 4.2)
+        Assert.InRange(h.Average(), 2.86, 3.14)
+        Assert.True(p.Distinct().Count() > 5)
+    End Sub
+
+    <Fact>
+    Public Sub SampleDataColumnGivesEveryValueItsChance()
+        Dim ws As Excel.Worksheet = NewColumns({"x"}, New Double() {1, 2, 3})
+        Submit("Sample Data Column", "txtc1=A   - x", "txtp1=1", "txtp2=300")
+        Assert.Empty(Messages)
+        ' 300 samples of one: each value about 100 times (standard deviation 8.2).
+        Dim picked = Enumerable.Range(2, 300).Select(Function(c) CDbl(ws.Cells(2, c).Value)).ToList()
+        For v As Double = 1 To 3
+            Assert.InRange(picked.Where(Function(x) x = v).Count(), 60, 140)
+        Next
     End Sub
 
 End Class
