@@ -273,7 +273,7 @@ Partial Public Class frmDialog
             AddLabel(lblp8, 11, "Tolerance (sigmas)")
             AddTextbox2(txtp8, 11, "6")
             AddEstimate(7, "Pooled Std Dev|Rbar|Sbar")
-            AddDisplay(7, "Cp & Pp|Z")
+            AddDisplay(7, "Cp & Pp|Z & Sigma")
             AddButtons(12)
             tab1_TabIndexChanged(tab1, EventArgs.Empty)
 
@@ -715,7 +715,7 @@ Partial Public Class frmDialog
         AddLabel(lblcb3, dNum, "Display")
         AddCombo(cb3, dNum, sList)
         AddLabel(lblcb4, dNum + 1, "Rates")
-        AddCombo(cb4, dNum + 1, "Parts per million|Percent")
+        AddCombo(cb4, dNum + 1, "Parts per million|Percentage")
     End Sub
 
     ''' <summary>

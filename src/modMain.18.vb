@@ -262,7 +262,7 @@ ErrorHandler:
         ' Cells(2, 64) is BL2, the first BPlotX value. It is blank when BXAdj(1) held the
         ' sentinel, so the rate plot is drawn instead of the binomial plot.
         If CStr(WS2.Cells(2, 64).value) = "" Then
-            PlotCapability_Rate("BB", "BF", "BG", "BH", "BI", "BJ", "Sample Size", "%Defective", "Rate of Defectives", 0, 7, 8, WS2)
+            PlotCapability_Rate("BC", "BF", "BG", "BH", "BI", "BJ", "Sample Size", "%Defective", "Rate of Defectives", 0, 7, 8, WS2)
         Else
             PlotCapability_RateConstant("BL", "BM", "Observed Defectives", "Expected Defectives", "Binomial Plot", 0, 7, 8, WS2)
         End If

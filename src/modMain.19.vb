@@ -111,7 +111,7 @@ Partial Module modMain
         ' An empty BK2 means the Poisson plot series is entirely the 1.0E+99 sentinel, so the
         ' defect rate chart is drawn instead of the Poisson plot.
         If CStr(ws.Cells(2, 63).Value) = "" Then
-            PlotCapability_Rate("BJ", "BB", "BA", "BH", "IV", "IV", "Sample Size", "DPU", "Defect Rate", 0, 3, 8, ws)
+            PlotCapability_Rate("BJ", "BI", "BH", "BH", "IV", "IV", "Sample Size", "DPU", "Defect Rate", 0, 3, 8, ws)
         Else
             PlotCapability_RateConstant("BK", "BL", "Observed Defects", "Expected Defects", "Poisson Plot", 0, 3, 8, ws)
         End If

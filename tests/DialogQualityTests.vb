@@ -352,4 +352,29 @@ Public Class DialogQualityTests
         Assert.Equal(1.0, ValueBeside(ws, "B", 3))
     End Sub
 
+    <Fact>
+    Public Sub CapabilityShowsZAndPercentages()
+        ' Pooled sigma 0.89302 / c4 0.98348: Z-USL (11 - 10.0125) / 0.90802 = 1.0875, Z-LSL 1.1151,
+        ' Z-Bench the normal quantile of the total 27.081 %; 13.840 % expected above the USL.
+        NewColumns({"Weight"}, W)
+        Submit("Capability Analysis (Normal)", Var, "txtp1=4", "txtp2=9", "txtp3=11", "cb3=Z & Sigma", "cb4=Percentage")
+        Dim ws As Excel.Worksheet = Result("CapabilityN")
+        NearAll({0.6104, 1.0875, 1.1151}, {ValueBeside(ws, "Z"), ValueBeside(ws, "Z-USL"), ValueBeside(ws, "Z-LSL")}, 0.0002)
+        Near(13.8401, ValueBeside(ws, "%>USL", 3), 0.0002)
+    End Sub
+
+    <Fact>
+    Public Sub CapabilityRateChartsPlotEachSampleAtItsSize()
+        ' Sizes differ: 14 defectives in 205 units, 6.8293 % on average; each DPU sits at its size.
+        Dim data As Excel.Worksheet = NewColumns({"Defects", "Size"}, New Double() {3, 5, 2, 4}, New Double() {50, 60, 40, 55})
+        Submit("Capability Analysis (Binomial)", "txtc1=A   - Defects", "txtc2=B   - Size")
+        Dim rate As Excel.Chart = CType(Result("CapabilityB").ChartObjects(3), Excel.ChartObject).Chart
+        NearAll({6.8293, 6.8293, 6.8293, 6.8293}, CType(rate.SeriesCollection(2), Excel.Series).ValueList(), 0.0001)
+        data.Activate()
+        Submit("Capability Analysis (Poisson)", "txtc1=A   - Defects", "txtc2=B   - Size")
+        rate = CType(Result("CapabilityP").ChartObjects(3), Excel.ChartObject).Chart
+        Assert.Equal({50.0, 60, 40, 55}, CType(rate.SeriesCollection(1), Excel.Series).XValueList())
+        NearAll({0.06, 0.083333, 0.05, 0.072727}, CType(rate.SeriesCollection(1), Excel.Series).ValueList(), 0.000001)
+    End Sub
+
 End Class
