@@ -276,7 +276,7 @@ Partial Public Class clsMethod
 
     Public Sub GageRunOutput(ByRef dy() As Double, ByRef dpart() As String, ByRef dop() As String, ByRef dtrial() As String, _
                              ByVal HistMean As String, ByRef RunX() As Double, ByRef RunY(,) As Double, ByRef MeanY() As Double, _
-                             ByRef PartLabel() As String, ByRef OpLabel() As String, ByVal ErrorCode As String)
+                             ByRef PartLabel() As String, ByRef OpLabel() As String, ByRef ErrorCode As String)
 
         Dim UniquePart(), UniqueOp() As String
         Dim dAnova() As Double

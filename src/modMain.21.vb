@@ -68,6 +68,7 @@ Partial Module modMain
         t7Str = ReadName(aWS, txtOperator.Substring(0, 3), 1)
         '4. Operations
         cls1.GageCrossedOutput(t2vec, t4vec, t6vec, Study_Var, Process_Tolerance, Method, t5vec, t2Mat, t1)
+        If t1 <> "" Then GoTo L0
         cls1.GageCrossedPlotOutput(t2vec, t4vec, t6vec, PartX, PartMeanX, PartMeanY, OperatorX, OperatorMeanX, OperatorMeanY, OperatorPartY, t12, t13, t14)
         '
         '5. Output - ANOVA or Excel Display
@@ -418,7 +419,8 @@ Partial Module modMain
         Exit Sub
         '
 L0:
-123:    MsgBox("Cannot proceed with data provided")
+123:    If t1 = "" Then t1 = "Cannot proceed with data provided"
+        MsgBox(t1)
     End Sub
 
 #End Region

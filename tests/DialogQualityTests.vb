@@ -377,4 +377,16 @@ Public Class DialogQualityTests
         NearAll({0.06, 0.083333, 0.05, 0.072727}, CType(rate.SeriesCollection(1), Excel.Series).ValueList(), 0.000001)
     End Sub
 
+    <Fact>
+    Public Sub GageStudiesOnUnbalancedDataSaySoAndAddNoSheet()
+        GageSheet()
+        CType(App.ActiveSheet, Excel.Worksheet).Range("A31:E31").Delete()
+        Dim n As Integer = App.ActiveWorkbook.Sheets.Count
+        Submit("Gage Run Chart", "txtc1=A   - Part", "txtc2=B   - Operator", "txtc3=C   - Measurement")
+        Assert.Equal({"Design unbalanced"}, Messages)
+        Submit("Gage R and R", "txtc1=A   - Part", "txtc2=B   - Operator", "txtc3=C   - Measurement")
+        Assert.Equal({"Design must be balanced and with replicates"}, Messages)
+        Assert.Equal(n, App.ActiveWorkbook.Sheets.Count)
+    End Sub
+
 End Class
