@@ -92,8 +92,9 @@ Partial Module modMain
         Call FormatBorder(ws1, 1, 1, 6, 1, 44, False, False)
         Call FormatBorder(ws1, 2, 1, 6, 7, 2, False, False)
         Call FormatBorder(ws1, 9, 1, 6, UBound(Results) + 2, 2, False, False)
-        ' Chart source data goes in columns AA to AC, and PlotGageLB reads AveBias from column AC.
+        ' Chart source data goes in columns AA to AC; PlotGageLB reads AveBias from AC in BA's order.
         DV(ws1, 1, 27, "Bias", 0, False, 8, False) : DV(ws1, 1, 28, "Reference", 0, False, 8, False) : DV(ws1, 1, 29, "AveBias", 0, False, 8, False)
+        Array.Sort(Reference.Clone, AveBias, 1, UBound(AveBias))
         For i = 1 To UBound(Bias)
             DV(ws1, i + 1, 27, Bias(i), 0, False, 8, False) : DV(ws1, i + 1, 28, Reference(i), 0, False, 8, False) : DV(ws1, i + 1, 29, AveBias(i), 0, False, 8, False)
         Next

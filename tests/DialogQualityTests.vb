@@ -389,4 +389,14 @@ Public Class DialogQualityTests
         Assert.Equal(n, App.ActiveWorkbook.Sheets.Count)
     End Sub
 
+    <Fact>
+    Public Sub GageLinearityPlotsEachAverageBiasAtItsReference()
+        ' Rows in falling reference order: average bias 0.025 at 2, 0.05 at 4 and 0.15 at 6.
+        NewColumns({"Part", "Reference", "Measurement"}, New Double() {3, 3, 2, 2, 1, 1}, New Double() {6, 6, 4, 4, 2, 2}, New Double() {6.2, 6.1, 4.1, 4, 2.05, 2})
+        Submit("Gage Linearity and Bias Study", "txtc1=A   - Part", "txtc2=B   - Reference", "txtc3=C   - Measurement", "txtp1=10")
+        Dim ave As Excel.Series = CType(Result("GageLB").ChartObjects(1), Excel.ChartObject).Chart.SeriesCollection(2)
+        Assert.Equal({2.0, 2, 4, 4, 6, 6}, ave.XValueList())
+        NearAll({0.025, 0.025, 0.05, 0.05, 0.15, 0.15}, ave.ValueList(), 0.000001)
+    End Sub
+
 End Class
