@@ -126,7 +126,7 @@ Partial Public Class clsMethod
             Else
                 FailP(I) = ML(I) / y(I) / (y(I) - ML(I))
             End If
-            Harz(I) = 1 / (y(I) - (ML(I) - 1))
+            Harz(I) = ML(I) / y(I)
         Next I
 
         For I = 1 To UBound(FailP)

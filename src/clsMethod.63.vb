@@ -609,8 +609,8 @@ Partial Public Class clsMethod
         ReDim tempU(3)
 
         ' Row 1 never gets a t statistic. For rows 2 and 3, t = estimate / SE and the two-sided p
-        ' = 2·Φ(−|t|); t = 2.5 gives p ≈ 0.0124. Bounds are estimate·exp(∓z·SE/estimate); estimate
-        ' 2, SE 0.5 and z 1.96 give 1.225 to 3.265.
+        ' = 2·Φ(−|t|); t = 2.5 gives p ≈ 0.0124. Row 1's bounds are estimate·exp(∓z·SE/estimate)
+        ' (estimate 2, SE 0.5 and z 1.96 give 1.225 to 3.265); rows 2 and 3 take estimate ∓ z·SE.
         For i = 1 To 3
 
             If i = 1 Then
@@ -642,9 +642,9 @@ Partial Public Class clsMethod
 
                 If tSigma_ML(i) <> (10 ^ 99) Then
 
-                    tempL(i) = Para_OLS(i) / Math.Exp(Z_pormit * tSigma_ML(i) / Para_OLS(i))
+                    tempL(i) = If(i = 1, Para_OLS(i) / Math.Exp(Z_pormit * tSigma_ML(i) / Para_OLS(i)), Para_OLS(i) - Z_pormit * tSigma_ML(i))
 
-                    tempU(i) = Para_OLS(i) * Math.Exp(Z_pormit * tSigma_ML(i) / Para_OLS(i))
+                    tempU(i) = If(i = 1, Para_OLS(i) * Math.Exp(Z_pormit * tSigma_ML(i) / Para_OLS(i)), Para_OLS(i) + Z_pormit * tSigma_ML(i))
                 Else
 
                     tempL(i) = 10 ^ 99

@@ -60,9 +60,9 @@ Partial Public Class clsMethod
                     ' The four ranges meet at 0.2, 0.34 and 0.6, so every finite mu gets exactly
                     ' one formula.
                     If mu < 0.2 Then
-                        pvalue = Math.Exp(-13.436 + 101.14 * (mu) - 223.73 * (mu) ^ 2)
+                        pvalue = 1 - Math.Exp(-13.436 + 101.14 * (mu) - 223.73 * (mu) ^ 2)
                     ElseIf mu >= 0.2 And mu < 0.34 Then
-                        pvalue = Math.Exp(-8.318 + 42.796 * (mu) - 59.938 * (mu) ^ 2)
+                        pvalue = 1 - Math.Exp(-8.318 + 42.796 * (mu) - 59.938 * (mu) ^ 2)
                     ElseIf mu >= 0.34 And mu < 0.6 Then
                         pvalue = Math.Exp(0.9177 - 4.279 * (mu) - 1.38 * (mu) ^ 2)
                     ElseIf mu >= 0.6 Then

@@ -31,7 +31,7 @@ Partial Public Class frmDialog
             AddButtons(5)
 
         ElseIf formName = "Pareto Chart" Or formName = "Pie Chart" Then
-            ' Categories beyond the cumulative percentage given are combined into one.
+            ' Categories whose own share is at or below the percentage given are combined into one.
             AddListbox(6)
             AddLabel(lblc1, 1, "Categories")
             AddTextbox(txtc1, 1)
@@ -39,7 +39,7 @@ Partial Public Class frmDialog
             AddTextbox(txtc2, 2)
             AddLabel(lblc3, 3, "By Variable (optional)")
             AddTextbox(txtc3, 3)
-            AddLabel(lblp1, 4, "Combine after % (optional)")
+            AddLabel(lblp1, 4, "Combine at or below % (optional)")
             AddTextbox2(txtp1, 4)
             AddButtons(6)
 
@@ -63,7 +63,7 @@ Partial Public Class frmDialog
             AddTextbox(txtc1, 1)
             AddLabel(lblc2, 2, "By Variable (optional)")
             AddTextbox(txtc2, 2)
-            AddLabel(lblc3, 3, "Bin Boundaries (optional)")
+            AddLabel(lblc3, 3, "Bin Midpoints (optional)")
             AddTextbox(txtc3, 3)
             AddLabel(lblck1, 4, "Fit normal curve")
             AddCheckbox(ck1, 4)
@@ -179,6 +179,7 @@ Partial Public Class frmDialog
             AddTab1(2, "Terms|Graphs")
             AddLabel(lblcb1, 3, "Include terms up to order")
             AddCombo(cb1, 3, DOEOrders(nFactor), Math.Min(1, Math.Max(nFactor - 1, 0)))
+            If Not aWS Is Nothing AndAlso CStr(aWS.Range("CA2").Value) = "1" Then cb1.Items.Clear() : cb1.Items.Add("1") : cb1.SelectedIndex = 0
             Me.Controls.Add(feTerms)
             feTerms.Left = 187
             feTerms.Top = 10 + 3 * 26
@@ -897,7 +898,7 @@ Partial Public Class frmDialog
         AddCheckbox(ck4, dNum + 4)
         AddLabel(lblp3, dNum + 5, "Times (e.g. 100, 200)")
         AddTextbox2(txtp3, dNum + 5)
-        AddLabel(lblp4, dNum + 6, "Fixed scale (optional)")
+        AddLabel(lblp4, dNum + 6, "Fixed shape (Weibull) or scale")
         AddTextbox2(txtp4, dNum + 6)
     End Sub
 

@@ -294,6 +294,7 @@ Partial Module modMain
             If Name2 <> "" And Name3 <> "" Then
                 Dim hData() As Double = ReadDouble(tWS, GetLetter(j))
                 Dim hName As String = ReadName(tWS, GetLetter(j), 1)
+                If txtInterval = "" Then Interval = Nothing
                 cls1.HistogramOutput(hData, Interval, Bins, Frequency, Normal)
                 ' Each series gets a three-column block and a chart 24 rows below the previous
                 ' one. For example, DataCol 27 and j = 3 give columns 33 to 35 (AG to AI) and a

@@ -211,6 +211,8 @@ Public Class DialogGraphTests
         Assert.Equal(4.5165, CDbl(ValueBeside(res, "Intercept")))
         Assert.Equal(0.0025, CDbl(ValueBeside(res, "Stress")))
         Assert.Equal(1.9934, CDbl(ValueBeside(res, "Shape")))
+        ' A coefficient's limits are estimate -/+ z * SE: 0.0025 -/+ 1.96 * 0.006.
+        Assert.Equal(New Double() {-0.0093, 0.0143}, {CDbl(ValueBeside(res, "Stress", 5)), CDbl(ValueBeside(res, "Stress", 6))})
     End Sub
 
     <Fact>
@@ -281,6 +283,64 @@ Public Class DialogGraphTests
         Dim design As Excel.Worksheet = App.ActiveSheet
         Assert.Equal("Temp", CStr(design.Range("E1").Value))
         Assert.Equal("Speed", CStr(design.Range("J1").Value))
+    End Sub
+
+    <Fact>
+    Public Sub ProbabilityPlotPValueOfASmallAndersonDarlingStatistic()
+        Dim data As Excel.Worksheet = NewColumns({"N", "L"}, New Double() {6.7, 10.1, 8.1, 11.5, 5.9, 8.2, 11.4, 12.3, 5.7, 9.0}, New Double() {1.9, 3.6, 2.6, 2.0, 3.3, 4.1, 1.2, 2.4, 1.7, 2.5})
+        ' A* = 0.294 and 0.173: p = 1 - exp(-8.318 + 42.796 A* - 59.938 A*^2) and
+        ' 1 - exp(-13.436 + 101.14 A* - 223.73 A*^2), as the Normality Test has them.
+        Submit("Probability Plot", "txtc1=A   - N", "cb1=Normal")
+        Assert.Equal(0.6, CDbl(Result("Probability").Range("E3").Value))
+        data.Activate()
+        Submit("Probability Plot", "txtc1=B   - L", "cb1=Lognormal")
+        Assert.Equal(0.928, CDbl(Result("Probability").Range("E3").Value))
+    End Sub
+
+    <Fact>
+    Public Sub HistogramByVariableGivesEachGroupItsOwnBars()
+        NewSheet({"Weight", "Group"}, {1.2, "a"}, {2.3, "a"}, {2.9, "a"}, {3.1, "a"}, {3.4, "a"}, {4.4, "a"}, {5.2, "a"}, {5.9, "a"}, {21, "b"}, {22.5, "b"}, {23, "b"}, {24.1, "b"})
+        Submit("Histogram", "txtc1=A   - Weight", "txtc2=B   - Group")
+        Dim res As Excel.Worksheet = Result("Histogram")
+        Assert.Equal(New Double() {21, 22, 23, 24, 1, 0, 2, 1}, {res.Range("AD2").Value, res.Range("AD3").Value, res.Range("AD4").Value, res.Range("AD5").Value, res.Range("AE2").Value, res.Range("AE3").Value, res.Range("AE4").Value, res.Range("AE5").Value}.Select(Function(v) CDbl(v)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub DialogLabelsSayWhatTheRoutinesDo()
+        Dim f As Form
+        NewColumns({"X"}, New Double() {1, 2})
+        For Each c As String() In {New String() {"Histogram", "lblc3", "Bin Midpoints (optional)"}, New String() {"Pareto Chart", "lblp1", "Combine at or below % (optional)"}, New String() {"Parametric Distribution Analysis (R)", "lblp4", "Fixed shape (Weibull) or scale"}}
+            f = Open(c(0))
+            Assert.Equal(c(2), f.Controls.Find(c(1), True)(0).Text)
+            f.Close()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub APlackettBurmanDesignIsAnalysedForMainEffects()
+        Dim design As Excel.Worksheet
+        NewColumns({"X"}, New Double() {1})
+        Submit("Create Factorial Design", "cb1=Plackett-Burman design", "cb2=7", "ck1=false")
+        design = App.ActiveSheet
+        ' y = 20 + 3A - 2B + 1.5C in coded units plus a little noise over the 12 runs; least
+        ' squares on A to G gives A's effect 6.0333.
+        design.Range("L1").Value = "Y"
+        For r As Integer = 2 To 13
+            design.Cells(r, 12).Value = 20 + 3 * CDbl(design.Cells(r, 5).Value) - 2 * CDbl(design.Cells(r, 6).Value) + 1.5 * CDbl(design.Cells(r, 7).Value) + 0.1 * (r Mod 3)
+        Next r
+        ' The dialog offers main effects only, so the default run fits A to G and no AB.
+        Submit("Analyze Factorial Design", "txtc1=L   - Y")
+        Assert.Equal(New String() {}, Messages)
+        Assert.Equal(6.0333, CDbl(ValueBeside(Result("DOE_A"), "A")))
+        Assert.Null(ValueBeside(Result("DOE_A"), "AB"))
+    End Sub
+
+    <Fact>
+    Public Sub NonparametricHazardOfTiedFailuresIsFailedOverAtRisk()
+        NewSheet({"Time", "Censor"}, {5, "F"}, {8, "F"}, {10, "F"}, {10, "F"}, {12, "F"}, {15, "F"}, {18, "C"}, {20, "F"}, {22, "F"}, {25, "F"}, {27, "F"}, {30, "C"}, {33, "F"}, {35, "F"}, {40, "F"}, {45, "F"})
+        Submit("Nonparametric Distribution Analysis (R)", "txtc1=A   - Time", "txtc3=B   - Censor", "cb2=C")
+        ' Two of the 14 at risk fail at 10.
+        Assert.Equal(0.1429, CDbl(Result("Reliability").Range("H15").Value))
     End Sub
 
 End Class
