@@ -179,6 +179,7 @@ Partial Public Class frmDialog
             AddTab1(2, "Terms|Graphs")
             AddLabel(lblcb1, 3, "Include terms up to order")
             AddCombo(cb1, 3, DOEOrders(nFactor), Math.Min(1, Math.Max(nFactor - 1, 0)))
+            ' CA2 holds the design type; a Plackett-Burman design (1) estimates main effects only.
             If Not aWS Is Nothing AndAlso CStr(aWS.Range("CA2").Value) = "1" Then cb1.Items.Clear() : cb1.Items.Add("1") : cb1.SelectedIndex = 0
             Me.Controls.Add(feTerms)
             feTerms.Left = 187
