@@ -50,8 +50,9 @@ Partial Public Class clsMethod
             For i = 1 To UBound(ModX)
                 ModX(i) = 1
             Next i
-            ' Arrays are reference types, so these logs also replace the caller's values. A zero
-            ' gives -Infinity and a negative value gives NaN.
+            ' The logs go into a copy, so the caller's values stay as read. A zero gives
+            ' -Infinity and a negative value gives NaN.
+            dy = dy.Clone
             For i = 1 To UBound(dy)
                 dy(i) = Log(dy(i))
             Next i

@@ -843,8 +843,16 @@ Partial Public Class frmDialog
 
         lbAvailable.Items.Clear()
         lbSelected.Items.Clear()
-        If nFactor < 1 Or nFactor > 15 Then Exit Sub
+        If nFactor < 1 Then Exit Sub
         If IsNumeric(cb1.Text) Then nOrder = CInt(cb1.Text) Else nOrder = 1
+        ' Only a Plackett-Burman design has more than 15 factors; it takes its main effects,
+        ' named A to Z, then AA, AB, ... as GetIndex reads them.
+        If nFactor > 15 Then
+            For k = 1 To nFactor
+                lbSelected.Items.Add(GetLetter(k))
+            Next k
+            Exit Sub
+        End If
         ' Terms by order, and within an order in the order of their letters.
         For k = 1 To nFactor
             For nMask = 1 To 2 ^ nFactor - 1

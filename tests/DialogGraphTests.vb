@@ -336,6 +336,27 @@ Public Class DialogGraphTests
     End Sub
 
     <Fact>
+    Public Sub APlackettBurmanDesignOfMoreThanFifteenFactorsIsAnalysedForMainEffects()
+        Dim design As Excel.Worksheet
+        NewColumns({"X"}, New Double() {1})
+        Submit("Create Factorial Design", "cb1=Plackett-Burman design", "cb2=17", "ck1=false")
+        design = App.ActiveSheet
+        ' y = 20 + 3A over the 20 runs plus a little noise; the design is orthogonal, so A's
+        ' coefficient is the mean of A*y and its effect twice that.
+        Dim y As Double, ay As Double = 0
+        design.Range("V1").Value = "Y"
+        For r As Integer = 2 To 21
+            y = 20 + 3 * CDbl(design.Cells(r, 5).Value) + 0.1 * (r Mod 3)
+            design.Cells(r, 22).Value = y
+            ay += CDbl(design.Cells(r, 5).Value) * y / 20
+        Next r
+        Submit("Analyze Factorial Design", "txtc1=V   - Y")
+        Assert.Equal(New String() {}, Messages)
+        Assert.Equal(Math.Round(2 * ay, 4), CDbl(ValueBeside(Result("DOE_A"), "A")))
+        Assert.Equal(2.0, CDbl(ValueBeside(Result("DOE_A"), "Residual Error")))
+    End Sub
+
+    <Fact>
     Public Sub NonparametricHazardOfTiedFailuresIsFailedOverAtRisk()
         NewSheet({"Time", "Censor"}, {5, "F"}, {8, "F"}, {10, "F"}, {10, "F"}, {12, "F"}, {15, "F"}, {18, "C"}, {20, "F"}, {22, "F"}, {25, "F"}, {27, "F"}, {30, "C"}, {33, "F"}, {35, "F"}, {40, "F"}, {45, "F"})
         Submit("Nonparametric Distribution Analysis (R)", "txtc1=A   - Time", "txtc3=B   - Censor", "cb2=C")

@@ -133,6 +133,16 @@ Public Class DialogQualityTests
     End Sub
 
     <Fact>
+    Public Sub ZMRRelativeToSizeTakesMovingRangesOfTheChartedZ()
+        ' The Z chart and the MR chart are computed from the same column read once; each
+        ' moving range is the distance between two charted Z values, not of their logs again.
+        NewSheet({"Value", "Part"}, {10.2, "A"}, {9.8, "A"}, {10.4, "A"}, {10.1, "A"}, {9.7, "A"}, {25.3, "B"}, {24.1, "B"}, {26.0, "B"}, {24.8, "B"}, {25.5, "B"}, {10.0, "A"}, {10.3, "A"}, {9.9, "A"}, {10.6, "A"}, {50.2, "C"}, {49.1, "C"}, {51.3, "C"}, {50.6, "C"}, {49.8, "C"}, {58.0, "C"})
+        Submit("Z-MR", "txtc1=A   - Value", "txtc2=B   - Part", "cb1=Relative to size")
+        Dim ws As Excel.Worksheet = Result("Z-MR")
+        NearAll({0.2176, -0.7363, 0.6806, 0.9539, 1.4169}, {CDbl(ws.Cells(2, 28).Value), CDbl(ws.Cells(3, 28).Value), CDbl(ws.Cells(4, 28).Value), CDbl(ws.Cells(3, 54).Value), CDbl(ws.Cells(4, 54).Value)}, 0.0001)
+    End Sub
+
+    <Fact>
     Public Sub PChart()
         NewColumns({"Defectives", "Size"}, New Double() {3, 5, 2, 4, 6, 1, 3, 4, 2, 5}, Enumerable.Repeat(50.0, 10).ToArray())
         Submit("P", "txtc1=A   - Defectives", "txtc2=B   - Size")
