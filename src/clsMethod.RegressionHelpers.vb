@@ -224,7 +224,7 @@ Lerror:
         NewLPL = dFitaLCL
         NewUPL = dFitaUCL
     End Sub
-    Public Sub RegressionCheck(ByVal M_X As Double(,), ByVal M_Xname As String(), ByVal FitIntercept As Boolean)
+    Public Sub RegressionCheck(ByRef M_X As Double(,), ByRef M_Xname As String(), ByVal FitIntercept As Boolean)
         'To check if Coloums have identity values and remove repeat coloum
         Dim iIndexC As Integer
         Dim iIndexT As Integer

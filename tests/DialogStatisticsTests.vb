@@ -214,6 +214,11 @@ Public Class DialogStatisticsTests
         Submit("Regression (Multiple Predictors)", "txtc1=C   - Y2", "txtcm1=A   - Weight, D   - Cnt")
         Assert.Equal(0.94, Beside("Regression", "R-Sq"))
         Assert.Equal(-0.0518, Beside("Regression", "Cnt"))
+        ' X2 repeats X1, so the fit leaves it out and keeps X1 and X3.
+        NewColumns({"Y", "X1", "X2", "X3"}, New Double() {3.1, 4.9, 7.2, 8.8, 11.1, 13.2, 14.8, 17.1},
+                   New Double() {1, 2, 3, 4, 5, 6, 7, 8}, New Double() {1, 2, 3, 4, 5, 6, 7, 8}, New Double() {2, 1, 5, 3, 4, 7, 6, 9})
+        Submit("Regression (Multiple Predictors)", "txtc1=A   - Y", "txtcm1=B   - X1, C   - X2, D   - X3")
+        Assert.Equal(0.1083, Beside("Regression", "X3"))
     End Sub
 
     <Fact>
