@@ -175,7 +175,6 @@ Partial Public Class clsMethod
         dFUpper = 1.012
         dFLower = oExcel.WorksheetFunction.FInv(0.975, dDf1Lower, dDf2Lower)
         dFUpper = oExcel.WorksheetFunction.FInv(0.025, dDf1Upper, dDf2Upper)
-        On Error GoTo 0
 
         dLower = dDf1Lower * dFLower / (dDf2Lower + dDf1Lower * dFLower)
         dUpper = dDf1Upper * dFUpper / (dDf2Upper + dDf1Upper * dFUpper)
@@ -188,7 +187,8 @@ Partial Public Class clsMethod
         dPpmUpper = dUpper * 1000000.0
 
         ' Z is positive below one half. A larger proportion gives a smaller Z, so the bounds are
-        ' swapped below.
+        ' swapped below. NormSInv rejects a proportion of 0 or 1, and that Z stays at 1E+99.
+        dZ = 1.0E+99 : dZLower = 1.0E+99 : dZUpper = 1.0E+99
         If dP < 0.5 Then
             dZ = Abs(oExcel.WorksheetFunction.NormSInv(dP))
             dZLower = Abs(oExcel.WorksheetFunction.NormSInv(dLower))
@@ -202,6 +202,7 @@ Partial Public Class clsMethod
                 dZUpper = -1 * Abs(oExcel.WorksheetFunction.NormSInv(dUpper))
             End If
         End If
+        On Error GoTo 0
 
         If dZLower > dZUpper Then
             dTemp = dZLower

@@ -187,8 +187,8 @@ ErrorHandler:
         DV(WS2, 2, 4, "95% CI - Upper", 1, False, 8, False)
         DV(WS2, 2, 5, "Target", 1, False, 8, False)
 
-        ' Outputs 1 to 12 are written without the sentinel check. Only output 13 (Target) may be
-        ' missing.
+        ' Outputs 1 to 9 are written without the sentinel check. The Z outputs 10 to 12 and
+        ' output 13 (Target) may be missing.
         DV(WS2, 3, 2, CStr(Math.Round(CapabilityOutput(1), iDecimal)), 3, False, 8, False)
         DV(WS2, 3, 3, CStr(Math.Round(CapabilityOutput(2), iDecimal)), 3, False, 8, False)
         DV(WS2, 3, 4, CStr(Math.Round(CapabilityOutput(3), iDecimal)), 3, False, 8, False)
@@ -202,9 +202,9 @@ ErrorHandler:
         DV(WS2, 5, 3, CStr(Math.Round(CapabilityOutput(8), iDecimal)), 3, False, 8, False)
         DV(WS2, 5, 4, CStr(Math.Round(CapabilityOutput(9), iDecimal)), 3, False, 8, False)
 
-        DV(WS2, 6, 2, CStr(Math.Round(CapabilityOutput(cm), iDecimal)), 3, False, 8, False)
-        DV(WS2, 6, 3, CStr(Math.Round(CapabilityOutput(cl), iDecimal)), 3, False, 8, False)
-        DV(WS2, 6, 4, CStr(Math.Round(CapabilityOutput(cg), iDecimal)), 3, False, 8, False)
+        If CapabilityOutput(cm) <> 1.0E+99 Then DV(WS2, 6, 2, CStr(Math.Round(CapabilityOutput(cm), iDecimal)), 3, False, 8, False)
+        If CapabilityOutput(cl) <> 1.0E+99 Then DV(WS2, 6, 3, CStr(Math.Round(CapabilityOutput(cl), iDecimal)), 3, False, 8, False)
+        If CapabilityOutput(cg) <> 1.0E+99 Then DV(WS2, 6, 4, CStr(Math.Round(CapabilityOutput(cg), iDecimal)), 3, False, 8, False)
 
         FormatBorder(WS2, 1, 1, 6, 1, 44, False, False)
         FormatBorder(WS2, 2, 1, 6, 6, 2, False, False)

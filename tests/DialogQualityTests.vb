@@ -317,6 +317,13 @@ Public Class DialogQualityTests
         Dim ws As Excel.Worksheet = Result("CapabilityB")
         Assert.Equal(0.07, ValueBeside(ws, "Average P"), 4)
         Assert.Equal(1.4758, ValueBeside(ws, "Process Z"), 4)
+        ' No defectives: Z and its upper bound have no finite value and stay blank.
+        NewColumns({"Defectives", "Size"}, New Double() {0, 0, 0, 0}, New Double() {50, 50, 50, 50})
+        Submit("Capability Analysis (Binomial)", "txtc1=A   - Defectives", "txtc2=B   - Size")
+        ws = Result("CapabilityB")
+        Assert.Equal(0.0183, ValueBeside(ws, "Average P", 3), 4)
+        Assert.Equal(2.0907, ValueBeside(ws, "Process Z", 2), 4)
+        Assert.Null(ws.Cells(6, 2).Value)
     End Sub
 
     <Fact>
