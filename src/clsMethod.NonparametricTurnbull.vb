@@ -192,19 +192,20 @@ Partial Public Class clsMethod
 
     ''' <summary>
     ''' Rows whose ends both differ from 1E+99 and that strictly overlap another such row are
-    ''' removed. One row is appended in their place, spanning the largest flagged start to the
-    ''' smallest flagged end and holding their summed counts. Example: [2,6] and [4,8] become [4,6].
-    ''' Rows that only share an endpoint are kept.
+    ''' removed. Each flagged row joins the group of the lowest row it overlaps (or its own), and one
+    ''' row per group is appended, spanning the group's largest start to its smallest end and
+    ''' holding its summed counts. Example: [2,6] and [4,8] become [4,6], and [20,26] and [24,28]
+    ''' beside them become [24,26]. Rows that only share an endpoint are kept.
     ''' </summary>
     Public Sub HandleOverlap(ByRef SA() As Double, ByRef EA() As Double, ByRef FA() As Double)
 
         Dim EX0() As Double, NPM() As Double, NPEM() As Double
         Dim NPMax() As Double, SAx() As Double, EAx() As Double, FAx() As Double
-        Dim OverLap() As Boolean, ExcSum As Double
-        Dim inr As Integer, jnr As Integer, i As Integer, P0 As Double, Q0 As Double, MFlag As Boolean
+        Dim OverLap() As Boolean, ExcSum() As Double, Grp() As Integer
+        Dim inr As Integer, jnr As Integer, i As Integer, P0() As Double, Q0() As Double, MFlag() As Boolean
         Dim N1 As Double, N2 As Double
 
-        ReDim OverLap(UBound(SA))
+        ReDim OverLap(UBound(SA)), Grp(UBound(SA)), P0(UBound(SA)), Q0(UBound(SA)), MFlag(UBound(SA)), ExcSum(UBound(SA))
 
         For inr = 1 To UBound(SA)
             For jnr = 1 To UBound(SA)
@@ -213,30 +214,30 @@ Partial Public Class clsMethod
                         If SA(inr) > SA(jnr) And SA(inr) < EA(jnr) Or EA(inr) > SA(jnr) And EA(inr) < EA(jnr) Then
                             OverLap(inr) = True
                             OverLap(jnr) = True
+                            If Grp(inr) = 0 Or jnr < Grp(inr) Then Grp(inr) = Math.Min(inr, jnr)
+                            If Grp(jnr) = 0 Or inr < Grp(jnr) Then Grp(jnr) = Math.Min(inr, jnr)
                         End If
                     End If
                 End If
             Next jnr
         Next inr
-        MFlag = False
         For i = 1 To UBound(OverLap)
             If OverLap(i) = True Then
-                If MFlag = False Then
-                    P0 = SA(i)
-                    Q0 = EA(i)
-                    MFlag = True
+                If MFlag(Grp(i)) = False Then
+                    P0(Grp(i)) = SA(i)
+                    Q0(Grp(i)) = EA(i)
+                    MFlag(Grp(i)) = True
                 Else
-                    If P0 < SA(i) Then
-                        P0 = SA(i)
+                    If P0(Grp(i)) < SA(i) Then
+                        P0(Grp(i)) = SA(i)
                     End If
-                    If Q0 > EA(i) Then
-                        Q0 = EA(i)
+                    If Q0(Grp(i)) > EA(i) Then
+                        Q0(Grp(i)) = EA(i)
                     End If
                 End If
             End If
         Next i
         N2 = 0
-        ExcSum = 0
         For i = 1 To UBound(OverLap)
             If OverLap(i) = False Then
                 N2 = N2 + 1
@@ -245,16 +246,18 @@ Partial Public Class clsMethod
                 EAx(N2) = EA(i)
                 FAx(N2) = FA(i)
             Else
-                ExcSum = ExcSum + FA(i)
+                ExcSum(Grp(i)) = ExcSum(Grp(i)) + FA(i)
             End If
         Next i
-        If MFlag = True Then
-            N2 = N2 + 1
-            ReDim Preserve SAx(N2), EAx(N2), FAx(N2)
-            SAx(N2) = P0
-            EAx(N2) = Q0
-            FAx(N2) = ExcSum
-        End If
+        For i = 1 To UBound(OverLap)
+            If MFlag(i) = True Then
+                N2 = N2 + 1
+                ReDim Preserve SAx(N2), EAx(N2), FAx(N2)
+                SAx(N2) = P0(i)
+                EAx(N2) = Q0(i)
+                FAx(N2) = ExcSum(i)
+            End If
+        Next i
         SA = SAx
         EA = EAx
         FA = FAx

@@ -134,6 +134,12 @@ Public Class NumericsJobTests
         Assert.Equal(2.429, Num(res, 15, 3), 2)
         Assert.Equal(11.022, Num(res, 16, 2), 2)
         Assert.Equal(1.776, Num(res, 16, 3), 2)
+        ' Least squares merges each of the two far-apart pairs of overlapping intervals on its own.
+        ws = NewColumns({"S", "E", "N"}, New Double() {2, 4, 20, 24, 10, 30}, New Double() {6, 8, 26, 28, 12, 34}, New Double() {3, 5, 4, 2, 6, 3})
+        MelriMex.modMain.PMARS(ws, "Parametric Distribution Analysis (A)", "A  ", "B  ", "C  ", "", "", "Weibull", "Least squares", "Turnbull", 0.95, True)
+        res = App.ActiveSheet
+        Assert.Equal(23.0, Num(res, 10, 6))
+        Assert.Equal(1.065, Num(res, 6, 4), 3)
     End Sub
 
     <Fact>
