@@ -197,9 +197,7 @@ Module modStat
 
     Public Function ComP25(ByVal dataarray() As Double) As Double
         Dim getData() As Double
-        ' This copies the reference, not the data, so the sort below reorders the caller's array
-        ' as well.
-        getData = dataarray
+        getData = dataarray.Clone
         Array.Sort(getData, 1, UBound(getData, 1))
 
         If ComCount(dataarray) = 1 Then
@@ -234,7 +232,7 @@ Module modStat
 
     Public Function ComP75(ByVal dataarray() As Double) As Double
         Dim getData() As Double
-        getData = dataarray
+        getData = dataarray.Clone
         Array.Sort(getData, 1, UBound(getData, 1))
 
         If ComCount(dataarray) = 1 Then
@@ -361,8 +359,7 @@ Module modStat
         q = ci / 100
 
         Dim arrNew() As Double
-        ' This copies the reference, so the caller's array ends up sorted.
-        arrNew = dy
+        arrNew = dy.Clone
         Array.Sort(arrNew, 1, UBound(arrNew, 1))
 
         n = ComCount(dy)
@@ -424,12 +421,12 @@ Module modStat
         q = ci / 100
 
         Dim arrNew() As Double
-        arrNew = dy
+        arrNew = dy.Clone
         Array.Sort(arrNew, 1, UBound(arrNew, 1))
 
         n = ComCount(dy)
         'lhs
-        g = n / 2
+        g = Int(n / 2)
 
         Do While (g >= 1)
             b = oExcel.WorksheetFunction.BinomDist(n - g, n, 0.5, True) - oExcel.WorksheetFunction.BinomDist(g - 1, n, 0.5, True)
@@ -464,7 +461,7 @@ Module modStat
         q = ci / 100
 
         Dim arrNew() As Double
-        arrNew = dy
+        arrNew = dy.Clone
         Array.Sort(arrNew, 1, UBound(arrNew, 1))
 
         n = ComCount(dy)
@@ -479,13 +476,17 @@ Module modStat
 
         Dim j As Integer
 
-        For j = 1 To UBound(arrBinom, 1)
+        For j = 1 To UBound(arrBinom, 1) - 1
             If (arrBinom(j) > q) And (arrBinom(j + 1) < q) Then
                 i = j
-                MsgBox(i)
                 Exit For
             End If
         Next
+        ' No rank reaches the level, so the interval runs to the largest value, as in ComMedianCI.
+        If i = 0 Then
+            ComMedianCIU = arrNew(n)
+            Exit Function
+        End If
 
         'exact k using linear interpolation
         k = (arrBinom(i) - q) / (arrBinom(i) - arrBinom(i + 1))
