@@ -300,10 +300,10 @@ Module modHelp
     'C declaration:
     'hModule = HtmlHelp( hWndCaller, pszFile, uCommand, dwData ) ;
     Private Declare Function htmlhelp Lib "hhctrl.ocx" Alias "HtmlHelpA" _
-        (ByVal hwnd As Long, _
+        (ByVal hwnd As IntPtr, _
         ByVal lpHelpFile As String, _
-        ByVal wCommand As Long, _
-        ByVal dwData As Long) As Long
+        ByVal wCommand As Integer, _
+        ByVal dwData As IntPtr) As IntPtr
     '
     Public Sub use_HH_WINTYPE()
         ' HH_WINTYPE is a value type. This local copy and its array are dropped when the Sub
@@ -326,9 +326,6 @@ Module modHelp
         Else
             strFile = strPrefix & "\pmaHelp.chm"
         End If
-        ' Every space becomes "%20%", so "C:\My AddIn\pmaHelp.chm" is returned as
-        ' "C:\My%20%AddIn\pmaHelp.chm". A path without spaces is left unchanged.
-        strFile = Replace(strFile, " ", "%20%")
         Return strFile
     End Function
 
@@ -361,8 +358,8 @@ Module modHelp
     End Sub
 
     ''' <summary>
-    ''' Sends command 0 with the topic text converted to a number. HTMLShowID instead sends
-    ''' HH_HELP_CONTEXT for an ID that the help file maps.
+    ''' Sends HH_HELP_CONTEXT with the topic text converted to a number, as HTMLShowID does for an
+    ''' ID that the help file maps.
     ''' </summary>
     Public Sub HTMLShowTopic(ByVal strTopic As String)
         Dim lngHwnd As Long
@@ -373,7 +370,7 @@ Module modHelp
         ' CLng needs numeric text. "42" is sent as 42, while empty or non-numeric text throws
         ' InvalidCastException and a value outside the Long range throws OverflowException. In
         ' either case the viewer is never called.
-        htmlhelp(lngHwnd, str, 0, CLng(strTopic))
+        htmlhelp(lngHwnd, str, HH_HELP_CONTEXT, CLng(strTopic))
     End Sub
     ''' <summary>
     ''' Opens the topic that the help file's map ties to lngTopicID. The number is passed through
