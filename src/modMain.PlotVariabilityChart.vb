@@ -26,6 +26,7 @@ Partial Module modMain
         Dim lDoPlot4 As Boolean, lDoAxis As Boolean, lDoLabel As Boolean, lDoGrid As Boolean
         Dim avePointColour As Excel.XlMarkerStyle, plusVal As Double, cc As Double
 
+        If nWS Is Nothing Then nWS = CType(oExcel.ActiveSheet, Excel.Worksheet)
         rPlot1X = ReadRange(nWS, cPlot1X)
         rPlot1Y = ReadRange(nWS, cPlot1Y)
         rPlot1Title = ReadRangeSingle(nWS, cPlot1Y)
