@@ -187,8 +187,9 @@ Partial Public Class clsMethod
         dPpmUpper = dUpper * 1000000.0
 
         ' Z is positive below one half. A larger proportion gives a smaller Z, so the bounds are
-        ' swapped below. NormSInv rejects a proportion of 0 or 1, and that Z stays at 1E+99.
-        dZ = 1.0E+99 : dZLower = 1.0E+99 : dZUpper = 1.0E+99
+        ' swapped below. NormSInv rejects a proportion of 0 or 1, and that Z stays at 1E+99, or at
+        ' -1E+99 for the upper bound, so that the swap puts a missing bound at the open end.
+        dZ = 1.0E+99 : dZLower = 1.0E+99 : dZUpper = -1.0E+99
         If dP < 0.5 Then
             dZ = Abs(oExcel.WorksheetFunction.NormSInv(dP))
             dZLower = Abs(oExcel.WorksheetFunction.NormSInv(dLower))

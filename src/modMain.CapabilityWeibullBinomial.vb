@@ -203,7 +203,7 @@ ErrorHandler:
         DV(WS2, 5, 4, CStr(Math.Round(CapabilityOutput(9), iDecimal)), 3, False, 8, False)
 
         If CapabilityOutput(cm) <> 1.0E+99 Then DV(WS2, 6, 2, CStr(Math.Round(CapabilityOutput(cm), iDecimal)), 3, False, 8, False)
-        If CapabilityOutput(cl) <> 1.0E+99 Then DV(WS2, 6, 3, CStr(Math.Round(CapabilityOutput(cl), iDecimal)), 3, False, 8, False)
+        If Math.Abs(CapabilityOutput(cl)) <> 1.0E+99 Then DV(WS2, 6, 3, CStr(Math.Round(CapabilityOutput(cl), iDecimal)), 3, False, 8, False)
         If CapabilityOutput(cg) <> 1.0E+99 Then DV(WS2, 6, 4, CStr(Math.Round(CapabilityOutput(cg), iDecimal)), 3, False, 8, False)
 
         FormatBorder(WS2, 1, 1, 6, 1, 44, False, False)
